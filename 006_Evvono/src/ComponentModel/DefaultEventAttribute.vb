@@ -1,0 +1,63 @@
+Imports System.ComponentModel
+
+Namespace ComponentModel
+    Public Class EnumCategoryAttribute
+        Inherits CategoryAttribute
+
+        ''' <summary>
+        ''' Indexed by eCategories, so the order must match the enum. Add a new category to both
+        ''' lists at the same position.
+        ''' </summary>
+        Public Shared ReadOnly Categories As String() = New String() {
+        "Text",
+        "Global Settings",
+        "Appearance",
+        "Design",
+        "Layout",
+        "Behavior",
+        "Embedded Object",
+        "Symmetry",
+        "Borders"}
+
+        Enum eCategories
+            Text = 0
+            [Global] = 1
+            Appearance = 2
+            Design = 3
+            Layout = 4
+            Behavior = 5
+            Embedded = 6
+            Symmetry = 7
+            Borders = 8
+        End Enum
+
+        Sub New(ByVal Category As eCategories)
+            ' The enum value selects the text by position; for example, Layout = 4 gives "Layout".
+            MyBase.New(Categories(Category))
+        End Sub
+
+    End Class
+End Namespace
+
+Namespace ComponentModel
+    <AttributeUsageAttribute(AttributeTargets.Property, Inherited:=False, AllowMultiple:=False)>
+    Public Class DisplayNameAttribute
+        Inherits Attribute
+
+        Private m_Value As String
+
+        Public Sub New(ByVal DisplayName As String)
+            m_Value = DisplayName
+        End Sub
+
+        Public Property DisplayName() As String
+            Get
+                Return m_Value
+            End Get
+            Set(ByVal value As String)
+                m_Value = value
+            End Set
+        End Property
+
+    End Class
+End Namespace

@@ -1,0 +1,20 @@
+Namespace Windows.Forms
+    Partial Class ColorGradient
+
+        Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+            If disposing Then
+                If Not (components Is Nothing) Then
+                    components.Dispose()
+                End If
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
+
+        Private components As System.ComponentModel.IContainer
+
+        <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+            Me.Name = "ColorSwatch"
+        End Sub
+
+    End Class
+End Namespace

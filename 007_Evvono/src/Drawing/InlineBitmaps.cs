@@ -1,0 +1,41 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+
+namespace Evvono.Drawing
+{
+    /// <summary>
+    /// Holds toolbar arrow bitmaps built from raw pixel data. The private constructor means the
+    /// class is never instantiated.
+    /// </summary>
+    public class InlineBitmaps
+    {
+        private InlineBitmaps(){ }
+        /// <summary>
+        /// Wraps the caller's buffer as an 8-bit indexed image. stride must be a multiple of 4 and
+        /// at least width, and the buffer must stay valid for as long as the bitmap is in use.
+        /// </summary>
+        private static unsafe Bitmap BitmapFromArray(byte* arrayData, int width, int height, int stride)
+        {
+            System.IntPtr imagePtr = new System.IntPtr();
+            imagePtr = new IntPtr(arrayData);
+            Bitmap newBitmap =
+            new Bitmap(width, height, stride, PixelFormat.Format8bppIndexed, imagePtr);
+            // The top-left pixel sets the transparent colour, so every pixel with that colour
+            // becomes transparent.
+            Color transparencyColor = newBitmap.GetPixel(0, 0);
+            newBitmap.MakeTransparent(transparencyColor);
+            return newBitmap;
+        }
+        /// <summary>
+        /// The numeric values are fixed starting at 0, so the members can be used directly as
+        /// indexes.
+        /// </summary>
+        public enum Bitmaps : int
+        {
+            UpArrow = 0,
+            DownArrow = 1,
+            DropArrow = 2,
+        }
+    }
+}
