@@ -42,7 +42,7 @@ namespace Evvono.Data {
         private bool m_NewTable;
         private string m_CurrentTableRealName;
         private string m_CurrentTableTempName;
-        private DB.GFirebird* m_database;
+        private FirebirdSql.Data.FirebirdClient.FbConnection m_database;
         private string m_File;
 
         #endregion

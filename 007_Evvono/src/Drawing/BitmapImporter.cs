@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.IO;
 using System.Drawing.Imaging;
+using System.Runtime.InteropServices;
 
 namespace Evvono.Drawing {
 
@@ -11,6 +12,49 @@ namespace Evvono.Drawing {
         /// </summary>
         public static Bitmap LoadTGA(string Filename) {
             return LoadInternal(Filename, 17, true);
+        }
+
+        [DllImport("libfreeimage.so.3")]
+        private static extern IntPtr FreeImage_Load(int format, string filename, int flags);
+        [DllImport("libfreeimage.so.3")]
+        private static extern IntPtr FreeImage_ConvertTo32Bits(IntPtr dib);
+        [DllImport("libfreeimage.so.3")]
+        private static extern void FreeImage_Unload(IntPtr dib);
+        [DllImport("libfreeimage.so.3")]
+        private static extern int FreeImage_GetWidth(IntPtr dib);
+        [DllImport("libfreeimage.so.3")]
+        private static extern int FreeImage_GetHeight(IntPtr dib);
+        [DllImport("libfreeimage.so.3")]
+        private static extern int FreeImage_GetPitch(IntPtr dib);
+        [DllImport("libfreeimage.so.3")]
+        private static extern IntPtr FreeImage_GetBits(IntPtr dib);
+
+        /// <summary>
+        /// Loads the file through FreeImage in the given format (17 is TARGA) and copies it into a
+        /// 32bpp ARGB bitmap; null when FreeImage cannot read it. FreeImage keeps the rows bottom-up,
+        /// so flipRows turns them the right way up.
+        /// </summary>
+        private static Bitmap LoadInternal(string Filename, int format, bool flipRows) {
+            IntPtr dib = FreeImage_Load(format, Filename, 0);
+            if (dib == IntPtr.Zero) {
+                return null;
+            }
+            IntPtr dib32 = FreeImage_ConvertTo32Bits(dib);
+            FreeImage_Unload(dib);
+            if (dib32 == IntPtr.Zero) {
+                return null;
+            }
+            int width = FreeImage_GetWidth(dib32), height = FreeImage_GetHeight(dib32);
+            Bitmap result = new Bitmap(width, height, PixelFormat.Format32bppArgb);
+            BitmapData data = result.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb);
+            byte[] row = new byte[width * 4];
+            for (int y = 0; y < height; y++) {
+                Marshal.Copy(FreeImage_GetBits(dib32) + (flipRows ? height - 1 - y : y) * FreeImage_GetPitch(dib32), row, 0, row.Length);
+                Marshal.Copy(row, 0, data.Scan0 + y * data.Stride, row.Length);
+            }
+            result.UnlockBits(data);
+            FreeImage_Unload(dib32);
+            return result;
         }
 
         /// <summary>

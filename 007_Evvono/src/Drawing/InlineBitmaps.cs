@@ -36,6 +36,23 @@ namespace Evvono.Drawing
             UpArrow = 0,
             DownArrow = 1,
             DropArrow = 2,
+            DropDownArrow = DropArrow,
+        }
+
+        /// <summary>
+        /// Draws the arrow asked for as a black triangle on a transparent 32bpp bitmap: the up and
+        /// down arrows 7x7 pixels, the drop-down arrow 5x3.
+        /// </summary>
+        public static Bitmap InlineBitmap(Bitmaps which)
+        {
+            int width = which == Bitmaps.DropArrow ? 5 : 7;
+            int rows = (width + 1) / 2;
+            Bitmap result = new Bitmap(width, which == Bitmaps.DropArrow ? rows : width, PixelFormat.Format32bppArgb);
+            int top = (result.Height - rows) / 2;
+            for (int i = 0; i < rows; i++)
+                for (int x = i; x < width - i; x++)
+                    result.SetPixel(x, top + (which == Bitmaps.UpArrow ? rows - 1 - i : i), Color.Black);
+            return result;
         }
     }
 }

@@ -1,0 +1,15 @@
+using System;
+using System.Runtime.InteropServices;
+
+namespace ShellLib
+{
+	[ComImport]
+	[Guid("00000114-0000-0000-C000-000000000046")]
+	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+	public interface IOleWindow
+	{
+		HRESULT GetWindow(out IntPtr phwnd);
+
+		HRESULT ContextSensitiveHelp([In] bool fEnterMode);
+	}
+}
