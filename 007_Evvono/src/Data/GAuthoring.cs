@@ -17,6 +17,8 @@ namespace Evvono.Data {
         /// <summary>
         /// These three arrays are parallel: the entry at position i in each describes the same
         /// column type. Keep their order in step when adding entries.
+        /// A plain DECIMAL is an integer in Firebird, hence the scale. UINT (a string-table entry
+        /// ID) is a BIGINT domain of that name, which Table() tells apart by the column's domain.
         /// </summary>
         static private string[] SystemTypesString;
         static private string[] TypeStrings;
@@ -24,14 +26,14 @@ namespace Evvono.Data {
 
         static GAuthoring() {
             SystemTypesString = new string[] {
-                "TEXT", "SHORT", "LONG", "FLOAT", "DOUBLE", "TIMESTAMP", "VARYING", "INT64"
+                "TEXT", "SHORT", "LONG", "FLOAT", "DOUBLE", "TIMESTAMP", "VARYING", "INT64", "UINT"
             };
             TypeStrings = new string[] {
-                "CHAR", "SMALLINT", "INTEGER", "FLOAT", "DOUBLE PRECISION", "TIMESTAMP", "VARCHAR", "DECIMAL"
+                "CHAR", "SMALLINT", "INTEGER", "FLOAT", "DOUBLE PRECISION", "TIMESTAMP", "VARCHAR", "DECIMAL(18,4)", "UINT"
             };
             Types = new System.Type[] {
                 typeof(char[]), typeof(short), typeof(int), typeof(float),
-                typeof(double), typeof(System.DateTime), typeof(string), typeof(decimal)
+                typeof(double), typeof(System.DateTime), typeof(string), typeof(decimal), typeof(uint)
             };
         }
 
