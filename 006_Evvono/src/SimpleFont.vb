@@ -10,7 +10,7 @@ Public Class SimpleFont
 
     Public Overloads Overrides Function Equals(ByVal b As Object) As Boolean
         ' A Font is converted to pixel size before comparing.
-        If TypeOf b Is Drawing.Font Then b = New SimpleFont(CType(b, Drawing.Font))
+        If TypeOf b Is System.Drawing.Font Then b = New SimpleFont(CType(b, System.Drawing.Font))
         If Not TypeOf b Is SimpleFont Then Return False
 
         Dim fb As SimpleFont = CType(b, SimpleFont)
@@ -33,7 +33,7 @@ Public Class SimpleFont
         gr = ctrl.CreateGraphics()
         gr.PageUnit = f.Unit
         L = gr.MeasureString("A", f).Height
-        gr.PageUnit = Drawing.GraphicsUnit.Pixel
+        gr.PageUnit = System.Drawing.GraphicsUnit.Pixel
         size1 = gr.MeasureString("A", f).Height
 
         Me._Name = f.Name
@@ -96,9 +96,9 @@ Public Class SimpleFont
         Dim ctrl As New System.Windows.Forms.Control, gr As System.Drawing.Graphics, L, size1 As Single
         Dim rf As System.Drawing.Font = New System.Drawing.Font(Me.Name, 8.25)
         gr = ctrl.CreateGraphics()
-        gr.PageUnit = Drawing.GraphicsUnit.Pixel
+        gr.PageUnit = System.Drawing.GraphicsUnit.Pixel
         L = gr.MeasureString("A", rf).Height
-        gr.PageUnit = Drawing.GraphicsUnit.Point
+        gr.PageUnit = System.Drawing.GraphicsUnit.Point
         size1 = gr.MeasureString("A", rf).Height
 
         Return New System.Drawing.Font(Me.Name, CInt(Me._Size * size1 / L), Me.Style, System.Drawing.GraphicsUnit.Point)

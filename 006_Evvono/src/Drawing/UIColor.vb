@@ -171,6 +171,19 @@ Namespace Drawing
         End Function
 
         Private _ColorType As eColorType
+
+        ''' <summary>
+        ''' The type is set directly, not through ColorType, so FromRGB and FromHSB can set the
+        ''' components right after. A None colour holds white, as the ColorType setter gives it.
+        ''' </summary>
+        Public Sub New(Optional ByVal t As eColorType = eColorType.None)
+            _ColorType = t
+            If t = eColorType.None Then
+                _HSB = New HSB(0, 1, 1)
+                _RGB = HSB2RGB(_HSB)
+            End If
+        End Sub
+
         ''' <summary>
         ''' Calls nest. The snapshot is taken only at the outermost call, and EndUpdate raises a
         ''' single ColorChanged only if the type or 8-bit ARGB differs from it.

@@ -13,8 +13,8 @@ Namespace ComponentModel.Design
         Protected Friend Sub New(ByVal Editor As DirectCollectionEditor)
             _Editor = Editor
             InitializeComponent()
-            BtnReorderDown.Image = InlineBitmap(Bitmaps.Down)
-            BtnReorderUp.Image = InlineBitmap(Bitmaps.Up)
+            BtnReorderDown.Image = InlineBitmaps.InlineBitmap(InlineBitmaps.Bitmaps.DownArrow)
+            BtnReorderUp.Image = InlineBitmaps.InlineBitmap(InlineBitmaps.Bitmaps.UpArrow)
         End Sub
 
         Protected Friend Sub CalcEnabled()

@@ -26,6 +26,11 @@ Namespace Windows.Forms
                     If Char.IsLetterOrDigit(e.KeyChar) = False Or (Char.IsLetter(e.KeyChar) And e.KeyChar > "F"c) Then e.Handled = True
                 Case InputBox.AcceptedCharsFlag.Numeric
                     If Char.IsDigit(e.KeyChar) = False Then e.Handled = True
+                Case InputBox.AcceptedCharsFlag.AZaz
+                    ' ASCII letters, digits and the underscore: the characters of an identifier.
+                    If (e.KeyChar > "z"c Or Char.IsLetterOrDigit(e.KeyChar) = False) And IsUnderScore = False Then e.Handled = True
+                Case InputBox.AcceptedCharsFlag.All And Not InputBox.AcceptedCharsFlag.Path
+                    If "\/:*?""<>|".IndexOf(e.KeyChar) >= 0 Then e.Handled = True
             End Select
             ' This runs after the Select so that control keys such as Backspace are allowed in
             ' every mode. Moving it above the Select would let the filters block them.
@@ -57,14 +62,19 @@ Public Class InputBox
     ''' </summary>
     Private MyInputBox As New InputBoxForm
 
+    ''' <summary>
+    ''' All And Not Path takes any character that a file or folder name may hold.
+    ''' </summary>
     Enum AcceptedCharsFlag
-        All
-        Hex
+        All = -1
+        Hex = 1
         Alpha
         Numeric
         AlphaNumeric
         AlphaNumericUnderscore
         AlphaNumericUnderscoreSpace
+        AZaz
+        Path = &H100
     End Enum
 
     ''' <summary>

@@ -669,14 +669,12 @@ Public Class MenuCommand
     '''Summary constructor
     '''</summary>
     Public Sub New( _
-        ByVal Text As String, _
-        Optional ByVal EnumValue As [Enum] = Nothing _
+        ByVal Text As String _
     )
         'Call base constructor
         MyBase.New(Text)
         ' Commands built from text alone show an empty status hint.
         Me.m_StatusText = ""
-        Me.m_EnumValue = EnumValue
     End Sub
 
     ''' <summary>
