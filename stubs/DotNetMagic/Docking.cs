@@ -8,6 +8,7 @@ using System.Text;
 using System.Windows.Forms;
 using System.Xml;
 using Crownwood.DotNetMagic.Common;
+using Crownwood.DotNetMagic.Controls;
 
 namespace Crownwood.DotNetMagic.Docking
 {
@@ -153,7 +154,14 @@ namespace Crownwood.DotNetMagic.Docking
         protected override void OnEnter(EventArgs e)
         {
             base.OnEnter(e);
+            Invalidate();
             manager.RaiseWindowActivated(this);
+        }
+
+        protected override void OnLeave(EventArgs e)
+        {
+            base.OnLeave(e);
+            Invalidate();
         }
 
         // The caption buttons from the right: close (this content), hide (the window), maximise in zone.
@@ -165,11 +173,11 @@ namespace Crownwood.DotNetMagic.Docking
         private Rectangle[] TabRects()
         {
             List<Content> shown = VisibleContents;
-            Rectangle[] rects = new Rectangle[shown.Count];
+            Rectangle[] rects = new Rectangle[shown.Count > 1 ? shown.Count : 0];
             int x = 2;
             for (int i = 0; i < rects.Length; i++)
             {
-                int width = TextRenderer.MeasureText(shown[i].Title, Font).Width + 10 + (shown[i].Images != null ? 18 : 0);
+                int width = Tab.Width(shown[i].Title, Font, shown[i].Images);
                 rects[i] = new Rectangle(x, ClientSize.Height - TabHeight, width, TabHeight - 2);
                 x += width;
             }
@@ -213,16 +221,7 @@ namespace Crownwood.DotNetMagic.Docking
                 Rectangle r = tabs[i];
                 if (shown[i] == Active)
                     g.DrawRectangle(SystemPens.ControlDark, r.X, r.Y - 1, r.Width - 1, r.Height);
-                int x = r.X + 5;
-                ImageList images = shown[i].Images;
-                if (images != null)
-                {
-                    if (shown[i].ImageIndex >= 0 && shown[i].ImageIndex < images.Images.Count)
-                        g.DrawImage(images.Images[shown[i].ImageIndex], x, r.Y + (r.Height - 16) / 2, 16, 16);
-                    x += 18;
-                }
-                TextRenderer.DrawText(g, shown[i].Title, Font, new Rectangle(x, r.Y, r.Right - x, r.Height), SystemColors.ControlText,
-                    TextFormatFlags.VerticalCenter | TextFormatFlags.Left | TextFormatFlags.SingleLine);
+                Tab.Draw(g, r, shown[i].Images, shown[i].ImageIndex, shown[i].Title, Font, SystemColors.ControlText);
             }
         }
 
@@ -247,15 +246,13 @@ namespace Crownwood.DotNetMagic.Docking
                 }
                 return;
             }
-            Rectangle[] tabs = TabRects();
-            List<Content> shown = VisibleContents;
-            for (int i = 0; i < tabs.Length; i++)
-                if (tabs[i].Contains(e.Location))
-                {
-                    Active = shown[i];
-                    UpdateState();
-                    Active.Control.Select();
-                }
+            int tab = Array.FindIndex(TabRects(), r => r.Contains(e.Location));
+            if (tab >= 0)
+            {
+                Active = VisibleContents[tab];
+                UpdateState();
+                Active.Control.Select();
+            }
         }
 
         /// <summary>Dropping a dragged caption near another edge of the container docks the window there.</summary>
@@ -282,10 +279,23 @@ namespace Crownwood.DotNetMagic.Docking
         {
             Dock = edge;
             Splitter = new Splitter { Dock = edge };
-            if (edge == DockStyle.Left || edge == DockStyle.Right)
-                Width = 200;
-            else
-                Height = 150;
+            Extent = Vertical ? 200 : 150;
+        }
+
+        /// <summary>True for a column of windows (left and right edges).</summary>
+        internal bool Vertical => Dock == DockStyle.Left || Dock == DockStyle.Right;
+
+        /// <summary>The size across the edge: the width of a column, the height of a row.</summary>
+        internal int Extent
+        {
+            get { return Vertical ? Width : Height; }
+            set
+            {
+                if (Vertical)
+                    Width = value;
+                else
+                    Height = value;
+            }
         }
 
         internal List<WindowContent> VisibleWindows => Windows.FindAll(w => w.HasVisible);
@@ -326,15 +336,14 @@ namespace Crownwood.DotNetMagic.Docking
             List<WindowContent> shown = VisibleWindows;
             if (shown.Count == 0)
                 return;
-            bool vertical = Dock == DockStyle.Left || Dock == DockStyle.Right;
-            int length = vertical ? ClientSize.Height : ClientSize.Width;
+            int length = Vertical ? ClientSize.Height : ClientSize.Width;
             bool max = maximised != null && shown.Contains(maximised) && shown.Count > 1;
             int position = 0;
             for (int i = 0; i < shown.Count; i++)
             {
                 int size = max ? (shown[i] == maximised ? length - CollapsedHeight * (shown.Count - 1) : CollapsedHeight)
                     : i == shown.Count - 1 ? length - position : length / shown.Count;
-                if (vertical)
+                if (Vertical)
                     shown[i].SetBounds(0, position, ClientSize.Width, size);
                 else
                     shown[i].SetBounds(position, 0, size, ClientSize.Height);
@@ -444,12 +453,7 @@ namespace Crownwood.DotNetMagic.Docking
         {
             Zone zone = new Zone(edge);
             if (size > 0)
-            {
-                if (edge == DockStyle.Left || edge == DockStyle.Right)
-                    zone.Width = size;
-                else
-                    zone.Height = size;
-            }
+                zone.Extent = size;
             Control.ControlCollection controls = container.Controls;
             int index = OuterControl != null && controls.Contains(OuterControl) ? controls.GetChildIndex(OuterControl)
                 : InnerControl != null && controls.Contains(InnerControl) ? controls.GetChildIndex(InnerControl) + 1
@@ -523,8 +527,7 @@ namespace Crownwood.DotNetMagic.Docking
                 {
                     xml.WriteStartElement("Zone");
                     xml.WriteAttributeString("Edge", zone.Dock.ToString());
-                    bool vertical = zone.Dock == DockStyle.Left || zone.Dock == DockStyle.Right;
-                    xml.WriteAttributeString("Size", (vertical ? zone.Width : zone.Height).ToString());
+                    xml.WriteAttributeString("Size", zone.Extent.ToString());
                     foreach (WindowContent window in zone.Windows)
                     {
                         xml.WriteStartElement("Window");
@@ -555,6 +558,7 @@ namespace Crownwood.DotNetMagic.Docking
         /// </summary>
         public void LoadConfigFromStream(Stream stream)
         {
+            using (stream)
             using (XmlTextReader xml = new XmlTextReader(stream))
             {
                 Zone zone = null;

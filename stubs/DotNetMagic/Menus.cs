@@ -236,17 +236,19 @@ namespace Crownwood.DotNetMagic.Menus
                 MenuCommand command = MenuItems.FindShortcut(bar.MenuCommands, (Shortcut)key);
                 if (command == null)
                     return false;
-                // While the handler runs, and while the keys it may re-send with SendKeys are
-                // processed, keys go to the focused control instead of back to the menu.
+                // While the handler runs, and until the keys it may have re-sent with SendKeys (queued
+                // before the BeginInvoke below) are processed, keys go to the focused control.
                 dispatching = true;
                 try
                 {
                     command.RaiseClick(new MenuClickEventArgs(MenuClickEventArgs.ClickSource.Accelerator));
-                    Application.DoEvents();
                 }
                 finally
                 {
-                    dispatching = false;
+                    if (bar.IsHandleCreated)
+                        bar.BeginInvoke((Action)(() => dispatching = false));
+                    else
+                        dispatching = false; // the handler closed the form
                 }
                 return true;
             }

@@ -15,6 +15,26 @@ namespace Crownwood.DotNetMagic.Controls
 
     public enum DisplayTabModes { ShowAll }
 
+    /// <summary>Measures and draws a tab: an optional 16-pixel icon and a caption.</summary>
+    internal static class Tab
+    {
+        internal static int Width(string text, Font font, ImageList images) =>
+            TextRenderer.MeasureText(text, font).Width + 12 + (images != null ? 18 : 0);
+
+        internal static void Draw(Graphics g, Rectangle r, ImageList images, int imageIndex, string text, Font font, Color color)
+        {
+            int x = r.X + 6;
+            if (images != null)
+            {
+                if (imageIndex >= 0 && imageIndex < images.Images.Count)
+                    g.DrawImage(images.Images[imageIndex], x, r.Y + (r.Height - 16) / 2, 16, 16);
+                x += 18;
+            }
+            TextRenderer.DrawText(g, text, font, new Rectangle(x, r.Y, r.Right - x, r.Height), color,
+                TextFormatFlags.VerticalCenter | TextFormatFlags.Left | TextFormatFlags.SingleLine);
+        }
+    }
+
     /// <summary>A document tab: a caption, an icon index into TabbedGroups.ImageList, and the control shown.</summary>
     public class TabPage
     {
@@ -110,17 +130,21 @@ namespace Crownwood.DotNetMagic.Controls
             get { return selected; }
             set
             {
-                if (value == selected || (value != null && !Pages.Contains(value)))
-                    return;
-                if (selected != null)
-                    selected.Control.Visible = false;
-                selected = value;
-                if (selected != null)
-                    selected.Control.Visible = true;
-                PerformLayout();
-                Invalidate();
-                group.RaisePageChanged(selected);
+                if (value != selected && (value == null || Pages.Contains(value)))
+                    Show(value);
             }
+        }
+
+        private void Show(TabPage page)
+        {
+            if (selected != null)
+                selected.Control.Visible = false;
+            selected = page;
+            if (selected != null)
+                selected.Control.Visible = true;
+            PerformLayout();
+            Invalidate();
+            group.RaisePageChanged(selected);
         }
 
         internal void AddPage(TabPage page)
@@ -143,12 +167,7 @@ namespace Crownwood.DotNetMagic.Controls
             page.Owner = null;
             Controls.Remove(page.Control);
             if (page == selected)
-            {
-                selected = null;
-                SelectedTab = Pages.Count == 0 ? null : Pages[Math.Min(index, Pages.Count - 1)];
-                if (selected == null)
-                    group.RaisePageChanged(null);
-            }
+                Show(Pages.Count == 0 ? null : Pages[Math.Min(index, Pages.Count - 1)]);
             Invalidate();
         }
 
@@ -160,7 +179,7 @@ namespace Crownwood.DotNetMagic.Controls
             int x = 2;
             for (int i = 0; i < rects.Length; i++)
             {
-                int width = TextRenderer.MeasureText(Pages[i].Text, Font).Width + 12 + (group.ImageList != null ? 18 : 0);
+                int width = Tab.Width(Pages[i].Text, Font, group.ImageList);
                 rects[i] = new Rectangle(x, 2, width, HeaderHeight - 2);
                 x += width;
             }
@@ -186,17 +205,8 @@ namespace Crownwood.DotNetMagic.Controls
                     g.FillRectangle(SystemBrushes.Control, r);
                     g.DrawRectangle(SystemPens.ControlDarkDark, r.X, r.Y, r.Width - 1, r.Height);
                 }
-                int x = r.X + 6;
-                ImageList images = group.ImageList;
-                if (images != null)
-                {
-                    if (page.ImageIndex >= 0 && page.ImageIndex < images.Images.Count)
-                        g.DrawImage(images.Images[page.ImageIndex], x, r.Y + (r.Height - 16) / 2, 16, 16);
-                    x += 18;
-                }
-                TextRenderer.DrawText(g, page.Text, Font, new Rectangle(x, r.Y, r.Right - x, r.Height),
-                    page == selected ? SystemColors.ControlText : SystemColors.ControlLightLight,
-                    TextFormatFlags.VerticalCenter | TextFormatFlags.Left | TextFormatFlags.SingleLine);
+                Tab.Draw(g, r, group.ImageList, page.ImageIndex, page.Text, Font,
+                    page == selected ? SystemColors.ControlText : SystemColors.ControlLightLight);
             }
             if (selected != null)
             {
@@ -217,13 +227,12 @@ namespace Crownwood.DotNetMagic.Controls
                 group.RequestClose(selected);
                 return;
             }
-            Rectangle[] rects = TabRects();
-            for (int i = 0; i < rects.Length; i++)
-                if (rects[i].Contains(e.Location))
-                {
-                    SelectedTab = Pages[i];
-                    Pages[i].Control.Select();
-                }
+            int tab = Array.FindIndex(TabRects(), r => r.Contains(e.Location));
+            if (tab >= 0)
+            {
+                SelectedTab = Pages[tab];
+                Pages[tab].Control.Select();
+            }
         }
     }
 
