@@ -485,7 +485,7 @@ Public Class MainFrame
     Private Sub Click_Edit(ByVal sender As Object, ByVal e As EventArgs)
         If Not _ActiveEditor Is Nothing Then
             If CType(_ActiveEditor, Control).ContainsFocus Then
-                _ActiveEditor.DoAction(CInt(CType(sender, MenuCommand).EnumValue))
+                _ActiveEditor.DoAction(CInt(sender.EnumValue))
             ElseIf TypeOf e Is Crownwood.DotNetMagic.Menus.MenuClickEventArgs AndAlso CType(e, Crownwood.DotNetMagic.Menus.MenuClickEventArgs).Source = Crownwood.DotNetMagic.Menus.MenuClickEventArgs.ClickSource.Accelerator Then
                 Dim v As String = ""
                 ' Shortcut values are Keys combinations. &H10000 is the Shift bit and &H20000 the
