@@ -1,0 +1,188 @@
+Imports System.IO
+Imports System.Xml
+Imports Crownwood.DotNetMagic.Controls
+Imports Crownwood.DotNetMagic.Docking
+Imports GLEditor
+
+Public Class MainFrameTests
+
+    ''' <summary>
+    ''' The tools of the registry, in its order.
+    ''' </summary>
+    Private Shared ReadOnly ToolNames() As String = {}
+
+    Private Shared ReadOnly Property LayoutFile() As String
+        Get
+            Return Path.Combine(Directory.GetParent(Application.UserAppDataPath).FullName, "Toolbars.xml")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A shown main window; with no layout left by another test unless keepLayout.
+    ''' </summary>
+    Private Shared Function StartFrame(Optional ByVal keepLayout As Boolean = False) As MainFrame
+        If Not keepLayout Then File.Delete(LayoutFile)
+        Dim frame As New MainFrame
+        frame.Show()
+        UI.Pump()
+        Return frame
+    End Function
+
+    Private Shared Function NewFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "gleditor-test-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    Private Shared Sub OpenMod(ByVal frame As MainFrame, ByVal gmi As String)
+        UI.WhenShown(Sub(dialog)
+                         UI.Find(Of ComboBox)(dialog, Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = gmi
+                         UI.Press(dialog, "Open")
+                     End Sub)
+        UI.ClickMenu(frame, "File", "Open MOD...")
+    End Sub
+
+    Private Shared Function Workspace(ByVal frame As MainFrame) As Workspace
+        Return UI.Find(Of Workspace)(frame)
+    End Function
+
+    <Fact>
+    Public Sub StartShowsTheMenusTheDisabledToolbarAndTheWorkspaceDockedRight()
+        UI.Run(Sub()
+                   Dim frame As MainFrame = StartFrame()
+                   Assert.Equal(New String() {"File", "Edit", "View", "Help"}, UI.Find(Of MenuStrip)(frame).Items.Cast(Of ToolStripItem)().Select(Function(i) i.Text.Replace("&", "")).ToArray())
+                   Assert.All(UI.Find(Of ToolControl)(frame).Commands.Cast(Of Crownwood.DotNetMagic.Controls.Command.CommandBase)(), Sub(c) Assert.False(c.Enabled))
+                   Dim ws As Workspace = Workspace(frame)
+                   Assert.True(ws.Visible)
+                   Dim zone As Control = ws.Parent
+                   While Not TypeOf zone Is Zone
+                       zone = zone.Parent
+                   End While
+                   Assert.Equal(DockStyle.Right, zone.Dock)
+                   frame.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NewModAsksForAFolderAndANameThenWritesTheModFile()
+        UI.Run(Sub()
+                   Dim dir As String = NewFolder()
+                   Environment.CurrentDirectory = dir
+                   Dim frame As MainFrame = StartFrame()
+                   UI.WhenShown(Sub(folders)
+                                    UI.WhenShown(Sub(name)
+                                                     UI.Find(Of TextBox)(name).Text = "Alpha"
+                                                     UI.Press(name, "Ok")
+                                                 End Sub)
+                                    UI.Press(folders, "OK")
+                                End Sub)
+                   UI.ClickMenu(frame, "File", "New MOD...")
+
+                   Dim gmi As New XmlDocument
+                   gmi.Load(Path.Combine(dir, "Alpha", "Alpha.gmi"))
+                   Assert.Equal("MOD", gmi.DocumentElement.Name)
+                   Assert.Equal(ToolNames, gmi.DocumentElement.SelectNodes("TOOL").Cast(Of XmlElement)().Select(Function(t) t.GetAttribute("ToolName")).ToArray())
+                   Assert.Equal("Alpha", Workspace(frame).Nodes(0).Text)
+                   Assert.Equal(ToolNames.Length, Workspace(frame).Nodes(0).Nodes.Count)
+                   frame.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OpenModShowsTheModAndSaveModKeepsThePreviousFile()
+        UI.Run(Sub()
+                   Dim dir As String = NewFolder()
+                   Dim gmi As String = Path.Combine(dir, "Beta.gmi")
+                   File.WriteAllText(gmi, "<?xml version=""1.0""?><MOD></MOD>")
+                   Dim frame As MainFrame = StartFrame()
+                   OpenMod(frame, gmi)
+                   Assert.Equal("Beta", Workspace(frame).Nodes(0).Text)
+                   Assert.StartsWith("Beta - ", frame.Text)
+
+                   UI.ClickMenu(frame, "File", "Save MOD")
+                   Assert.Equal("<?xml version=""1.0""?><MOD></MOD>", File.ReadAllText(gmi & ".old"))
+                   Dim saved As New XmlDocument
+                   saved.Load(gmi)
+                   Assert.Equal(ToolNames.Length, saved.DocumentElement.SelectNodes("TOOL").Count)
+
+                   UI.ClickMenu(frame, "File", "Close MOD")
+                   Assert.Equal(0, Workspace(frame).Nodes.Count)
+                   Assert.False(UI.MenuItem(frame, "File", "Save MOD").Enabled)
+                   frame.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AMalformedModFileLoadsAsAnEmptyMod()
+        UI.Run(Sub()
+                   Dim gmi As String = Path.Combine(NewFolder(), "Broken.gmi")
+                   File.WriteAllText(gmi, "<MOD><TOOL ToolName=")
+                   Dim frame As MainFrame = StartFrame()
+                   OpenMod(frame, gmi)
+                   Assert.Equal("Broken", Workspace(frame).Nodes(0).Text)
+                   Assert.Equal(ToolNames.Length, Workspace(frame).Nodes(0).Nodes.Count)
+                   frame.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ViewShowsAndHidesTheWindowsAndTheLockIsRestoredAtTheNextStart()
+        UI.Run(Sub()
+                   Dim frame As MainFrame = StartFrame()
+                   Assert.True(UI.MenuItem(frame, "View", "Workspace").Checked)
+                   UI.ClickMenu(frame, "View", "Workspace")
+                   Assert.False(Workspace(frame).Visible)
+                   Assert.False(UI.MenuItem(frame, "View", "Workspace").Checked)
+                   Assert.False(UI.MenuItem(frame, "View", "Zoom").Checked)
+                   UI.ClickMenu(frame, "View", "Zoom")
+                   Assert.True(UI.Find(Of Zoom)(frame).Visible)
+                   UI.ClickMenu(frame, "View", "Toolbar")
+                   Assert.False(UI.Find(Of ToolControl)(frame).Visible)
+                   UI.ClickMenu(frame, "View", "Lock positions")
+                   frame.Close()
+
+                   frame = StartFrame(keepLayout:=True)
+                   Assert.True(UI.MenuItem(frame, "View", "Lock positions").Checked)
+                   Assert.True(UI.MenuItem(frame, "View", "Zoom").Checked)
+                   Assert.False(UI.MenuItem(frame, "View", "Workspace").Checked)
+                   frame.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub HelpAboutShowsTheProductAndVersion()
+        UI.Run(Sub()
+                   Dim frame As MainFrame = StartFrame()
+                   Dim shown As Form = Nothing
+                   UI.WhenShown(Sub(dialog)
+                                    shown = dialog
+                                    dialog.Close()
+                                End Sub)
+                   UI.ClickMenu(frame, "Help", "About...")
+                   Assert.IsType(Of About)(shown)
+                   Assert.Equal("GLEditor version " & GetType(MainFrame).Assembly.GetName().Version.ToString(3), UI.Find(Of Label)(shown).Text)
+                   frame.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ADamagedLayoutFileIsDeletedAtStart()
+        ' The program ends after its message, so it runs as a process of its own.
+        Dim home As String = NewFolder()
+        Dim layout As String = Path.Combine(home, "GLEditor", "GLEditor", "Toolbars.xml")
+        Directory.CreateDirectory(Path.GetDirectoryName(layout))
+        File.WriteAllText(layout, "<DockingConfig><Zone Edge=")
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GLEditor.exe") & """") With {.UseShellExecute = False}
+        start.EnvironmentVariables("XDG_CONFIG_HOME") = home
+        Using program As Process = Process.Start(start)
+            Dim waited As Integer = 0
+            While File.Exists(layout) And waited < 30000
+                Threading.Thread.Sleep(100)
+                waited += 100
+            End While
+            Assert.False(File.Exists(layout))
+            If Not program.HasExited Then program.Kill()
+        End Using
+    End Sub
+
+End Class
