@@ -213,7 +213,7 @@ Public Class Editor
            _AdditionalMenu.MenuCommands.Clear()
            For Each Lang As String In Me._StringTableData.Languages
 
-               _AdditionalMenu.MenuCommands.Add(New Evvono.Windows.Forms.MenuCommand(Lang, "Set default language", Shortcut.None, AddressOf SelectDefaultLanguage, Nothing, 0, Nothing))
+               _AdditionalMenu.MenuCommands.Add(New Evvono.Windows.Forms.MenuCommand(Lang, "Set default language", System.Windows.Forms.Shortcut.None, AddressOf SelectDefaultLanguage, Nothing, 0, Nothing))
 
            Next
        End Sub

@@ -25,5 +25,14 @@ End Module
     UseTab = &H10
     UpDownKeyDropsList = &H20
     RtlReading = &H40
+    Suggest = AutoSuggest
+    ' The typed texts go into the string table through STR.Tool.GetID, so the list source already
+    ' holds the recently used ones.
+    RecentlyUsed = &H80
+    ' The SHAutoComplete flag names, with their values.
+    SHACF_FILESYSTEM = &H1
+    SHACF_URLHISTORY = &H2
+    SHACF_USETAB = &H8
+    SHACF_FILESYS_ONLY = &H10
 End Enum
 End Namespace
