@@ -174,8 +174,9 @@ Public Class Editor
 
            'Set the focus to the first editable cell
            _DataGridByID.Focus()
-           ' Column 2 is the only editable column in this view.
-           _DataGridByID.CurrentCell = New DataGridCell(0, 2)
+           ' Column 2 is the only editable column in this view. Mono's grid throws on a cell of
+           ' an empty grid (no languages yet).
+           If _TableByID.Rows.Count > 0 Then _DataGridByID.CurrentCell = New DataGridCell(0, 2)
 
        End Sub
 
@@ -663,7 +664,7 @@ Public Class Editor
                    Return Not _SomethingSelected
 
                Case Evvono.Interfaces.Tool.Action.Paste
-                   Return Clipboard.GetDataObject.GetDataPresent(DataFormats.StringFormat)
+                   Return Clipboard.ContainsData(DataFormats.StringFormat)
 
                Case Evvono.Interfaces.Tool.Action.SelectAll
 

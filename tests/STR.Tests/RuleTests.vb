@@ -1,0 +1,64 @@
+''' <summary>
+''' The rules GetID and the string table keep, which the other tools and the editor rely on.
+''' </summary>
+Public Class RuleTests
+
+    <Fact>
+    Public Sub GetIdOnAnIdWithOtherTextAsksToReplaceAndGivesTheIdEitherWay()
+        UI.Run(Sub()
+                   StartTool(NewFolder())
+                   Table().AddLanguage("english")
+                   Table()(42, "english") = "text"
+                   Dim titles As New List(Of String)
+                   UI.Answer("No", titles)
+                   Assert.Equal(42, Tool.GetID("other [#000042]"))
+                   Assert.Equal("text", Tool.String(42))
+                   UI.Answer("Yes", titles)
+                   Assert.Equal(42, Tool.GetID("#000042: other: more"))
+                   Assert.Equal("other: more", Tool.String(42))
+                   Assert.Equal(New String() {"Replace string", "Replace string"}, titles.ToArray())
+                   Assert.Equal(0, Tool.GetID(""))
+                   Assert.Equal(New Integer() {42}, Table().IDs.Cast(Of Integer)().ToArray())
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NextIdIsAlwaysNewAndUnknownIdsOrLanguagesGiveEmptyText()
+        Dim t As New StringTable
+        t.AddLanguage("English")
+        t(42, "english") = "text"
+        t(7, "english") = "seven"
+        Assert.Equal(43, t.NextID)
+        Assert.Equal(44, t.NextID)
+        t(0, "english") = "none"
+        t(50, "klingon") = "none"
+        Assert.Equal(New Integer() {7, 42}, t.IDs.Cast(Of Integer)().ToArray())
+        Assert.Equal("", t(99, "english"))
+        Assert.Equal("", t(42, "klingon"))
+        Assert.Equal("", t(0, "english"))
+        Assert.Equal("", t.StringTable("klingon").Item(42))
+        t.AddLanguage("French")
+        Assert.Equal("", t.StringTable("french").Item(7))
+    End Sub
+
+    <Fact>
+    Public Sub RemoveIdTakesTheIdFromEveryLanguageAndRenamingKeepsTheCurrentLanguage()
+        Dim t As New StringTable
+        t.AddLanguage("english")
+        t.AddLanguage("french")
+        t(1, "english") = "one"
+        t(1, "french") = "un"
+        t(2, "french") = "deux"
+        t.CurrentLanguage = "FRENCH"
+        t.RenameLanguage("french", "francais")
+        Assert.Equal("francais", t.CurrentLanguage)
+        Assert.Equal(New String() {"english", "francais"}, t.Languages.Cast(Of String)().ToArray())
+        Assert.Equal("un", t(1, "francais"))
+        t.RemoveID(1)
+        Assert.Equal(New Integer() {2}, t.IDs.Cast(Of Integer)().ToArray())
+        Assert.Equal("", t(1, "english"))
+        Assert.False(t.StringTable("francais").Contains(1))
+        Assert.False(t.StringTable("english").Contains(1))
+    End Sub
+
+End Class
