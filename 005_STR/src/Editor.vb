@@ -317,6 +317,10 @@ Public Class Editor
 
                ' The rows are rebuilt on every switch to this tab, because languages may have
                ' been added, renamed or removed on the Languages tab.
+               ' Unbound meanwhile: Mono's grid, bound to a table that goes empty and gets rows
+               ' again, keeps a current cell it can no longer move.
+               Dim DVID As DataView = CType(_DataGridByID.DataSource, DataView)
+               _DataGridByID.DataSource = Nothing
                _TableByID.Clear()
 
                For Each _Lang In _StringTableData.Languages
@@ -333,6 +337,7 @@ Public Class Editor
                    Catch
                    End Try
                Next
+               _DataGridByID.DataSource = DVID
                _InTransition = False
 
                ' Going through -1 first makes SelectedIndexChanged fire even when item 0 was

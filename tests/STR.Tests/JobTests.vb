@@ -54,10 +54,15 @@ Public Class JobTests
                    Table().AddLanguage("english")
                    Table().AddLanguage("french")
                    Dim edt As Editor = OpenEditor(t)
+                   ShowTab(edt, "_TabPageLanguages")
+                   ShowTab(edt, "_TabPageByID")
                    Dim ids As ListBox = UI.Find(Of ListBox)(edt, "_ListByID")
+                   Dim grid As DataGrid = UI.Find(Of DataGrid)(edt, "_DataGridByID")
                    UI.Find(Of Button)(edt, "_BtnAddID").PerformClick()
                    Assert.Equal("000001", ids.SelectedItem)
-                   Dim rows As DataView = CType(UI.Find(Of DataGrid)(edt, "_DataGridByID").DataSource, DataView)
+                   ' The new ID's text is edited at once.
+                   Assert.Equal(2, grid.CurrentCell.ColumnNumber)
+                   Dim rows As DataView = CType(grid.DataSource, DataView)
                    rows(0)("String") = "Hello"
                    rows(0).EndEdit()
                    rows(1)("String") = "Bonjour"
