@@ -174,8 +174,9 @@ Public Class Editor
 
            'Set the focus to the first editable cell
            _DataGridByID.Focus()
-           ' Column 2 is the only editable column in this view.
-           _DataGridByID.CurrentCell = New DataGridCell(0, 2)
+           ' Column 2 is the only editable column in this view. Mono's grid throws on a cell of
+           ' an empty grid (no languages yet).
+           If _TableByID.Rows.Count > 0 Then _DataGridByID.CurrentCell = New DataGridCell(0, 2)
 
        End Sub
 
@@ -213,7 +214,7 @@ Public Class Editor
            _AdditionalMenu.MenuCommands.Clear()
            For Each Lang As String In Me._StringTableData.Languages
 
-               _AdditionalMenu.MenuCommands.Add(New Evvono.Windows.Forms.MenuCommand(Lang, "Set default language", Shortcut.None, AddressOf SelectDefaultLanguage, Nothing, 0, Nothing))
+               _AdditionalMenu.MenuCommands.Add(New Evvono.Windows.Forms.MenuCommand(Lang, "Set default language", System.Windows.Forms.Shortcut.None, AddressOf SelectDefaultLanguage, Nothing, 0, Nothing))
 
            Next
        End Sub
@@ -316,6 +317,10 @@ Public Class Editor
 
                ' The rows are rebuilt on every switch to this tab, because languages may have
                ' been added, renamed or removed on the Languages tab.
+               ' Unbound meanwhile: Mono's grid, bound to a table that goes empty and gets rows
+               ' again, keeps a current cell it can no longer move.
+               Dim DVID As DataView = CType(_DataGridByID.DataSource, DataView)
+               _DataGridByID.DataSource = Nothing
                _TableByID.Clear()
 
                For Each _Lang In _StringTableData.Languages
@@ -332,6 +337,7 @@ Public Class Editor
                    Catch
                    End Try
                Next
+               _DataGridByID.DataSource = DVID
                _InTransition = False
 
                ' Going through -1 first makes SelectedIndexChanged fire even when item 0 was
@@ -663,7 +669,7 @@ Public Class Editor
                    Return Not _SomethingSelected
 
                Case Evvono.Interfaces.Tool.Action.Paste
-                   Return Clipboard.GetDataObject.GetDataPresent(DataFormats.StringFormat)
+                   Return Clipboard.ContainsData(DataFormats.StringFormat)
 
                Case Evvono.Interfaces.Tool.Action.SelectAll
 
