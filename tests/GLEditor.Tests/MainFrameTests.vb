@@ -9,7 +9,7 @@ Public Class MainFrameTests
     ''' <summary>
     ''' The tools of the registry, in its order.
     ''' </summary>
-    Private Shared ReadOnly ToolNames() As String = {}
+    Private Shared ReadOnly ToolNames() As String = {"String Table"}
 
     Private Shared ReadOnly Property LayoutFile() As String
         Get
