@@ -22,13 +22,13 @@ Namespace Evvono.Windows.Forms
 
             LargeImages.ImageSize = New Size(64, 64)
 
-            CtxSelMenu = New MenuCommand("Select", "Select this image", AddressOf ImageSelect)
+            CtxSelMenu = New MenuCommand("Select", "Select this image", Shortcut.None, AddressOf ImageSelect)
             CtxCnvMenu = New MenuCommand("Convert To", "Convert to another format")
-            CtxCnvMenu.MenuCommands.AddRange(New MenuCommand() {New MenuCommand("BMP", "Convert to Bitmap", AddressOf ImageConvert), _
-                                                                New MenuCommand("JPG", "Convert to Joint Photographic Experts Group image format", AddressOf ImageConvert), _
-                                                                New MenuCommand("PNG", "Convert to Portable Network Graphic", AddressOf ImageConvert)})
+            CtxCnvMenu.MenuCommands.AddRange(New MenuCommand() {New MenuCommand("BMP", "Convert to Bitmap", Shortcut.None, AddressOf ImageConvert), _
+                                                                New MenuCommand("JPG", "Convert to Joint Photographic Experts Group image format", Shortcut.None, AddressOf ImageConvert), _
+                                                                New MenuCommand("PNG", "Convert to Portable Network Graphic", Shortcut.None, AddressOf ImageConvert)})
             CtxMenu.MenuCommands.AddRange(New MenuCommand() {CtxSelMenu, _
-                                                             New MenuCommand("Delete", "Delete selected image", AddressOf ImageDelete), _
+                                                             New MenuCommand("Delete", "Delete selected image", Shortcut.None, AddressOf ImageDelete), _
                                                              New MenuCommand("-"), _
                                                              CtxCnvMenu})
         End Sub
