@@ -58,7 +58,7 @@ Public Class FolderTreeView
         While (Directory.Exists(System.IO.Path.Combine(_RightClickNode.Tag.ToString, NewName)))
             NewName = NewName & "(1)"
         End While
-        Dim n As TreeNode = _RightClickNode.Nodes.Add(NewName)
+        Dim n As System.Windows.Forms.TreeNode = _RightClickNode.Nodes.Add(NewName)
         n.Tag = System.IO.Path.Combine(_RightClickNode.Tag.ToString, NewName)
         Directory.CreateDirectory(n.Tag.ToString)
         n.EnsureVisible()
@@ -83,12 +83,12 @@ Public Class FolderTreeView
         End With
     End Sub
 
-    Private _RightClickNode As TreeNode
+    Private _RightClickNode As System.Windows.Forms.TreeNode
 
     Private CtxMenu As New PopupMenu
 
     Friend InDragDrop As Boolean = False
-    Private CurDragDrop As TreeNode
+    Private CurDragDrop As System.Windows.Forms.TreeNode
 
     Private InCreation As Boolean
 
@@ -114,9 +114,9 @@ Public Class FolderTreeView
 
     Private Sub RefreshTree()
         Folders.Nodes.Clear()
-        Dim tn As TreeNode
+        Dim tn As System.Windows.Forms.TreeNode
         Dim Root As String = System.IO.Path.GetFullPath(Folder)
-        tn = New TreeNode(GetLastPart(Root))
+        tn = New System.Windows.Forms.TreeNode(GetLastPart(Root))
         tn.Tag = Root
         ' The empty child is a placeholder that only makes the expand glyph appear. BeforeExpand
         ' replaces it with the real subfolders.
@@ -128,8 +128,8 @@ Public Class FolderTreeView
 
     Public Shared Function GetLastPart(ByVal Path As String) As String
         ' A drive root such as "C:\" (length 3) gives "C:". Longer paths give the text after the
-        ' last backslash, so "C:\Images\Icons" gives "Icons".
-        If Path.Length > 3 Then Return Path.Substring(Path.LastIndexOf("\") + 1)
+        ' last backslash or slash, so "C:\Images\Icons" gives "Icons".
+        If Path.Length > 3 Then Return Path.Substring(Path.LastIndexOfAny("\/".ToCharArray) + 1)
         Return Path.Substring(0, 2)
     End Function
 
@@ -139,7 +139,7 @@ Public Class FolderTreeView
         ' is lost.
         e.Node.Nodes.Clear()
         For Each path As String In Directory.GetDirectories(e.Node.Tag.ToString)
-            Dim n As TreeNode = e.Node.Nodes.Add(GetLastPart(path))
+            Dim n As System.Windows.Forms.TreeNode = e.Node.Nodes.Add(GetLastPart(path))
             n.Tag = path
             Try
                 ' A folder that cannot be listed just gets no expand glyph.
@@ -155,7 +155,7 @@ Public Class FolderTreeView
         InCreation = True
     End Sub
 
-    Private Function GetFolder(ByVal Node As TreeNode) As String
+    Private Function GetFolder(ByVal Node As System.Windows.Forms.TreeNode) As String
         If Node Is Nothing Then Return ""
         If Node.Tag Is Nothing Then Return ""
         Return Node.Tag.ToString
@@ -186,10 +186,10 @@ Public Class FolderTreeView
 
 
     Private Sub Folders_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles Folders.ItemDrag
-        If TypeOf (e.Item) Is TreeNode AndAlso CType(e.Item, TreeNode).TreeView Is Folders Then
+        If TypeOf (e.Item) Is System.Windows.Forms.TreeNode AndAlso CType(e.Item, System.Windows.Forms.TreeNode).TreeView Is Folders Then
             ' Selecting the dragged node makes it the drag source that DragOver and DragDrop
             ' compare against.
-            If Not Folders.SelectedNode Is e.Item Then Folders.SelectedNode = CType(e.Item, TreeNode)
+            If Not Folders.SelectedNode Is e.Item Then Folders.SelectedNode = CType(e.Item, System.Windows.Forms.TreeNode)
             CurDragDrop = Folders.SelectedNode
             ' DoDragDrop blocks until the drop ends, so CurDragDrop is only valid while it runs.
             Folders.DoDragDrop(CurDragDrop, DragDropEffects.Move)
@@ -197,23 +197,32 @@ Public Class FolderTreeView
         End If
     End Sub
 
+    ''' <summary>
+    ''' The files dragged from the desktop: Windows offers them as "FileNameW", Mono as FileDrop.
+    ''' Nothing when no files are dragged.
+    ''' </summary>
+    Friend Shared Function DroppedFiles(ByVal Data As IDataObject) As Array
+        If Data.GetDataPresent("FileNameW") Then Return Data.GetData("FileNameW")
+        Return Data.GetData(DataFormats.FileDrop)
+    End Function
+
     Private Sub Folders_DragOver(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Folders.DragOver
         Dim pt As Point = New Point(e.X, e.Y)
         pt = Folders.PointToClient(pt)
-        Dim n As TreeNode = Folders.GetNodeAt(pt)
+        Dim n As System.Windows.Forms.TreeNode = Folders.GetNodeAt(pt)
         ' DragEnter cleared this, so the first DragOver records the selection at entry. Hovering
         ' changes the selection, and this lets it be restored.
         If CurDragDrop Is Nothing Then CurDragDrop = Folders.SelectedNode
         e.Effect = DragDropEffects.None
         ' Three payloads are accepted: a tree node, a list view selection and shell file names.
         ' Hovering a node expands it.
-        If (e.Data.GetDataPresent(GetType(TreeNode)) Or e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Or e.Data.GetDataPresent("FileNameW")) And Not n Is Nothing Then
+        If (e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) Or e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Or Not DroppedFiles(e.Data) Is Nothing) And Not n Is Nothing Then
             If Not n.IsExpanded Then n.Expand()
 
-            If e.Data.GetDataPresent("FileNameW") Then
+            If Not DroppedFiles(e.Data) Is Nothing Then
                 e.Effect = DragDropEffects.Copy
                 ' A single dropped file that is not a supported image rejects the whole drop.
-                Dim sa As Array = e.Data.GetData("FileNameW")
+                Dim sa As Array = DroppedFiles(e.Data)
                 For Each s As String In sa
                     If Not IMG.Tool.AllImages.IsMatch(s) Then
                         e.Effect = DragDropEffects.None
@@ -241,9 +250,9 @@ Public Class FolderTreeView
     Private Sub Folders_DragDrop(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Folders.DragDrop
         Dim pt As Point = New Point(e.X, e.Y)
         pt = Folders.PointToClient(pt)
-        Dim n As TreeNode = Folders.GetNodeAt(pt)
-        If (e.Data.GetDataPresent(GetType(TreeNode)) Or e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Or e.Data.GetDataPresent("FileNameW")) AndAlso Not n Is Nothing Then
-            If e.Data.GetDataPresent(GetType(TreeNode)) Then
+        Dim n As System.Windows.Forms.TreeNode = Folders.GetNodeAt(pt)
+        If (e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) Or e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Or Not DroppedFiles(e.Data) Is Nothing) AndAlso Not n Is Nothing Then
+            If e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) Then
                 If Not n Is CurDragDrop Then
                     Try
                         ' The dragged folder becomes a subfolder of the target and keeps its own
@@ -268,7 +277,7 @@ Public Class FolderTreeView
                 InDragDrop = False
                 Folders.SelectedNode = CurDragDrop
             Else
-                Dim sa As Array = e.Data.GetData("FileNameW")
+                Dim sa As Array = DroppedFiles(e.Data)
                 For Each s As String In sa
                     ' Dropped files that are not images are skipped without notice.
                     If IMG.Tool.AllImages.IsMatch(s) Then IMG.Tool.AddAndConvertImage(s, n.Tag.ToString, Nothing)
@@ -293,7 +302,7 @@ Public Class FolderTreeView
 
     Private Sub Folders_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Folders.MouseUp
         If e.Button = MouseButtons.Right Then
-            Dim n As TreeNode = Folders.GetNodeAt(New Point(e.X, e.Y))
+            Dim n As System.Windows.Forms.TreeNode = Folders.GetNodeAt(New Point(e.X, e.Y))
             If Not n Is Nothing Then
                 _RightClickNode = n
                 CtxMenu.TrackPopup(Folders.PointToScreen(New Point(e.X, e.Y)))
@@ -330,13 +339,13 @@ Public Class FolderTreeView
     ''' the root label, is skipped, and matching is case-insensitive. The deepest matched node is
     ''' returned. Expanding loads children, and without it only already-loaded nodes are searched.
     ''' </summary>
-    Private Function NodeByPath(ByVal path As String, ByVal Expand As Boolean) As TreeNode
+    Private Function NodeByPath(ByVal path As String, ByVal Expand As Boolean) As System.Windows.Forms.TreeNode
         Dim n As TreeNodeCollection = Folders.Nodes(0).Nodes
         Dim s As String() = path.ToLower.Split(Folders.PathSeparator.ToCharArray())
         NodeByPath = Folders.Nodes(0)
         For i As Integer = 1 To s.Length - 1
             Dim b As Boolean = False
-            For Each tn As TreeNode In n
+            For Each tn As System.Windows.Forms.TreeNode In n
                 If tn.Text.ToLower = s(i) Then
                     NodeByPath = tn
                     b = True

@@ -336,13 +336,13 @@ Namespace Evvono.Windows.Forms
         Private Sub Images_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Images.DragOver
             ' Only shell file drops are accepted. Dragging this list's own items back onto it is
             ' refused.
-            If e.Data.GetDataPresent("FileNameW") Then e.Effect = DragDropEffects.Copy Else e.Effect = DragDropEffects.None
+            If Not FolderTreeView.DroppedFiles(e.Data) Is Nothing Then e.Effect = DragDropEffects.Copy Else e.Effect = DragDropEffects.None
         End Sub
 
         Private Sub Images_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Images.DragDrop
-            If e.Data.GetDataPresent("FileNameW") Then
+            If Not FolderTreeView.DroppedFiles(e.Data) Is Nothing Then
                 Dim s As String
-                For Each s In e.Data.GetData("FileNameW")
+                For Each s In FolderTreeView.DroppedFiles(e.Data)
                     ' Only files matching Tool.AllImages are imported into the current folder, and
                     ' other dropped files are ignored.
                     If Tool.AllImages.IsMatch(s) Then Tool.AddAndConvertImage(s, Folder, Nothing)
