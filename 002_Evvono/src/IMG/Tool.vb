@@ -178,7 +178,9 @@ Namespace IMG
 
         Private Shared Sub ThreadResourceRefresh()
             ' The new set is built without holding the shared lock and swapped in under it, so
-            ' GetImagePath waits only during the swap.
+            ' GetImagePath waits only during the swap. Each change notice starts a refresh; they run
+            ' one at a time, since they share ID and ToRenum and rename the same files.
+            Threading.Monitor.Enter(ToRenum)
             Dim NewImgRes As New IntegerKeyedStringCollection
             FindImages(_BaseDir, NewImgRes)
             RenumImages()
@@ -193,6 +195,7 @@ Namespace IMG
                     End With
                 End SyncLock
             End SyncLock
+            Threading.Monitor.Exit(ToRenum)
         End Sub
 
         Private Sub OnNodeDoubleClick(ByVal TreeView As System.Windows.Forms.TreeView, ByVal node As TreeNode, ByVal e As EventArgs)

@@ -198,12 +198,12 @@ Public Class FolderTreeView
     End Sub
 
     ''' <summary>
-    ''' The files dragged from the desktop: Windows offers them as "FileNameW", Mono as FileDrop.
-    ''' Nothing when no files are dragged.
+    ''' The files dragged from the desktop: Windows offers them as "FileNameW", Mono as FileDrop
+    ''' (its "FileNameW" is the first file alone, as a string). Nothing when no files are dragged.
     ''' </summary>
     Friend Shared Function DroppedFiles(ByVal Data As IDataObject) As Array
-        If Data.GetDataPresent("FileNameW") Then Return Data.GetData("FileNameW")
-        Return Data.GetData(DataFormats.FileDrop)
+        If Data.GetDataPresent(DataFormats.FileDrop) Then Return Data.GetData(DataFormats.FileDrop)
+        Return Data.GetData("FileNameW")
     End Function
 
     Private Sub Folders_DragOver(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Folders.DragOver
@@ -367,7 +367,9 @@ Public Class FolderTreeView
             Case ShellLib.ShellApi.SHCNE.SHCNE_RENAMEFOLDER, ShellLib.ShellApi.SHCNE.SHCNE_MKDIR, ShellLib.ShellApi.SHCNE.SHCNE_RMDIR, ShellLib.ShellApi.SHCNE.SHCNE_UPDATEDIR
                 Refresh()
             Case Else
-                Folders.SelectedNode = Folders.SelectedNode    'Even if the focus isn't on the treeview, this work
+                ' Raised as reselecting the folder would, so the image list reloads (assigning the
+                ' selected node again raises nothing on Mono).
+                RaiseEvent SelectedFolderChanged(GetFolder(Folders.SelectedNode), GetFolder(Folders.SelectedNode))
         End Select
         ' Raised for every notice not ignored above, including those that only reselect.
         RaiseEvent ChangeDetected()

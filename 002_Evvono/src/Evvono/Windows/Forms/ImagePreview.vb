@@ -58,6 +58,8 @@ Namespace Evvono.Windows.Forms
 			End Get
 			Set(ByVal Value As Boolean)
 				_Resize = Value
+				' The box is laid out again: squared in resize mode, the full pane otherwise.
+				OnResize(EventArgs.Empty)
 				' Reassigning the stored path reloads the file, so the new resize setting takes
 				' effect immediately.
 				Image = _Image

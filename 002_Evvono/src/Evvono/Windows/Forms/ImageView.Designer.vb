@@ -58,7 +58,7 @@ Namespace Evvono.Windows.Forms
             Me.Images.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.HeadID, Me.HeadType, Me.HeadColors, Me.HeadDimensions, Me.HeadCategory, Me.HeadFilename})
             Me.Images.Dock = System.Windows.Forms.DockStyle.Fill
             Me.Images.FullRowSelect = True
-            Me.Images.LabelEdit = True
+            Me.Images.LabelEdit = False
             Me.Images.LargeImageList = Me.LargeImages
             Me.Images.Location = New System.Drawing.Point(0, 0)
             Me.Images.Name = "Images"

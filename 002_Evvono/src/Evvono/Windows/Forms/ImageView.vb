@@ -405,7 +405,8 @@ Namespace Evvono.Windows.Forms
 
 #Region " Other events "
         Private Sub Images_BeforeLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles Images.BeforeLabelEdit
-            ' The designer turns LabelEdit on, but every edit is cancelled here.
+            ' LabelEdit is off: with it on, Mono's ListView throws on a click of a selected item once the
+            ' edit is cancelled. Any edit is cancelled here.
             e.CancelEdit = True
         End Sub
 #End Region
