@@ -32,10 +32,11 @@ namespace Evvono.Drawing {
         /// <summary>
         /// Loads the file through FreeImage in the given format (17 is TARGA) and copies it into a
         /// 32bpp ARGB bitmap; null when FreeImage cannot read it. FreeImage keeps the rows bottom-up,
-        /// so flipRows turns them the right way up.
+        /// so flipRows turns them the right way up. FreeImage opens the path as given, so it gets the
+        /// full path, in which MONO_IOMAP has turned any "\" into "/".
         /// </summary>
         private static Bitmap LoadInternal(string Filename, int format, bool flipRows) {
-            IntPtr dib = FreeImage_Load(format, Filename, 0);
+            IntPtr dib = FreeImage_Load(format, Path.GetFullPath(Filename), 0);
             if (dib == IntPtr.Zero) {
                 return null;
             }

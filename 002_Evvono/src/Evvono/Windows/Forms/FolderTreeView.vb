@@ -335,13 +335,14 @@ Public Class FolderTreeView
     End Sub
 
     ''' <summary>
-    ''' The path is in TreeView FullPath form, for example "Images\Icons\Small". The first segment,
+    ''' The path is in TreeView FullPath form, for example "Images\Icons\Small" (a "/" separates too,
+    ''' as in the folder paths of Linux). The first segment,
     ''' the root label, is skipped, and matching is case-insensitive. The deepest matched node is
     ''' returned. Expanding loads children, and without it only already-loaded nodes are searched.
     ''' </summary>
     Private Function NodeByPath(ByVal path As String, ByVal Expand As Boolean) As System.Windows.Forms.TreeNode
         Dim n As TreeNodeCollection = Folders.Nodes(0).Nodes
-        Dim s As String() = path.ToLower.Split(Folders.PathSeparator.ToCharArray())
+        Dim s As String() = path.ToLower.Split((Folders.PathSeparator & "/").ToCharArray())
         NodeByPath = Folders.Nodes(0)
         For i As Integer = 1 To s.Length - 1
             Dim b As Boolean = False
