@@ -76,8 +76,8 @@ Namespace IMG
 
             Dim Matchs As Match = CorrectImages.Match(file)
             ' Drops an existing ".RC#nnnnnn" part, so "Tree.RC#000007.png" becomes
-            ' "Tree.RC#000044.png" rather than carrying two tags.
-            If Matchs.Success Then imgname = imgname.Substring(0, imgname.IndexOf(".RC#"))
+            ' "Tree.RC#000044.png" rather than carrying two tags; "tree.rc#000007.png" too.
+            If Matchs.Success Then imgname = imgname.Substring(0, imgname.ToUpper.IndexOf(".RC#"))
             imgname &= ".RC#" & ID.ToString("000000") & Path.GetExtension(file)
             If ImgRes Is ImagesResources Then Threading.Monitor.Enter(ImagesResources)
             ' A correctly named file that no longer exists is skipped, and the lock is released
