@@ -1,25 +1,23 @@
 ''' <summary>
-''' The numbering rules the jobs rest on: a number taken twice, and files brought in from outside.
+''' The numbering rules the jobs rest on: files added again from the images folder, and files
+''' brought in from outside.
 ''' </summary>
 Public Class NumberingTests
 
     <Fact>
-    Public Sub DuplicatesAreRenumberedInTheirOwnFolderWhateverTheCaseOfTheirTag()
+    Public Sub AFileFromTheImagesFolderAddedAgainIsRenumberedWhereItIsWhateverTheCaseOfItsTag()
         UI.Run(Sub()
                    Dim d As String = NewFolder()
                    Picture(d, "tree.RC#000042.png", 4, 4, Color.Red)
-                   Picture(d, "icons/b.rc#000042.png", 4, 4, Color.Green)
-                   Picture(d, "icons/c.RC#000042.jpg", 4, 4, Color.Blue)
-                   StartTool(d)
-                   Dim renamed As String() = Files(d).Take(2).ToArray()
-                   Assert.Matches("^icons/b\.RC#\d{6}\.png$", renamed(0))
-                   Assert.Matches("^icons/c\.RC#\d{6}\.jpg$", renamed(1))
-                   Dim numbers As Integer() = renamed.Select(Function(f) Number(f)).OrderBy(Function(n) n).ToArray()
-                   Assert.True(numbers(0) > 42)
-                   Assert.Equal(numbers(0) + 1, numbers(1))
-                   Assert.Equal("tree.RC#000042.png", Files(d)(2))
-                   Assert.EndsWith("/tree.RC#000042.png", Tool.GetImagePath(42).Replace("\", "/"))
-                   Assert.EndsWith("/" & renamed(0), Tool.GetImagePath(Number(renamed(0))).Replace("\", "/"))
+                   Dim inside As String = Picture(d, "icons/b.rc#000043.png", 4, 4, Color.Green)
+                   Dim edt As Editor = OpenEditor(StartTool(d))
+                   Dim at As Point = List(edt).PointToScreen(New Point(50, 50))
+                   Raise(List(edt), "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {inside}), 0, at.X, at.Y, DragDropEffects.Copy, DragDropEffects.Copy))
+                   Dim renamed As String = Files(d)(0)
+                   Assert.Matches("^icons/b\.RC#\d{6}\.png$", renamed)
+                   Assert.True(Number(renamed) > 43)
+                   Assert.Equal(New String() {renamed, "tree.RC#000042.png"}, Files(d))
+                   Assert.EndsWith("/" & renamed, Tool.GetImagePath(Number(renamed)).Replace("\", "/"))
                End Sub)
     End Sub
 

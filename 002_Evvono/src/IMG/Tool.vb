@@ -87,9 +87,10 @@ Namespace IMG
                 Return
             End If
 
-            ' The prefix test ignores case. Files under the images folder are renamed in place;
-            ' files from elsewhere are copied into DestDir.
-            If file.ToLower.IndexOf(Basedir.ToLower) = 0 Then
+            ' The prefix test ignores case and compares full paths, whatever their separators.
+            ' Files under the images folder are renamed in place; files from elsewhere are copied
+            ' into DestDir.
+            If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower) = 0 Then
                 If CorrectImages.IsMatch(file) Then
                     ' Drops the entry for the old number before the file is added again under its
                     ' new one.
