@@ -76,8 +76,8 @@ Namespace IMG
 
             Dim Matchs As Match = CorrectImages.Match(file)
             ' Drops an existing ".RC#nnnnnn" part, so "Tree.RC#000007.png" becomes
-            ' "Tree.RC#000044.png" rather than carrying two tags.
-            If Matchs.Success Then imgname = imgname.Substring(0, imgname.IndexOf(".RC#"))
+            ' "Tree.RC#000044.png" rather than carrying two tags; "tree.rc#000007.png" too.
+            If Matchs.Success Then imgname = imgname.Substring(0, imgname.ToUpper.IndexOf(".RC#"))
             imgname &= ".RC#" & ID.ToString("000000") & Path.GetExtension(file)
             If ImgRes Is ImagesResources Then Threading.Monitor.Enter(ImagesResources)
             ' A correctly named file that no longer exists is skipped, and the lock is released
@@ -87,9 +87,10 @@ Namespace IMG
                 Return
             End If
 
-            ' The prefix test ignores case. Files under the images folder are renamed in place;
-            ' files from elsewhere are copied into DestDir.
-            If file.ToLower.IndexOf(Basedir.ToLower) = 0 Then
+            ' The prefix test ignores case and compares full paths, whatever their separators.
+            ' Files under the images folder are renamed in place; files from elsewhere are copied
+            ' into DestDir.
+            If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower) = 0 Then
                 If CorrectImages.IsMatch(file) Then
                     ' Drops the entry for the old number before the file is added again under its
                     ' new one.
@@ -178,7 +179,9 @@ Namespace IMG
 
         Private Shared Sub ThreadResourceRefresh()
             ' The new set is built without holding the shared lock and swapped in under it, so
-            ' GetImagePath waits only during the swap.
+            ' GetImagePath waits only during the swap. Each change notice starts a refresh; they run
+            ' one at a time, since they share ID and ToRenum and rename the same files.
+            Threading.Monitor.Enter(ToRenum)
             Dim NewImgRes As New IntegerKeyedStringCollection
             FindImages(_BaseDir, NewImgRes)
             RenumImages()
@@ -193,6 +196,7 @@ Namespace IMG
                     End With
                 End SyncLock
             End SyncLock
+            Threading.Monitor.Exit(ToRenum)
         End Sub
 
         Private Sub OnNodeDoubleClick(ByVal TreeView As System.Windows.Forms.TreeView, ByVal node As TreeNode, ByVal e As EventArgs)

@@ -22,13 +22,13 @@ Namespace Evvono.Windows.Forms
 
             LargeImages.ImageSize = New Size(64, 64)
 
-            CtxSelMenu = New MenuCommand("Select", "Select this image", AddressOf ImageSelect)
+            CtxSelMenu = New MenuCommand("Select", "Select this image", Shortcut.None, AddressOf ImageSelect)
             CtxCnvMenu = New MenuCommand("Convert To", "Convert to another format")
-            CtxCnvMenu.MenuCommands.AddRange(New MenuCommand() {New MenuCommand("BMP", "Convert to Bitmap", AddressOf ImageConvert), _
-                                                                New MenuCommand("JPG", "Convert to Joint Photographic Experts Group image format", AddressOf ImageConvert), _
-                                                                New MenuCommand("PNG", "Convert to Portable Network Graphic", AddressOf ImageConvert)})
+            CtxCnvMenu.MenuCommands.AddRange(New MenuCommand() {New MenuCommand("BMP", "Convert to Bitmap", Shortcut.None, AddressOf ImageConvert), _
+                                                                New MenuCommand("JPG", "Convert to Joint Photographic Experts Group image format", Shortcut.None, AddressOf ImageConvert), _
+                                                                New MenuCommand("PNG", "Convert to Portable Network Graphic", Shortcut.None, AddressOf ImageConvert)})
             CtxMenu.MenuCommands.AddRange(New MenuCommand() {CtxSelMenu, _
-                                                             New MenuCommand("Delete", "Delete selected image", AddressOf ImageDelete), _
+                                                             New MenuCommand("Delete", "Delete selected image", Shortcut.None, AddressOf ImageDelete), _
                                                              New MenuCommand("-"), _
                                                              CtxCnvMenu})
         End Sub
@@ -336,13 +336,13 @@ Namespace Evvono.Windows.Forms
         Private Sub Images_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Images.DragOver
             ' Only shell file drops are accepted. Dragging this list's own items back onto it is
             ' refused.
-            If e.Data.GetDataPresent("FileNameW") Then e.Effect = DragDropEffects.Copy Else e.Effect = DragDropEffects.None
+            If Not FolderTreeView.DroppedFiles(e.Data) Is Nothing Then e.Effect = DragDropEffects.Copy Else e.Effect = DragDropEffects.None
         End Sub
 
         Private Sub Images_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Images.DragDrop
-            If e.Data.GetDataPresent("FileNameW") Then
+            If Not FolderTreeView.DroppedFiles(e.Data) Is Nothing Then
                 Dim s As String
-                For Each s In e.Data.GetData("FileNameW")
+                For Each s In FolderTreeView.DroppedFiles(e.Data)
                     ' Only files matching Tool.AllImages are imported into the current folder, and
                     ' other dropped files are ignored.
                     If Tool.AllImages.IsMatch(s) Then Tool.AddAndConvertImage(s, Folder, Nothing)
@@ -405,7 +405,8 @@ Namespace Evvono.Windows.Forms
 
 #Region " Other events "
         Private Sub Images_BeforeLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles Images.BeforeLabelEdit
-            ' The designer turns LabelEdit on, but every edit is cancelled here.
+            ' LabelEdit is off: with it on, Mono's ListView throws on a click of a selected item once the
+            ' edit is cancelled. Any edit is cancelled here.
             e.CancelEdit = True
         End Sub
 #End Region
