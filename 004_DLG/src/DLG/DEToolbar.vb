@@ -109,9 +109,9 @@ Namespace DLG
                 Evvono.Windows.Forms.ResizeHandles.SelectObject(obj, False)
                 obj.Properties.RecalcRelativeValues()
                 If Instancer.Defs.Contains(obj.Properties.BaseType) Then
-                    Dim n As String = obj.Name
+                    Dim n As String = CType(obj, Control).Name
                     Instancer.InitObject(obj, Instancer.Defs(obj.Properties.BaseType), True, False)
-                    obj.Name = n
+                    CType(obj, Control).Name = n
                 End If
             Catch ex As ApplicationException
                 Evvono.Windows.Forms.MessageBox.Show(ex.Message, "", Evvono.Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.None, Nothing, 0)

@@ -64,10 +64,10 @@ Public Module DefinitionDependenciesSorter
             If defname.ToLower = s.ToLower Then Continue For
             If IsSomewhatAncestorOf(defname, s) Then Return s
 
-            If def.Item(s).Children IsNot Nothing Then
+            If def(s).Children IsNot Nothing Then
                 Dim ch As DictionaryEntry
 
-                For Each ch In def.Item(s).Children
+                For Each ch In def(s).Children
                     If IsSomewhatAncestorOf(defname, DirectCast(ch.Value, Definition).Type) Then
                         Return s & "." & DirectCast(ch.Value, Definition).Name
                     Else
@@ -76,9 +76,9 @@ Public Module DefinitionDependenciesSorter
                     End If
                 Next ch
             End If
-            If def.Item(s).Properties IsNot Nothing Then
+            If def(s).Properties IsNot Nothing Then
                 Dim p As DictionaryEntry
-                For Each p In def.Item(s).Properties
+                For Each p In def(s).Properties
                     Dim v As Evvono.ComponentModel.PropertyValue = DirectCast(p.Value, Evvono.ComponentModel.PropertyValue)
                     If v.Type.IsSubclassOf(GetType(DLG.Embedded.IEmbedded)) AndAlso IsSomewhatAncestorOf(defname, v.Value) Then Return s & "." & v.Name
                 Next
@@ -131,7 +131,7 @@ Public Module DefinitionDependenciesSorter
     ''' </summary>
     Private Sub ResolveDependencies(ByVal defname As String)
         If defname Is Nothing Then Exit Sub
-        Dim d As Definition = unresolved.Item(defname)
+        Dim d As Definition = unresolved(defname)
         ' Names not in the dictionary are never added to the result.
         If d Is Nothing Then Exit Sub
 

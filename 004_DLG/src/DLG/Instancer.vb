@@ -104,11 +104,11 @@ Public Class Instancer
         End If
 
         ' get the properites initialized
-        ObjectToInit.Name = DefinitionToInitObjectWith.Name
+        CType(ObjectToInit, Control).Name = DefinitionToInitObjectWith.Name
 
         ' This flag decides whether DontSaveOnDef properties are applied. It is true when the
         ' object has no parent or its parent's type is named ContainerPanel.
-        Dim TopLevel As Boolean = ((ObjectToInit.Parent Is Nothing) OrElse ObjectToInit.Parent.GetType.Name = "ContainerPanel")
+        Dim TopLevel As Boolean = ((CType(ObjectToInit, Control).Parent Is Nothing) OrElse CType(ObjectToInit, Control).Parent.GetType.Name = "ContainerPanel")
         ' The flag is true when reached through a base definition, or for a top-level object whose
         ' Name differs from Type and whose Type does not map to its Base.
         Dim Inherited As Boolean = ChildInherited OrElse (TopLevel And (DefinitionToInitObjectWith.Name <> DefinitionToInitObjectWith.Type) And (Evvono.ComponentModel.BaseTypes.String2BaseType(DefinitionToInitObjectWith.Type) <> DefinitionToInitObjectWith.Base))
@@ -182,7 +182,7 @@ Public Class Instancer
         ' turns it into "Panel2".
         OriginalClassName = OriginalClassName & "1"
         UniqueName(OriginalClassName, Defs.DefinitionNames)
-        Obj.Name = OriginalClassName
+        CType(Obj, Control).Name = OriginalClassName
         Return Obj
     End Function
 
@@ -426,7 +426,7 @@ Public Class Instancer
     ''' </summary>
     Public Shared Sub UniqueName(ByVal Child As DLG.Base.Object, ByVal TopLevel As Boolean)
         Dim ObjectParentControls As System.Windows.Forms.Control.ControlCollection
-        Dim NewName As String = Child.Name
+        Dim NewName As String = CType(Child, Control).Name
 
         'find parent
         If Child.Properties.IsFirstComponent Then
@@ -440,12 +440,12 @@ Public Class Instancer
         'make unique name
         UniqueName(NewName, ParentContains(ObjectParentControls, Child))
 
-        If Child.Name = Child.Text Then
-            Child.Text = NewName
+        If CType(Child, Control).Name = CType(Child, Control).Text Then
+            CType(Child, Control).Text = NewName
         End If
 
         'set new name
-        Child.Name = NewName
+        CType(Child, Control).Name = NewName
 
     End Sub
 

@@ -17,7 +17,21 @@ Namespace ComponentModel
         "Behavior",
         "Embedded Object",
         "Symmetry",
-        "Borders"}
+        "Borders",
+        "Visual",
+        "Appearance",
+        "Behavior",
+        "Data",
+        "Additional",
+        "Misc",
+        "Multimedia",
+        "Language",
+        "Data Source",
+        "Data",
+        "Contents",
+        "Scrolling",
+        "Scroll Bars",
+        "General"}
 
         Enum eCategories
             Text = 0
@@ -29,6 +43,20 @@ Namespace ComponentModel
             Embedded = 6
             Symmetry = 7
             Borders = 8
+            Visual = 9
+            Appearence = 10
+            Behaviour = 11
+            apData = 12
+            Additional = 13
+            Misc = 14
+            Multimedia = 15
+            Lang = 16
+            DataSource = 17
+            Data = 18
+            Contents = 19
+            Scrolling = 20
+            ScrollBars = 21
+            General = 22
         End Enum
 
         Sub New(ByVal Category As eCategories)

@@ -33,6 +33,10 @@ Namespace Drawing
             None
             RGB
             HSB
+            Auto
+            Transparent
+            UseDefault
+            UseDefined
         End Enum
 
         Private Enum eValueType

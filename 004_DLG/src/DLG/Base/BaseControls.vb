@@ -234,7 +234,7 @@ Namespace DLG.Base
             Public Overrides Property Borders() As Evvono.Windows.Forms.BorderEdges
                 Get
                     ' Always reports no border edges, and assignments are ignored.
-                    Return CType(0, BorderEdges)
+                    Return New BorderEdges
                 End Get
                 Set(ByVal Value As Evvono.Windows.Forms.BorderEdges)
                 End Set
@@ -308,7 +308,7 @@ Namespace DLG.Base
             ' needs the same Parent.Parent layout. MyBase.OnPaint is not called, so Paint event
             ' handlers are not raised.
             Dim c As Evvono.Drawing.UIColor = CType(CType(Parent.Parent, Tabbed).Properties, PicturedControl.IClassProperties).Color_Normal
-            ImageLib.PaintBorderResizedImage(e.Graphics, CType(0, BorderEdges), Nothing, Me.ClientSize, c)
+            ImageLib.PaintBorderResizedImage(e.Graphics, New BorderEdges, Nothing, Me.ClientSize, c)
         End Sub
     End Class
 

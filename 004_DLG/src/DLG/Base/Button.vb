@@ -23,7 +23,7 @@ Public Class Button
     Public Class ClassProperties
         Inherits IClassProperties
 
-        Sub New(ByVal BaseObject As DLG.Object, ByVal BaseType As String)
+        Sub New(ByVal BaseObject As DLG.Base.Object, ByVal BaseType As String)
             MyBase.New(BaseObject, BaseType)
         End Sub
 

@@ -13,8 +13,8 @@ Namespace DLG.Base
 ''' without a Nothing check.
 ''' </summary>
 Public MustInherit Class ButtonBase
-    Inherits Label
-    Implements DLG.Object
+    Inherits System.Windows.Forms.Label
+    Implements DLG.Base.Object
 
 
     ''' <summary>
@@ -31,7 +31,7 @@ Public MustInherit Class ButtonBase
     ''' <summary>
     ''' Raised from OnMouseDown after NotifyMouseDown has run, so handlers see the updated state.
     ''' </summary>
-    Public Event DesignMouseDown As DLG.Object.DesignMouseDownEventHandler Implements DLG.Object.DesignMouseDown
+    Public Event DesignMouseDown As DLG.Base.Object.DesignMouseDownEventHandler Implements DLG.Base.Object.DesignMouseDown
 
 #Region "Properties"
     ''' <summary>
@@ -111,7 +111,7 @@ Public MustInherit Class ButtonBase
     Public MustInherit Class IClassProperties
         Inherits TextControl.IClassProperties
 
-        Sub New(ByVal BaseObject As DLG.Object, ByVal BaseType As String)
+        Sub New(ByVal BaseObject As DLG.Base.Object, ByVal BaseType As String)
             MyBase.New(BaseObject, BaseType)
             ' Assigned after MyBase.New returns, so this wrapper is the one left in place.
             _InheritedProperties = New ButtonBase.InheritedProperties(Me)
@@ -269,8 +269,8 @@ Public MustInherit Class ButtonBase
         ''' are set.
         ''' </summary>
         Private Sub ColorChanged(ByVal sender As Evvono.Drawing.UIColor) Handles _Color_High_Down.ColorChanged, _Text_Color_High_Down.ColorChanged
-            If Not CType(Me, DLG.Object.IClassProperties).BaseObject Is Nothing AndAlso Not CType(Me, DLG.Object.IClassProperties).BaseControl Is Nothing Then
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+            If Not CType(Me, DLG.Base.Object.IClassProperties).BaseObject Is Nothing AndAlso Not CType(Me, DLG.Base.Object.IClassProperties).BaseControl Is Nothing Then
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End If
         End Sub
 
@@ -286,7 +286,7 @@ Public MustInherit Class ButtonBase
                 _Color_High = Value
                 ' Requires BaseControl to be set; unlike ColorChanged, there is no Nothing check
                 ' here.
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End Set
         End Property
 
@@ -299,7 +299,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Color_High_Down = Value
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End Set
         End Property
 
@@ -312,7 +312,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Color_Down = Value
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End Set
         End Property
 
@@ -325,7 +325,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Color_Disabled_Down = Value
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End Set
         End Property
 
@@ -338,7 +338,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Text_Color_High = Value
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End Set
         End Property
 
@@ -351,7 +351,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Text_Color_High_Down = Value
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End Set
         End Property
 
@@ -364,7 +364,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Text_Color_Down = Value
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End Set
         End Property
 
@@ -377,7 +377,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Text_Color_Disabled_Down = Value
-                CType(Me, DLG.Object.IClassProperties).BaseControl.Refresh()
+                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
             End Set
         End Property
 
@@ -437,7 +437,7 @@ Public MustInherit Class ButtonBase
 
 
 #Region "Object"
-    Public Overridable ReadOnly Property Properties() As DLG.Object.IClassProperties Implements DLG.Object.Properties
+    Public Overridable ReadOnly Property Properties() As DLG.Base.Object.IClassProperties Implements DLG.Base.Object.Properties
         Get
             Return _Properties
         End Get
@@ -450,13 +450,13 @@ Public MustInherit Class ButtonBase
 
 
     ' Button should not contain any object
-    Public ReadOnly Property CanBeContainer() As Boolean Implements DLG.Object.CanBeContainer
+    Public ReadOnly Property CanBeContainer() As Boolean Implements DLG.Base.Object.CanBeContainer
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property CanBeChild() As Boolean Implements DLG.Object.CanBeChild
+    Public ReadOnly Property CanBeChild() As Boolean Implements DLG.Base.Object.CanBeChild
         Get
             Return True
         End Get
@@ -466,10 +466,10 @@ Public MustInherit Class ButtonBase
 
 #Region "ImageReplacement"
     ''' <summary>
-    ''' NotifyMouseUp also implements DLG.Object.NotifyMouseUp, so callers holding the interface can
+    ''' NotifyMouseUp also implements DLG.Base.Object.NotifyMouseUp, so callers holding the interface can
     ''' invoke it without a real mouse event.
     ''' </summary>
-    Protected MustOverride Sub NotifyMouseUp() Implements DLG.Object.NotifyMouseUp
+    Protected MustOverride Sub NotifyMouseUp() Implements DLG.Base.Object.NotifyMouseUp
     Protected MustOverride Sub NotifyMouseDown()
 
     ''' <summary>

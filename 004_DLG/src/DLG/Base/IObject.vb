@@ -19,7 +19,7 @@ Namespace DLG.Base
   Sub NotifyMouseUp()
 
   MustInherit Class IAbstractProperties
-    Implements ITypeDescriptor
+    Inherits ITypeDescriptor
 
     ''' <summary>
     ''' Matched with IsMatch and IgnoreCase, so lower-case letters are accepted; any match needs at

@@ -1,6 +1,6 @@
 Imports Evvono.ComponentModel
 
-Imports DLG.Base.[Object]
+Imports IClassProperties = DLG.Base.[Object].IClassProperties
 
 Namespace DLG.Base
 

@@ -1,6 +1,6 @@
 Imports Evvono.ComponentModel
 
-Imports DLG.Base.[Object]
+Imports IInheritedProperties = DLG.Base.[Object].IInheritedProperties
 Imports DLG.Embedded
 Namespace DLG.Base
 

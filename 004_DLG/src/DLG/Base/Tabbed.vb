@@ -41,7 +41,7 @@ Implements [Object]
 	''' </summary>
 	Protected Friend Function GetCurrentTab() As TabPage
 		For Each TM As TabPage In TabPages.Controls
-			If TM.Properties.Index = _Properties.ActiveTab Then
+			If CType(TM.Properties, TabPage.ClassProperties).Index = _Properties.ActiveTab Then
 				Return TM
 			End If
 		Next
@@ -49,7 +49,7 @@ Implements [Object]
 
 	Public Sub AddPage()
 		Dim NewPage As TabPage = New TabPage()
-		NewPage.Properties.Index = TabPages.Controls.Count + 1
+		CType(NewPage.Properties, TabPage.ClassProperties).Index = TabPages.Controls.Count + 1
 		NewPage.Dock = DockStyle.Fill
 		TabPages.Controls.Add(NewPage)
 	End Sub
@@ -61,7 +61,7 @@ Implements [Object]
 	Public Sub RemovePage()
 		Dim TM As TabPage
 		For Each TM In TabPages.Controls
-			If TM.Properties.Index = TabPages.Controls.Count Then
+			If CType(TM.Properties, TabPage.ClassProperties).Index = TabPages.Controls.Count Then
 				TabPages.Controls.Remove(TM)
 				Exit For
 			End If
@@ -142,11 +142,11 @@ Implements [Object]
 			Dim Page As TabPage = CType(e.Control, TabPage)
 			' Index 0 means the page arrived without one, so it takes the next position. AddPage
 			' sets the index beforehand to skip this.
-			If Page.Properties.Index = 0 Then
-				Page.Properties.Index = TabPages.Controls.Count
+			If CType(Page.Properties, TabPage.ClassProperties).Index = 0 Then
+				CType(Page.Properties, TabPage.ClassProperties).Index = TabPages.Controls.Count
 			End If
 			NewButton = New TabButton(Me)
-			NewButton.Index = Page.Properties.Index
+			NewButton.Index = CType(Page.Properties, TabPage.ClassProperties).Index
 			TabButtons.Controls.Add(NewButton)
 			NewButton.ButtonType = _Properties.ButtonType
 			Reorder()
@@ -181,10 +181,10 @@ Implements [Object]
 
 		Public Property Down() As Boolean
 			Get
-				Return Me.Button.Properties.ToggledState
+				Return CType(Me.Button.Properties, Toggle.ClassProperties).ToggledState
 			End Get
 			Set(ByVal Value As Boolean)
-				Me.Button.Properties.ToggledState = Value
+				CType(Me.Button.Properties, Toggle.ClassProperties).ToggledState = Value
 			End Set
 		End Property
 
@@ -342,7 +342,7 @@ Implements [Object]
 					Next
 
 					For Each M As TabPage In obj.TabPages.Controls()
-						M.Visible = M.Properties.Index = Value
+						M.Visible = CType(M.Properties, TabPage.ClassProperties).Index = Value
 					Next
 
 					' először úgy lett beállítva, hogy ha a megjelenítendő üres volt és nem a szülője volt a jelenleg aktív akkor kijelölte. De már csain a seletedet ürítjük.
@@ -549,14 +549,14 @@ Implements [Object]
 				ColorNormal = Value
 
 				For Each T As Control In obj.TabPages.Controls
-					If TypeOf T Is TabPage Then DirectCast(T, TabPage).Properties.Color_Normal = Value
+					If TypeOf T Is TabPage Then CType(DirectCast(T, TabPage).Properties, PicturedControl.IClassProperties).Color_Normal = Value
 				Next
 			End Set
 		End Property
 
 		Private Sub OnColorChanged(ByVal sender As Evvono.Drawing.UIColor) Handles ColorNormal.ColorChanged
 			For Each T As TabPage In obj.TabPages.Controls
-				T.Properties.Color_Normal = sender
+				CType(T.Properties, PicturedControl.IClassProperties).Color_Normal = sender
 			Next
 		End Sub
 

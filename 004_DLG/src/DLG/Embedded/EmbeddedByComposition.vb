@@ -66,7 +66,7 @@ Namespace DLG.Embedded
         ''' Lists the Name of every top-level definition whose Base equals TypeWanted; nested
         ''' definitions are left out. Returns an empty list when none match.
         ''' </summary>
-        Public Shared Function GetStandardValues(ByVal TypeWanted As BaseTypes.eBaseTypes) As ArrayList
+        Public Overloads Shared Function GetStandardValues(ByVal TypeWanted As BaseTypes.eBaseTypes) As ArrayList
             Dim output As New ArrayList()
             Dim s As String
             Dim Defs As Evvono.Collections.DefinitionDictionary = Instancer.Defs

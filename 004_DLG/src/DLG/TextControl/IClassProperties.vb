@@ -1,3 +1,4 @@
+Imports Evvono
 Imports Evvono.ComponentModel
 Imports Evvono.Windows.Forms
 Imports Evvono.ComponentModel.BaseObjectWantedAttribute

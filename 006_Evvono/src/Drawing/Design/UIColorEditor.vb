@@ -37,6 +37,7 @@ Public Class UIColorEditor
     None = 1
     RGB = 2
     HSB = 4
+    System = 8
     Force = RGB Or HSB
     All = None Or Force
   End Enum

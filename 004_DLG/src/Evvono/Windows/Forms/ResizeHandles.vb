@@ -7,11 +7,11 @@ Public Class ResizeHandles
 #Region " Fields "
 
 	Public Shared ReadOnly Border As Int32 = 7
-	Public Shared ReadOnly BorderSize As New Drawing.Size(Border, Border)
+	Public Shared ReadOnly BorderSize As New System.Drawing.Size(Border, Border)
 
 	Protected _CurrentMovingPoint As AnchorStyles = AnchorStyles.None
-	Protected _OriginalRectangle As Drawing.Rectangle
-	Protected _OriginalMousePosition As Drawing.Point
+	Protected _OriginalRectangle As System.Drawing.Rectangle
+	Protected _OriginalMousePosition As System.Drawing.Point
 	Protected _InBoxSelection As Boolean = False
 
 	Protected _SelectedObject As Base.Object
@@ -42,10 +42,10 @@ Public Class ResizeHandles
 	''' shows.
 	''' </summary>
 	Protected Overrides Sub OnPaintBackground(ByVal pevent As System.Windows.Forms.PaintEventArgs)
-		pevent.Graphics.FillRectangle(New Drawing.SolidBrush(Me.Parent.BackColor), MyBase.ClientRectangle)
+		pevent.Graphics.FillRectangle(New System.Drawing.SolidBrush(Me.Parent.BackColor), MyBase.ClientRectangle)
 	End Sub
 	Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-		Dim inner As Drawing.Rectangle = MyBase.ClientRectangle
+		Dim inner As System.Drawing.Rectangle = MyBase.ClientRectangle
 		inner.Inflate(-2 * Border, -2 * Border)
 		ControlPaint.DrawSelectionFrame(e.Graphics, False, MyBase.ClientRectangle, inner, CType(_SelectedObject, Control).BackColor)
 	End Sub
@@ -173,7 +173,7 @@ Public Class ResizeHandles
 			in_ObjectToSelect.Properties._ResizeHandles = newanchor
 			' The frame is the control's bounds grown by Border on every side. A control at
 			' (20,30) sized 100x40 gives a frame at (13,23) sized 114x54.
-			newanchor.Bounds = New Drawing.Rectangle(newparent.Left - ResizeHandles.Border, _
+			newanchor.Bounds = New System.Drawing.Rectangle(newparent.Left - ResizeHandles.Border, _
 				newparent.Top - ResizeHandles.Border, _
 				newparent.Width + (2 * ResizeHandles.Border), _
 				newparent.Height + (2 * ResizeHandles.Border))
@@ -288,7 +288,7 @@ Public Class ResizeHandles
 		If in_DoBoxSelection Then
 			' A reversible frame is drawn by inverting pixels, so drawing the same rectangle again
 			' erases it. Mouse move and mouse up each erase the previous rectangle first.
-			_OriginalRectangle = New Drawing.Rectangle(_OriginalMousePosition, New Drawing.Size(0, 0))
+			_OriginalRectangle = New System.Drawing.Rectangle(_OriginalMousePosition, New System.Drawing.Size(0, 0))
 			ControlPaint.DrawReversibleFrame(_OriginalRectangle, CType(_SelectedObject, Control).BackColor, FrameStyle.Dashed)
 		Else
 			_OriginalRectangle = Bounds
@@ -299,16 +299,16 @@ Public Class ResizeHandles
 	''' Unlike MyBase.ClientRectangle, this is in parent coordinates: the control's area, Border
 	''' inside the frame on each side. Own-coordinate code uses MyBase.ClientRectangle instead.
 	''' </summary>
-	Protected ReadOnly Property ClientRectangle() As Drawing.Rectangle
+	Protected ReadOnly Property ClientRectangle() As System.Drawing.Rectangle
 		Get
-			Return New Drawing.Rectangle(Left + Border, Top + Border, Bounds.Width - 2 * Border, Bounds.Height - 2 * Border)
+			Return New System.Drawing.Rectangle(Left + Border, Top + Border, Bounds.Width - 2 * Border, Bounds.Height - 2 * Border)
 		End Get
 	End Property
-	Public Property ClientBounds() As Drawing.Rectangle
+	Public Property ClientBounds() As System.Drawing.Rectangle
 		Get
-			Return New Drawing.Rectangle(Bounds.Left + Border, Bounds.Top + Border, Bounds.Width - 2 * Border, Bounds.Height - 2 * Border)
+			Return New System.Drawing.Rectangle(Bounds.Left + Border, Bounds.Top + Border, Bounds.Width - 2 * Border, Bounds.Height - 2 * Border)
 		End Get
-		Set(ByVal Value As Drawing.Rectangle)
+		Set(ByVal Value As System.Drawing.Rectangle)
 			SetBounds(Value.Left - Border, Value.Top - Border, Value.Width + (2 * Border), Value.Height + (2 * Border))
 		End Set
 	End Property
@@ -328,10 +328,10 @@ Public Class ResizeHandles
 	Protected Sub Anchors_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
 		If _SelectedObject Is Nothing Then Exit Sub
 		If Not _CurrentMovingPoint = AnchorStyles.None Then
-			Dim newmouseposition As Drawing.Point = Control.MousePosition
-			Dim movement As Drawing.Point
-			Dim newbounds As Drawing.Rectangle
-			Dim oldsize As Drawing.Size
+			Dim newmouseposition As System.Drawing.Point = Control.MousePosition
+			Dim movement As System.Drawing.Point
+			Dim newbounds As System.Drawing.Rectangle
+			Dim oldsize As System.Drawing.Size
 
 			If newmouseposition = _OriginalMousePosition Then Exit Sub
 			If _InBoxSelection Then
@@ -339,7 +339,7 @@ Public Class ResizeHandles
 				newmouseposition.Offset(-_OriginalMousePosition.X, -_OriginalMousePosition.Y)
 				' The size goes negative when dragging up or left. It is normalised at mouse up
 				' before hit testing.
-				_OriginalRectangle = New Drawing.Rectangle(_OriginalMousePosition, New Drawing.Size(newmouseposition))
+				_OriginalRectangle = New System.Drawing.Rectangle(_OriginalMousePosition, New System.Drawing.Size(newmouseposition))
 				ControlPaint.DrawReversibleFrame(_OriginalRectangle, CType(_SelectedObject, Control).BackColor, FrameStyle.Dashed)
 			Else
 				movement = newmouseposition
@@ -385,22 +385,22 @@ Public Class ResizeHandles
 				' the opposite edge stays put. A move passes all four edges, so width and height
 				' gain and lose the same amount and only the position changes.
 				If _CurrentMovingPoint And AnchorStyles.Left Then
-					newbounds = New Drawing.Rectangle(newbounds.X + movement.X, newbounds.Y, newbounds.Width - movement.X, newbounds.Height)
+					newbounds = New System.Drawing.Rectangle(newbounds.X + movement.X, newbounds.Y, newbounds.Width - movement.X, newbounds.Height)
 				End If
 				If _CurrentMovingPoint And AnchorStyles.Top Then
-					newbounds = New Drawing.Rectangle(newbounds.X, newbounds.Y + movement.Y, newbounds.Width, newbounds.Height - movement.Y)
+					newbounds = New System.Drawing.Rectangle(newbounds.X, newbounds.Y + movement.Y, newbounds.Width, newbounds.Height - movement.Y)
 				End If
 
 				If _CurrentMovingPoint And AnchorStyles.Right Then
-					newbounds = New Drawing.Rectangle(newbounds.X, newbounds.Y, newbounds.Width + movement.X, newbounds.Height)
+					newbounds = New System.Drawing.Rectangle(newbounds.X, newbounds.Y, newbounds.Width + movement.X, newbounds.Height)
 				End If
 				If _CurrentMovingPoint And AnchorStyles.Bottom Then
-					newbounds = New Drawing.Rectangle(newbounds.X, newbounds.Y, newbounds.Width, newbounds.Height + movement.Y)
+					newbounds = New System.Drawing.Rectangle(newbounds.X, newbounds.Y, newbounds.Width, newbounds.Height + movement.Y)
 				End If
 
 				' Holding Alt inverts the snap-to-grid setting.
 				If GlobalOptions.SnapToGrid Xor ((System.Windows.Forms.Control.ModifierKeys And Keys.Alt) = Keys.Alt) Then newbounds = AdjustRectWithGrid(newbounds, _CurrentMovingPoint)
-				Dim oldbounds As Drawing.Rectangle = Bounds
+				Dim oldbounds As System.Drawing.Rectangle = Bounds
 				newbounds = AdjustRectWithMinMax(newbounds)
 				Bounds = newbounds
 				' The editor is only marked unsaved and the grid only refreshed when the bounds
@@ -415,11 +415,11 @@ Public Class ResizeHandles
 					' Other frames are shifted by the frame's actual change after clamping,
 					' snapping and minimum size, not by the raw mouse delta, so the group keeps
 					' its spacing.
-					movement = New Drawing.Point(Location.X - oldbounds.Location.X, Location.Y - oldbounds.Location.Y)
+					movement = New System.Drawing.Point(Location.X - oldbounds.Location.X, Location.Y - oldbounds.Location.Y)
 					If Not movement.IsEmpty Then
 						For Each ah As ResizeHandles In _AllResizeHandles
 							If ah IsNot Me And ah.Parent Is Parent Then
-								ah.Location = New Drawing.Point(ah.Location.X + movement.X, ah.Location.Y + movement.Y)
+								ah.Location = New System.Drawing.Point(ah.Location.X + movement.X, ah.Location.Y + movement.Y)
 							End If
 						Next
 					End If
@@ -499,8 +499,8 @@ Public Class ResizeHandles
 
 		' The window region is a Border-wide ring, so clicks in the middle reach the control
 		' underneath.
-		Dim exreg As New Drawing.Region(MyBase.ClientRectangle)
-		Dim inreg As Drawing.Rectangle = MyBase.ClientRectangle
+		Dim exreg As New System.Drawing.Region(MyBase.ClientRectangle)
+		Dim inreg As System.Drawing.Rectangle = MyBase.ClientRectangle
 		inreg.Inflate(-Border, -Border)
 		exreg.Exclude(inreg)
 		Dim oldregptr As IntPtr
@@ -514,9 +514,9 @@ Public Class ResizeHandles
 	''' grid 8 and frame X 18, the control left 25 becomes 24 and the frame X becomes 17. Negative
 	''' values round toward zero, and a zero grid dimension throws DivideByZeroException.
 	''' </summary>
-	Public Shared Function AdjustRectWithGrid(ByVal orig As Drawing.Rectangle, ByVal ancs As AnchorStyles) As Drawing.Rectangle
-		Dim ret As Drawing.Rectangle = orig
-		Dim grid As Drawing.Size = GlobalOptions.GridSize
+	Public Shared Function AdjustRectWithGrid(ByVal orig As System.Drawing.Rectangle, ByVal ancs As AnchorStyles) As System.Drawing.Rectangle
+		Dim ret As System.Drawing.Rectangle = orig
+		Dim grid As System.Drawing.Size = GlobalOptions.GridSize
 		If ancs And AnchorStyles.Left Then
 			Dim l As Integer = ret.X + Border
 			Dim r As Integer = ret.Right
@@ -541,11 +541,11 @@ Public Class ResizeHandles
 		End If
 		Return ret
 	End Function
-	Protected Function AdjustRectWithMinMax(ByVal orig As Drawing.Rectangle) As Drawing.Rectangle
-		Dim ret As Drawing.Rectangle = orig
+	Protected Function AdjustRectWithMinMax(ByVal orig As System.Drawing.Rectangle) As System.Drawing.Rectangle
+		Dim ret As System.Drawing.Rectangle = orig
 		' The minimum covers the control plus both borders. When the left or top edge is the one
 		' dragged, the frame grows back outward, so the opposite edge stays fixed.
-		Dim minsize As Drawing.Size = _SelectedObject.Properties.MinBounds + New Drawing.Size(2 * Border, 2 * Border)
+		Dim minsize As System.Drawing.Size = _SelectedObject.Properties.MinBounds + New System.Drawing.Size(2 * Border, 2 * Border)
 		If ret.Width < minsize.Width Then
 			If _CurrentMovingPoint And AnchorStyles.Left Then
 				ret.X -= minsize.Width - ret.Width
@@ -565,7 +565,7 @@ Public Class ResizeHandles
 	''' Resize points don't open it.
 	''' </summary>
 	Protected Sub ShowContextMenu(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp, DragHandleT.MouseUp, DragHandleB.MouseUp, DragHandleR.MouseUp, DragHandleL.MouseUp
-		If e.Button = MouseButtons.Right Then Tool.CurrentEditor.ShowContextMenu(CType(sender, Control).PointToScreen(New Drawing.Point(e.X, e.Y)))
+		If e.Button = MouseButtons.Right Then Tool.CurrentEditor.ShowContextMenu(CType(sender, Control).PointToScreen(New System.Drawing.Point(e.X, e.Y)))
 	End Sub
 
 	''' <summary>
@@ -575,11 +575,11 @@ Public Class ResizeHandles
 	Public Sub KeyMove(ByVal Key As Keys, ByVal AltPressed As Boolean, ByVal ShiftPressed As Boolean)
 		If _CurrentMovingPoint = AnchorStyles.None Then
 			Dim anchor As AnchorStyles
-			Dim newbounds As Drawing.Rectangle = Bounds
-			Dim newdelta As Drawing.Size = New Drawing.Size(1, 1)
+			Dim newbounds As System.Drawing.Rectangle = Bounds
+			Dim newdelta As System.Drawing.Size = New System.Drawing.Size(1, 1)
 			If Not ShiftPressed And Not _Moveable Then Exit Sub
 			If ShiftPressed And Not _Sizeable Then Exit Sub
-			Dim oldbounds As Drawing.Rectangle = Bounds
+			Dim oldbounds As System.Drawing.Rectangle = Bounds
 
 			If GlobalOptions.SnapToGrid Xor AltPressed Then newdelta = GlobalOptions.GridSize
 
@@ -631,11 +631,11 @@ Public Class ResizeHandles
 			If Bounds <> oldbounds Then Tool.CurrentEditor.SetUnsaved()
 
 			If _AllResizeHandles.Count > 1 Then
-				Dim movement As Drawing.Point = New Drawing.Point(Location.X - oldbounds.Location.X, Location.Y - oldbounds.Location.Y)
+				Dim movement As System.Drawing.Point = New System.Drawing.Point(Location.X - oldbounds.Location.X, Location.Y - oldbounds.Location.Y)
 				If Not movement.IsEmpty Then
 					For Each ah As ResizeHandles In _AllResizeHandles
 						If ah IsNot Me And ah.Parent Is Parent Then
-							ah.Location = New Drawing.Point(ah.Location.X + movement.X, ah.Location.Y + movement.Y)
+							ah.Location = New System.Drawing.Point(ah.Location.X + movement.X, ah.Location.Y + movement.Y)
 						End If
 					Next
 				End If
