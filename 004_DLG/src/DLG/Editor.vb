@@ -820,6 +820,7 @@ Public Class Editor : Implements IContainer
                             Instancer.GetPropertiesValues(obj.Properties, False))
                     End If
                     Def.Name = obj.Properties.Name
+                    Def.ZOrder = parent.Properties.ControlContainer.GetChildIndex(CType(Items.Current, Windows.Forms.Control))
                     AddChildren(Def.Children, obj)
                     col.Add(Def)
                 End If

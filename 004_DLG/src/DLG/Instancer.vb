@@ -116,7 +116,14 @@ Public Class Instancer
 
         ' tie children 
         If DefinitionToInitObjectWith.Children IsNot Nothing Then
-            For Each child As String In DefinitionToInitObjectWith.Children.DefinitionNames
+            ' Children are taken lowest ZOrder first and each is put at its saved index, so the
+            ' siblings come back in their saved order.
+            Dim ChildNames() As Object = New ArrayList(DefinitionToInitObjectWith.Children.DefinitionNames).ToArray, ZOrders(ChildNames.Length - 1) As Integer
+            For i As Integer = 0 To ChildNames.Length - 1
+                ZOrders(i) = DefinitionToInitObjectWith.Children(ChildNames(i)).ZOrder
+            Next
+            Array.Sort(ZOrders, ChildNames)
+            For Each child As String In ChildNames
                 ' Children are matched by name. A child already created by a base definition only
                 ' gets its values overridden and is not duplicated.
                 Dim ctl As Base.Object = ControlByName(child, ObjectToInit.Properties.ControlContainer)
@@ -136,6 +143,7 @@ Public Class Instancer
                     ' children's values are reapplied, with TopLevel false.
                     InitPropertiesRecursive(DefinitionToInitObjectWith.Children(child), ctl)
                 End If
+                If ctl IsNot Nothing AndAlso CType(ctl, Control).Parent IsNot Nothing Then CType(ctl, Control).Parent.Controls.SetChildIndex(CType(ctl, Control), DefinitionToInitObjectWith.Children(child).ZOrder)
             Next child
         End If
     End Sub

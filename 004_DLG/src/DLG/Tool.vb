@@ -160,8 +160,9 @@ Done_DialogsFile:
             Instancer.XMLFile = FullDialogsFileName
             Instancer.XMLPath = IO.Path.GetDirectoryName(FullDialogsFileName) & "\"
 
-            'Read Base Definitions
-            If IO.File.Exists(FullDialogsFileName) Then Instancer.ReadXML()
+            'Read Base Definitions; a MOD without the file yet gets the defaults ReadXML would give
+            GlobalOptions.WorkspaceDimensions = New Size(800, 600)
+            If IO.File.Exists(FullDialogsFileName) Then Instancer.ReadXML() Else Evvono.ComponentModel.BaseTypes.AddDefaultDefinitions()
             GlobalOptions.Init()
             Me._ImageOffset = ImageOffset
 
@@ -240,7 +241,7 @@ Done_DialogsFile:
                         InvokeRequireEditorClose(tmp)
                     End If
                     PropGrid.SelectedObject = Nothing
-                    Me._RootNode.Nodes.Remove(node)
+                    node.Remove()
                 End If
             End If
         End Sub

@@ -176,10 +176,6 @@ Namespace DLG.Base
   MustInherit Class IClassProperties
     Inherits IAbstractProperties
 #Region "Constructor/Destructor"
-
-
-    Private Declare Function ReleaseCapture Lib "user32" () As IntPtr
-
 #End Region
 
 
@@ -202,7 +198,12 @@ Namespace DLG.Base
 
     End Sub
 
+    ''' <summary>
+    ''' The stored values are seeded from the current bounds first, so ResumeLayout gives back the
+    ''' bounds for every value the definition leaves unset.
+    ''' </summary>
     Public Sub SuspendLayout()
+      RecalcRelativeValues()
       _LayoutSuspended = True
     End Sub
 
@@ -264,7 +265,7 @@ Namespace DLG.Base
 
         ' Releases the mouse capture taken by the press, so the next click is not routed to this
         ' control.
-        ReleaseCapture()
+        c.Capture = False
       End If
     End Sub
 
@@ -1005,8 +1006,9 @@ Namespace DLG.Base
 
     Public Sub RecalcRelativeValues()
 
-      ' Without a designable parent there is no reference size, so stored values stay as they are.
-      If Parent Is Nothing Then Return
+      ' Without a designable parent there is no reference size, so percentages stay as they are;
+      ' absolute values are still read from the bounds.
+      If Parent Is Nothing AndAlso Relativity <> RelativeDimensions.None Then Return
 
       ' Keeps read-only objects absolute even if flags were set elsewhere.
       If [ReadOnly] Then

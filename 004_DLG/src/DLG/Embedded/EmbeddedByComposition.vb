@@ -101,6 +101,9 @@ Namespace DLG.Embedded
                 If (value Is Nothing) OrElse CType(value, String) = "" OrElse CType(value, String) = "(none)" Then
                     Return Nothing
                 End If
+                ' A default definition is written under its base type string (see ConvertTo), and
+                ' read back under its default name.
+                If BaseTypes.BaseTypeStr(CType(value, String)) IsNot Nothing Then value = BaseTypes.DefaultTypeStr(CType(value, String))
                 Dim d As Definition = Instancer.Defs(CType(value, String))
                 ' The wrapper class is found by name: "DLG.Embedded." plus the enum member name of
                 ' the definition's Base. For example, a VScrollbar definition yields

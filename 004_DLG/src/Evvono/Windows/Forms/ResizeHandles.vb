@@ -166,9 +166,11 @@ Public Class ResizeHandles
 			Win32.API.User.LockWindowUpdate(Tool.CurrentEditor.Handle)
 
 			Dim newparent As Control = in_ObjectToSelect
-			' The frame is a sibling of the control, brought in front of it.
+			' The frame is a sibling of the control, just behind it: its ring shows around the
+			' control and clicks on the control reach it, which the window region alone does not
+			' give on Mono.
 			newanchor.Parent = newparent.Parent
-			newanchor.BringToFront()
+			newanchor.Parent.Controls.SetChildIndex(newanchor, newanchor.Parent.Controls.GetChildIndex(newparent) + 1)
 			in_ObjectToSelect.Properties._CurrentPropertyView = Tool.PropGrid
 			in_ObjectToSelect.Properties._ResizeHandles = newanchor
 			' The frame is the control's bounds grown by Border on every side. A control at
