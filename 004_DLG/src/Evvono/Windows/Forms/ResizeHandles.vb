@@ -349,11 +349,11 @@ Public Class ResizeHandles
 				movement.X += -_OriginalMousePosition.X
 				movement.Y += -_OriginalMousePosition.Y
 
-				' Frames under the same parent are hidden while dragging. Mouse up shows them
-				' again.
-				If Not movement.IsEmpty AndAlso Visible Then
+				' The other frames under the same parent are hidden while dragging. Mouse up shows
+				' them again. This one stays: hiding it would end its mouse capture on Mono.
+				If Not movement.IsEmpty Then
 					For Each ah As ResizeHandles In _AllResizeHandles
-						If ah.Parent Is Parent Then ah.Visible = False
+						If ah.Parent Is Parent AndAlso ah IsNot Me Then ah.Visible = False
 					Next
 				End If
 
@@ -437,11 +437,9 @@ Public Class ResizeHandles
 		If Not _SelectedObject.Properties._CurrentPropertyView Is Nothing Then _SelectedObject.Properties._CurrentPropertyView.Refresh()
 		_CurrentMovingPoint = AnchorStyles.None
 
-		If Not Visible Then
-			For Each ah As ResizeHandles In _AllResizeHandles
-				If ah.Parent Is Parent Then ah.Visible = True
-			Next
-		End If
+		For Each ah As ResizeHandles In _AllResizeHandles
+			If ah.Parent Is Parent Then ah.Visible = True
+		Next
 		Cursor = Cursors.Default
 		_SelectedObject.NotifyMouseUp()
 
