@@ -989,6 +989,18 @@ Public Class Editor : Implements IContainer
         NotifyFocus(True)
     End Sub
 
+    ''' <summary>
+    ''' Ctrl+arrows reach the selected object, which moves or sizes itself. Mono's ContainerControl
+    ''' would take them as focus moves, which .NET does for plain arrows only.
+    ''' </summary>
+    Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+        Select Case keyData And Keys.KeyCode
+            Case Keys.Left, Keys.Right, Keys.Up, Keys.Down
+                If (keyData And Keys.Control) = Keys.Control Then Return False
+        End Select
+        Return MyBase.ProcessDialogKey(keyData)
+    End Function
+
     Public Sub NotifyKeyMessage(ByVal KeyCode As System.Windows.Forms.Keys)
         If Not Tool.PropGrid.Visible Then Exit Sub
         Select Case KeyCode
