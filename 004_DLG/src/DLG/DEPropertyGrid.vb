@@ -26,14 +26,25 @@ Namespace DLG
 
             Private ac As Evvono.Win32.Shell.AutoComplete.ShellAutoComplete
 
+            ''' <summary>
+            ''' The grid's own edit box, wherever the grid's layout puts it (Mono nests it deeper
+            ''' than .NET).
+            ''' </summary>
+            Private Shared Function EditBox(ByVal c As System.Windows.Forms.Control) As System.Windows.Forms.Control
+                If TypeOf c Is System.Windows.Forms.TextBox Then Return c
+                For Each child As System.Windows.Forms.Control In c.Controls
+                    EditBox = EditBox(child)
+                    If EditBox IsNot Nothing Then Return EditBox
+                Next
+            End Function
+
             Protected Overrides Sub OnSelectedGridItemChanged(ByVal e As System.Windows.Forms.SelectedGridItemChangedEventArgs)
                 If e.NewSelection.GridItemType = System.Windows.Forms.GridItemType.Property Then
                     If ac Is Nothing Then
                         ' Created once, on the first property selection, and reused. It attaches
-                        ' to the handle of Controls(1).Controls(1), so it depends on the
-                        ' PropertyGrid's internal child layout.
+                        ' to the handle of the grid's edit box.
                         ac = New Evvono.Win32.Shell.AutoComplete.ShellAutoComplete( _
-                          Me.Controls(1).Controls(1).Handle, STR.Tool.ListSource, _
+                          EditBox(Me).Handle, STR.Tool.ListSource, _
                           Evvono.Win32.Shell.AutoComplete.AutoCompleteOptions.Suggest _
                             Or Evvono.Win32.Shell.AutoComplete.AutoCompleteOptions.AutoAppend _
                             Or Evvono.Win32.Shell.AutoComplete.AutoCompleteOptions.RecentlyUsed _
