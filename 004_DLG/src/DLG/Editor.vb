@@ -901,9 +901,10 @@ Public Class Editor : Implements IContainer
             _Title = FileName
             Container = BaseParent.Controls
         Else
-            ' Rejects a child whose base type has the root's type as an ancestor. Nesting the
-            ' root's own type inside itself would recurse when the definition is instantiated.
-            If Evvono.ComponentModel.BaseTypes.IsSomewhatAncestorOf(FirstComponent.Properties.BaseType, Child.Properties.BaseType) Then
+            ' Rejects a child whose base type has the root's own definition (saved under the
+            ' root's name) as an ancestor. Nesting it inside itself would recurse when the
+            ' definition is instantiated.
+            If Evvono.ComponentModel.BaseTypes.IsSomewhatAncestorOf((FirstComponent.Properties.Name), Child.Properties.BaseType) Then
                 Throw New ApplicationException("An object can't be a child of itself")
             End If
 
