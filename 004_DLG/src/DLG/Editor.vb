@@ -205,12 +205,12 @@ Public Class Editor : Implements IContainer
         ' From here os holds the copiable objects, not the formattable ones. HasFC still comes
         ' from the formattable set.
         os = Evvono.Windows.Forms.ResizeHandles.CopiableObjects
-        FormatContextMenu.MenuCommands(6).Enabled = (Not os Is Nothing) And Not HasFC
-        FormatContextMenu.MenuCommands(7).Enabled = (Not os Is Nothing) And Not HasFC
+        FormatContextMenu.MenuCommands(6).Enabled = (os.Length > 0) And Not HasFC
+        FormatContextMenu.MenuCommands(7).Enabled = (os.Length > 0) And Not HasFC
         FormatContextMenu.MenuCommands(8).Enabled = (Not Tool.InternalClipboard Is Nothing) AndAlso (Tool.InternalClipboard.Length > 0)
         ' Delete stays available with the root selected. DoAction asks for confirmation in that
         ' case.
-        FormatContextMenu.MenuCommands(9).Enabled = Not os Is Nothing
+        FormatContextMenu.MenuCommands(9).Enabled = os.Length > 0
 
         ' Then show it !!
         FormatContextMenu.TrackPopup(point)
@@ -1049,10 +1049,10 @@ Public Class Editor : Implements IContainer
             Case Tool.Action.DeleteObj
                 ' Delete is allowed even for the root. Copy and cut are refused when the root is
                 ' selected.
-                Return Not (Evvono.Windows.Forms.ResizeHandles.CopiableObjects Is Nothing)
+                Return Evvono.Windows.Forms.ResizeHandles.CopiableObjects.Length > 0
             Case Tool.Action.CopyObj, Tool.Action.CutObj
                 Dim Objs() As Base.Object = Evvono.Windows.Forms.ResizeHandles.CopiableObjects
-                If Objs Is Nothing Then Return False
+                If Objs.Length = 0 Then Return False
                 Dim o As Base.Object
                 For Each o In Objs
                     If o.Properties.IsFirstComponent Then Return False

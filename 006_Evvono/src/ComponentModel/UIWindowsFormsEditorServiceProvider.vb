@@ -67,6 +67,10 @@ Friend Class UIColorConverter
       If vStrVal.Length = 0 Or vStrVal = "(none)" Then
         Return New UIColor(UIColor.eColorType.None)
       End If
+      ' The colours without components read back from the text ToString gives them.
+      If vStrVal = "(auto)" Then Return New UIColor(UIColor.eColorType.Auto)
+      If vStrVal = "(transparent)" Then Return New UIColor(UIColor.eColorType.Transparent)
+      If vStrVal = "(default)" Then Return New UIColor(UIColor.eColorType.UseDefault)
 
 #Region "|  Convert  |"
       Dim m As Text.RegularExpressions.Match

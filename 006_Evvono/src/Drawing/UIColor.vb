@@ -436,12 +436,18 @@ Namespace Drawing
 
         Public Overrides Function ToString() As String
             Select Case Me._ColorType
-                Case eColorType.RGB
+                Case eColorType.RGB, eColorType.UseDefined
                     Return String.Format("RGB: {0}, {1}, {2}", CInt(Me._RGB.R * 255), CInt(Me._RGB.G * 255), CInt(Me._RGB.B * 255))
                 Case eColorType.HSB
                     Return String.Format("HSB: {0}, {1}%, {2}%", CInt(Me._HSB.H * 360), CInt(Me._HSB.S * 100), CInt(Me._HSB.B * 100))
                 Case eColorType.None
                     Return "(none)"
+                Case eColorType.Auto
+                    Return "(auto)"
+                Case eColorType.Transparent
+                    Return "(transparent)"
+                Case eColorType.UseDefault
+                    Return "(default)"
             End Select
         End Function
 

@@ -160,7 +160,7 @@ Namespace DLG.Embedded
         End Property
         Public ReadOnly Property PictureHighlight() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Highlight")
+                Return MyBase.GetPropVal(Obj, "Picture_High")
             End Get
         End Property
 
@@ -317,7 +317,7 @@ Namespace DLG.Embedded
         Protected Shared Function GetPropVal(ByVal bb As Definition, ByVal prop As String) As String
             If prop Is Nothing Then Return ""
             Dim val As PropertyValue = bb.Properties(prop)
-            If val.Value Is Nothing Then Return ""
+            If val Is Nothing OrElse val.Value Is Nothing Then Return ""
             Return CStr(val.Value)
         End Function
         ''' <summary>
@@ -376,7 +376,7 @@ Namespace DLG.Embedded
         End Property
         Public ReadOnly Property PictureHighlight() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Highlight")
+                Return MyBase.GetPropVal(Obj, "Picture_High")
             End Get
         End Property
 
