@@ -31,6 +31,8 @@ Public Class Dialogs
         Me.Folder = folder
         Dim strings As New STR.Tool
         Assert.True(strings.Init(folder, Nothing, 16))
+        ' A language of the string table, as the String Table editor adds it.
+        CType(STR.Tool.ListSource, STR.StringTable).AddLanguage("English")
         Tool = New DLG.Tool
         Tool.UnInit()
         Assert.True(Tool.Init(folder, Nothing, 15))

@@ -399,7 +399,7 @@ Implements [Object]
 				For I As Integer = 0 To _TabNamesArray.Length - 1
 					Result.Add(_TabNamesArray(I).ID.ToString)
 				Next
-				Return String.Join(",", Result.ToArray(GetType(String)))
+				Return String.Join(",", CType(Result.ToArray(GetType(String)), String()))
 			End Get
 			Set(ByVal Value As String)
 				' A line-feed means the value holds captions, one per line. Otherwise it is a
