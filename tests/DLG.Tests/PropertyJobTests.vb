@@ -53,4 +53,80 @@ Public Class PropertyJobTests
                End Sub)
     End Sub
 
+    <Fact>
+    Public Sub CutCopyPasteAndDeleteSelectedControlsThroughTheEditMenu()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   Dim edt As DLG.Editor = d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   Dim button As Base.Object = d.Add(eBaseTypes.Button)
+                   ResizeHandles.DeselectAll()
+                   Assert.False(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Copy))
+                   ResizeHandles.SelectObject(button)
+                   Assert.True(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Copy))
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Copy)
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Paste)
+                   Dim names As String() = CType(dialog, Control).Controls.OfType(Of Base.Object)().Select(Function(o) o.Properties.Name).OrderBy(Function(n) n).ToArray()
+                   Assert.Equal(New String() {"Button1", "Button2"}, names)
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Cut)
+                   Assert.Single(CType(dialog, Control).Controls.OfType(Of Base.Object)())
+                   ' The dialog itself can be deleted, not copied, and Delete asks first.
+                   ResizeHandles.SelectObject(dialog)
+                   Assert.False(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Copy))
+                   Assert.True(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Delete))
+                   Dim shown As New List(Of String)
+                   UI.Answer("No", shown)
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Delete)
+                   Assert.Single(shown)
+                   Assert.Equal(2, edt.Items.Length)
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheDialogsMenuAlignsSizesAndOrdersTheSelectedControls()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   Dim edt As DLG.Editor = d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   CType(dialog, Control).Size = New Size(400, 300)
+                   Dim a As Base.Object = d.Add(eBaseTypes.Label)
+                   a.Properties.LocationLeft = "16"
+                   ResizeHandles.SelectObject(dialog)
+                   Dim b As Base.Object = d.Add(eBaseTypes.Button)
+                   b.Properties.LocationLeft = "120"
+                   b.Properties.SizeWidth = "40"
+                   ResizeHandles.SelectObject(a)
+                   ResizeHandles.SelectObject(b, True)
+                   Click(edt.AdditionalMenu, "&Align", "Lefts")
+                   Click(edt.AdditionalMenu, "&Make Same Size", "&Width")
+                   ResizeHandles.DeselectAll()
+                   Assert.Equal(16, CType(b, Control).Left)
+                   Assert.Equal(CType(a, Control).Width, CType(b, Control).Width)
+                   ResizeHandles.SelectObject(a)
+                   Click(edt.AdditionalMenu, "&Order", "&Send to Back")
+                   ResizeHandles.DeselectAll()
+                   Assert.Equal(1, CType(dialog, Control).Controls.GetChildIndex(CType(a, Control)))
+                   d.Close()
+               End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Clicks the item of the menu's submenu.
+    ''' </summary>
+    Private Shared Sub Click(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal submenu As String, ByVal item As String)
+        For i As Integer = 0 To menu.MenuCommands.Count - 1
+            If menu.MenuCommands(i).Text = submenu Then
+                For j As Integer = 0 To menu.MenuCommands(i).MenuCommands.Count - 1
+                    If menu.MenuCommands(i).MenuCommands(j).Text = item Then
+                        GetType(Crownwood.DotNetMagic.Menus.MenuCommand).GetMethod("RaiseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu.MenuCommands(i).MenuCommands(j), New Object() {EventArgs.Empty})
+                        UI.Pump()
+                        Exit Sub
+                    End If
+                Next
+            End If
+        Next
+        Throw New ArgumentException(submenu & " > " & item)
+    End Sub
+
 End Class
