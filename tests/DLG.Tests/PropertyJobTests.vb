@@ -129,4 +129,36 @@ Public Class PropertyJobTests
         Throw New ArgumentException(submenu & " > " & item)
     End Sub
 
+    <Fact>
+    Public Sub OptionsTakeEffectAtOnceAndTheGridOptionsStayForTheNextStart()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   Dim edt As DLG.Editor = d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   Dim drawGrid As Boolean = GlobalOptions.DrawGrid
+                   Click(edt.AdditionalMenu, "&Options", "&Draw Grid")
+                   Assert.Equal(Not drawGrid, GlobalOptions.DrawGrid)
+                   ClickSub(edt.AdditionalMenu, "&Options", "&Grid Size", "16 x 16")
+                   Assert.Equal(New Size(16, 16), GlobalOptions.GridSize)
+                   ClickSub(edt.AdditionalMenu, "&Options", "&Workspace Dimensions", "640 x 480")
+                   Assert.Equal(New Size(640, 480), GlobalOptions.WorkspaceDimensions)
+                   Assert.Equal(New Size(660, 500), CType(dialog, Control).Parent.Size)
+                   GlobalOptions.Init()
+                   Assert.Equal(Not drawGrid, GlobalOptions.DrawGrid)
+                   Assert.Equal(New Size(16, 16), GlobalOptions.GridSize)
+                   ClickSub(edt.AdditionalMenu, "&Options", "&Grid Size", "8 x 8")
+                   Click(edt.AdditionalMenu, "&Options", "&Draw Grid")
+                   d.Close()
+               End Sub)
+    End Sub
+
+    Private Shared Sub ClickSub(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal submenu As String, ByVal item As String, ByVal subitem As String)
+        For i As Integer = 0 To menu.MenuCommands.Count - 1
+            If menu.MenuCommands(i).Text = submenu Then
+                Click(menu.MenuCommands(i), item, subitem)
+                Exit Sub
+            End If
+        Next
+    End Sub
+
 End Class
