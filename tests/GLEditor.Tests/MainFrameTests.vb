@@ -9,7 +9,7 @@ Public Class MainFrameTests
     ''' <summary>
     ''' The tools of the registry, in its order.
     ''' </summary>
-    Private Shared ReadOnly ToolNames() As String = {"String Table", "Images Resources"}
+    Private Shared ReadOnly ToolNames() As String = {"String Table", "Images Resources", "Dialog Resource"}
 
     Private Shared ReadOnly Property LayoutFile() As String
         Get
@@ -108,6 +108,76 @@ Public Class MainFrameTests
                    UI.ClickMenu(frame, "File", "Close MOD")
                    Assert.Equal(0, Workspace(frame).Nodes.Count)
                    Assert.False(UI.MenuItem(frame, "File", "Save MOD").Enabled)
+                   frame.Close()
+               End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Double-clicks the tool's node in the Workspace and gives the editor that opens in a tab.
+    ''' </summary>
+    Private Shared Function OpenEditor(ByVal frame As MainFrame, ByVal tool As String) As Control
+        Dim ws As Workspace = Workspace(frame)
+        Dim node As TreeNode = ws.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = tool)
+        GetType(Workspace).GetMethod("OnNodeMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ws, New Object() {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 2, 0, 0)})
+        UI.Pump()
+        Return UI.Find(Of TabbedGroups)(frame).ActiveLeaf.TabControl.SelectedTab.Control
+    End Function
+
+    ''' <summary>
+    ''' Presses a button of the main toolbar with the mouse.
+    ''' </summary>
+    Private Shared Sub PressToolbar(ByVal frame As MainFrame, ByVal index As Integer)
+        Dim bar As ToolControl = UI.Find(Of ToolControl)(frame)
+        bar.Refresh()
+        Dim x As Integer = 0
+        Dim seen As Integer = -1
+        Dim last As CommandState = Nothing
+        ' The commands lie left to right in their order.
+        While seen < index
+            Dim state As CommandState = bar.CommandStateFromPoint(New Point(x, 5))
+            If state IsNot Nothing AndAlso state IsNot last Then
+                seen += 1
+                last = state
+            End If
+            x += 1
+        End While
+        Dim at As Rectangle = last.DrawRect
+        Dim center As New MouseEventArgs(MouseButtons.Left, 1, at.X + at.Width \ 2, at.Y + at.Height \ 2, 0)
+        For Each handler As String In New String() {"OnMouseMove", "OnMouseDown", "OnMouseUp"}
+            GetType(ToolControl).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(bar, New Object() {center})
+        Next
+        UI.Pump()
+    End Sub
+
+    <Fact>
+    Public Sub EditMenuAndToolbarReachTheActiveEditor()
+        UI.Run(Sub()
+                   Dim dir As String = NewFolder()
+                   Directory.CreateDirectory(Path.Combine(dir, "images"))
+                   For Each name As String In New String() {"a.png", "b.png"}
+                       Using bmp As New Bitmap(4, 4)
+                           bmp.Save(Path.Combine(dir, "images", name), Imaging.ImageFormat.Png)
+                       End Using
+                   Next
+                   File.WriteAllText(Path.Combine(dir, "Gamma.gmi"), "<MOD/>")
+                   Dim frame As MainFrame = StartFrame()
+                   OpenMod(frame, Path.Combine(dir, "Gamma.gmi"))
+                   Dim images As ListView = UI.Find(Of ListView)(OpenEditor(frame, "Images Resources"))
+                   images.Focus()
+                   UI.Pump()
+                   Assert.False(UI.MenuItem(frame, "Edit", "Clear").Enabled)
+                   UI.ClickMenu(frame, "Edit", "Select All")
+                   Assert.Equal(2, images.SelectedItems.Count)
+                   Assert.True(UI.MenuItem(frame, "Edit", "Clear").Enabled)
+
+                   Dim asked As String = Nothing
+                   UI.WhenShown(Sub(box)
+                                    asked = box.Text
+                                    UI.Press(box, "No")
+                                End Sub)
+                   PressToolbar(frame, 12)
+                   Assert.NotNull(asked)
+                   Assert.Equal(2, Directory.GetFiles(Path.Combine(dir, "images")).Length)
                    frame.Close()
                End Sub)
     End Sub

@@ -205,12 +205,12 @@ Public Class Editor : Implements IContainer
         ' From here os holds the copiable objects, not the formattable ones. HasFC still comes
         ' from the formattable set.
         os = Evvono.Windows.Forms.ResizeHandles.CopiableObjects
-        FormatContextMenu.MenuCommands(6).Enabled = (Not os Is Nothing) And Not HasFC
-        FormatContextMenu.MenuCommands(7).Enabled = (Not os Is Nothing) And Not HasFC
+        FormatContextMenu.MenuCommands(6).Enabled = (os.Length > 0) And Not HasFC
+        FormatContextMenu.MenuCommands(7).Enabled = (os.Length > 0) And Not HasFC
         FormatContextMenu.MenuCommands(8).Enabled = (Not Tool.InternalClipboard Is Nothing) AndAlso (Tool.InternalClipboard.Length > 0)
         ' Delete stays available with the root selected. DoAction asks for confirmation in that
         ' case.
-        FormatContextMenu.MenuCommands(9).Enabled = Not os Is Nothing
+        FormatContextMenu.MenuCommands(9).Enabled = os.Length > 0
 
         ' Then show it !!
         FormatContextMenu.TrackPopup(point)
@@ -820,6 +820,7 @@ Public Class Editor : Implements IContainer
                             Instancer.GetPropertiesValues(obj.Properties, False))
                     End If
                     Def.Name = obj.Properties.Name
+                    Def.ZOrder = parent.Properties.ControlContainer.GetChildIndex(CType(Items.Current, Windows.Forms.Control))
                     AddChildren(Def.Children, obj)
                     col.Add(Def)
                 End If
@@ -900,9 +901,10 @@ Public Class Editor : Implements IContainer
             _Title = FileName
             Container = BaseParent.Controls
         Else
-            ' Rejects a child whose base type has the root's type as an ancestor. Nesting the
-            ' root's own type inside itself would recurse when the definition is instantiated.
-            If Evvono.ComponentModel.BaseTypes.IsSomewhatAncestorOf(FirstComponent.Properties.BaseType, Child.Properties.BaseType) Then
+            ' Rejects a child whose base type has the root's own definition (saved under the
+            ' root's name) as an ancestor. Nesting it inside itself would recurse when the
+            ' definition is instantiated.
+            If Evvono.ComponentModel.BaseTypes.IsSomewhatAncestorOf((FirstComponent.Properties.Name), Child.Properties.BaseType) Then
                 Throw New ApplicationException("An object can't be a child of itself")
             End If
 
@@ -988,6 +990,18 @@ Public Class Editor : Implements IContainer
         NotifyFocus(True)
     End Sub
 
+    ''' <summary>
+    ''' Ctrl+arrows reach the selected object, which moves or sizes itself. Mono's ContainerControl
+    ''' would take them as focus moves, which .NET does for plain arrows only.
+    ''' </summary>
+    Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+        Select Case keyData And Keys.KeyCode
+            Case Keys.Left, Keys.Right, Keys.Up, Keys.Down
+                If (keyData And Keys.Control) = Keys.Control Then Return False
+        End Select
+        Return MyBase.ProcessDialogKey(keyData)
+    End Function
+
     Public Sub NotifyKeyMessage(ByVal KeyCode As System.Windows.Forms.Keys)
         If Not Tool.PropGrid.Visible Then Exit Sub
         Select Case KeyCode
@@ -1035,10 +1049,10 @@ Public Class Editor : Implements IContainer
             Case Tool.Action.DeleteObj
                 ' Delete is allowed even for the root. Copy and cut are refused when the root is
                 ' selected.
-                Return Not (Evvono.Windows.Forms.ResizeHandles.CopiableObjects Is Nothing)
+                Return Evvono.Windows.Forms.ResizeHandles.CopiableObjects.Length > 0
             Case Tool.Action.CopyObj, Tool.Action.CutObj
                 Dim Objs() As Base.Object = Evvono.Windows.Forms.ResizeHandles.CopiableObjects
-                If Objs Is Nothing Then Return False
+                If Objs.Length = 0 Then Return False
                 Dim o As Base.Object
                 For Each o In Objs
                     If o.Properties.IsFirstComponent Then Return False

@@ -104,11 +104,11 @@ Public Class Instancer
         End If
 
         ' get the properites initialized
-        ObjectToInit.Name = DefinitionToInitObjectWith.Name
+        CType(ObjectToInit, Control).Name = DefinitionToInitObjectWith.Name
 
         ' This flag decides whether DontSaveOnDef properties are applied. It is true when the
         ' object has no parent or its parent's type is named ContainerPanel.
-        Dim TopLevel As Boolean = ((ObjectToInit.Parent Is Nothing) OrElse ObjectToInit.Parent.GetType.Name = "ContainerPanel")
+        Dim TopLevel As Boolean = ((CType(ObjectToInit, Control).Parent Is Nothing) OrElse CType(ObjectToInit, Control).Parent.GetType.Name = "ContainerPanel")
         ' The flag is true when reached through a base definition, or for a top-level object whose
         ' Name differs from Type and whose Type does not map to its Base.
         Dim Inherited As Boolean = ChildInherited OrElse (TopLevel And (DefinitionToInitObjectWith.Name <> DefinitionToInitObjectWith.Type) And (Evvono.ComponentModel.BaseTypes.String2BaseType(DefinitionToInitObjectWith.Type) <> DefinitionToInitObjectWith.Base))
@@ -116,7 +116,14 @@ Public Class Instancer
 
         ' tie children 
         If DefinitionToInitObjectWith.Children IsNot Nothing Then
-            For Each child As String In DefinitionToInitObjectWith.Children.DefinitionNames
+            ' Children are taken lowest ZOrder first and each is put at its saved index, so the
+            ' siblings come back in their saved order.
+            Dim ChildNames() As Object = New ArrayList(DefinitionToInitObjectWith.Children.DefinitionNames).ToArray, ZOrders(ChildNames.Length - 1) As Integer
+            For i As Integer = 0 To ChildNames.Length - 1
+                ZOrders(i) = DefinitionToInitObjectWith.Children(ChildNames(i)).ZOrder
+            Next
+            Array.Sort(ZOrders, ChildNames)
+            For Each child As String In ChildNames
                 ' Children are matched by name. A child already created by a base definition only
                 ' gets its values overridden and is not duplicated.
                 Dim ctl As Base.Object = ControlByName(child, ObjectToInit.Properties.ControlContainer)
@@ -136,6 +143,7 @@ Public Class Instancer
                     ' children's values are reapplied, with TopLevel false.
                     InitPropertiesRecursive(DefinitionToInitObjectWith.Children(child), ctl)
                 End If
+                If ctl IsNot Nothing AndAlso CType(ctl, Control).Parent IsNot Nothing Then CType(ctl, Control).Parent.Controls.SetChildIndex(CType(ctl, Control), DefinitionToInitObjectWith.Children(child).ZOrder)
             Next child
         End If
     End Sub
@@ -182,7 +190,7 @@ Public Class Instancer
         ' turns it into "Panel2".
         OriginalClassName = OriginalClassName & "1"
         UniqueName(OriginalClassName, Defs.DefinitionNames)
-        Obj.Name = OriginalClassName
+        CType(Obj, Control).Name = OriginalClassName
         Return Obj
     End Function
 
@@ -426,7 +434,7 @@ Public Class Instancer
     ''' </summary>
     Public Shared Sub UniqueName(ByVal Child As DLG.Base.Object, ByVal TopLevel As Boolean)
         Dim ObjectParentControls As System.Windows.Forms.Control.ControlCollection
-        Dim NewName As String = Child.Name
+        Dim NewName As String = CType(Child, Control).Name
 
         'find parent
         If Child.Properties.IsFirstComponent Then
@@ -440,12 +448,12 @@ Public Class Instancer
         'make unique name
         UniqueName(NewName, ParentContains(ObjectParentControls, Child))
 
-        If Child.Name = Child.Text Then
-            Child.Text = NewName
+        If CType(Child, Control).Name = CType(Child, Control).Text Then
+            CType(Child, Control).Text = NewName
         End If
 
         'set new name
-        Child.Name = NewName
+        CType(Child, Control).Name = NewName
 
     End Sub
 

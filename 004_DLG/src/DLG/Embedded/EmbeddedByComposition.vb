@@ -66,7 +66,7 @@ Namespace DLG.Embedded
         ''' Lists the Name of every top-level definition whose Base equals TypeWanted; nested
         ''' definitions are left out. Returns an empty list when none match.
         ''' </summary>
-        Public Shared Function GetStandardValues(ByVal TypeWanted As BaseTypes.eBaseTypes) As ArrayList
+        Public Overloads Shared Function GetStandardValues(ByVal TypeWanted As BaseTypes.eBaseTypes) As ArrayList
             Dim output As New ArrayList()
             Dim s As String
             Dim Defs As Evvono.Collections.DefinitionDictionary = Instancer.Defs
@@ -101,6 +101,9 @@ Namespace DLG.Embedded
                 If (value Is Nothing) OrElse CType(value, String) = "" OrElse CType(value, String) = "(none)" Then
                     Return Nothing
                 End If
+                ' A default definition is written under its base type string (see ConvertTo), and
+                ' read back under its default name.
+                If BaseTypes.BaseTypeStr(CType(value, String)) IsNot Nothing Then value = BaseTypes.DefaultTypeStr(CType(value, String))
                 Dim d As Definition = Instancer.Defs(CType(value, String))
                 ' The wrapper class is found by name: "DLG.Embedded." plus the enum member name of
                 ' the definition's Base. For example, a VScrollbar definition yields
@@ -157,7 +160,7 @@ Namespace DLG.Embedded
         End Property
         Public ReadOnly Property PictureHighlight() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Highlight")
+                Return MyBase.GetPropVal(Obj, "Picture_High")
             End Get
         End Property
 
@@ -314,7 +317,7 @@ Namespace DLG.Embedded
         Protected Shared Function GetPropVal(ByVal bb As Definition, ByVal prop As String) As String
             If prop Is Nothing Then Return ""
             Dim val As PropertyValue = bb.Properties(prop)
-            If val.Value Is Nothing Then Return ""
+            If val Is Nothing OrElse val.Value Is Nothing Then Return ""
             Return CStr(val.Value)
         End Function
         ''' <summary>
@@ -373,7 +376,7 @@ Namespace DLG.Embedded
         End Property
         Public ReadOnly Property PictureHighlight() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Highlight")
+                Return MyBase.GetPropVal(Obj, "Picture_High")
             End Get
         End Property
 

@@ -1,0 +1,164 @@
+Imports DLG
+Imports DLG.Base
+Imports Evvono.ComponentModel
+Imports Evvono.ComponentModel.BaseTypes
+Imports Evvono.Drawing
+Imports Evvono.Windows.Forms
+
+''' <summary>
+''' The property jobs of the Dialog Resource tool: values edited on the selected controls, as the
+''' Properties window sets them, saved and read back.
+''' </summary>
+Public Class PropertyJobTests
+
+    <Fact>
+    Public Sub EditedValuesComeBackAfterSaveAndReload()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   Dim label As Label.ClassProperties = CType(d.Add(eBaseTypes.Label).Properties, Label.ClassProperties)
+                   label.Text_String = "Hello"
+                   label.Color_Normal = UIColor.FromRGB(10, 20, 30)
+                   label.CustomProperties = New Evvono.Collections.CustomPropertyCollection(New CustomProperty() {New CustomProperty("Key", "Value")})
+                   ResizeHandles.SelectObject(dialog)
+                   Dim list As ListBox.ClassProperties = CType(d.Add(eBaseTypes.ListBox).Properties, ListBox.ClassProperties)
+                   list.Lines = New String() {"one", "two"}
+                   ResizeHandles.SelectObject(dialog)
+                   Dim tabs As Tabbed.ClassProperties = CType(d.Add(eBaseTypes.Tabbed).Properties, Tabbed.ClassProperties)
+                   tabs.Tabs = 2
+                   Dim names As Entry() = {New Entry, New Entry}
+                   names(0).Text = "First"
+                   names(1).Text = "Second"
+                   tabs.TabNamesArray = names
+                   Dim labelName As String = label.Name, listName As String = list.Name, tabsName As String = tabs.Name
+                   ' The texts are string-table IDs; the string table itself is the String Table tool's file.
+                   Dim textID As Integer = label.Text, tabIDs As Integer() = names.Select(Function(e) e.ID).ToArray()
+                   Assert.Equal("Hello", STR.Tool.String(textID))
+                   Assert.NotEqual(tabIDs(0), tabIDs(1))
+                   d.Save()
+                   d.Close()
+
+                   Dim again As New Dialogs(d.Folder)
+                   Dim loaded As Control = CType(again.Open("Container1").Items(0), Control)
+                   label = CType(CType(loaded.Controls(labelName), Base.Object).Properties, Label.ClassProperties)
+                   Assert.Equal(textID, label.Text)
+                   Assert.True(UIColor.FromRGB(10, 20, 30).Equals(label.Color_Normal))
+                   Assert.Equal("Value", label.CustomProperties.ToArray().Single(Function(p) p.Name = "Key").Value)
+                   list = CType(CType(loaded.Controls(listName), Base.Object).Properties, ListBox.ClassProperties)
+                   Assert.Equal(New String() {"one", "two"}, list.Lines)
+                   tabs = CType(CType(loaded.Controls(tabsName), Base.Object).Properties, Tabbed.ClassProperties)
+                   Assert.Equal(tabIDs, tabs.TabNamesArray.Select(Function(e) e.ID).ToArray())
+                   again.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CutCopyPasteAndDeleteSelectedControlsThroughTheEditMenu()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   Dim edt As DLG.Editor = d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   Dim button As Base.Object = d.Add(eBaseTypes.Button)
+                   ResizeHandles.DeselectAll()
+                   Assert.False(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Copy))
+                   ResizeHandles.SelectObject(button)
+                   Assert.True(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Copy))
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Copy)
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Paste)
+                   Dim names As String() = CType(dialog, Control).Controls.OfType(Of Base.Object)().Select(Function(o) o.Properties.Name).OrderBy(Function(n) n).ToArray()
+                   Assert.Equal(New String() {"Button1", "Button2"}, names)
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Cut)
+                   Assert.Single(CType(dialog, Control).Controls.OfType(Of Base.Object)())
+                   ' The dialog itself can be deleted, not copied, and Delete asks first.
+                   ResizeHandles.SelectObject(dialog)
+                   Assert.False(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Copy))
+                   Assert.True(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Delete))
+                   Dim shown As New List(Of String)
+                   UI.Answer("No", shown)
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Delete)
+                   Assert.Single(shown)
+                   Assert.Equal(2, edt.Items.Length)
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheDialogsMenuAlignsSizesAndOrdersTheSelectedControls()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   Dim edt As DLG.Editor = d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   CType(dialog, Control).Size = New Size(400, 300)
+                   Dim a As Base.Object = d.Add(eBaseTypes.Label)
+                   a.Properties.LocationLeft = "16"
+                   ResizeHandles.SelectObject(dialog)
+                   Dim b As Base.Object = d.Add(eBaseTypes.Button)
+                   b.Properties.LocationLeft = "120"
+                   b.Properties.SizeWidth = "40"
+                   ResizeHandles.SelectObject(a)
+                   ResizeHandles.SelectObject(b, True)
+                   Click(edt.AdditionalMenu, "&Align", "Lefts")
+                   Click(edt.AdditionalMenu, "&Make Same Size", "&Width")
+                   ResizeHandles.DeselectAll()
+                   Assert.Equal(16, CType(b, Control).Left)
+                   Assert.Equal(CType(a, Control).Width, CType(b, Control).Width)
+                   ResizeHandles.SelectObject(a)
+                   Click(edt.AdditionalMenu, "&Order", "&Send to Back")
+                   ResizeHandles.DeselectAll()
+                   Assert.Equal(1, CType(dialog, Control).Controls.GetChildIndex(CType(a, Control)))
+                   d.Close()
+               End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Clicks the item of the menu's submenu.
+    ''' </summary>
+    Private Shared Sub Click(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal submenu As String, ByVal item As String)
+        For i As Integer = 0 To menu.MenuCommands.Count - 1
+            If menu.MenuCommands(i).Text = submenu Then
+                For j As Integer = 0 To menu.MenuCommands(i).MenuCommands.Count - 1
+                    If menu.MenuCommands(i).MenuCommands(j).Text = item Then
+                        GetType(Crownwood.DotNetMagic.Menus.MenuCommand).GetMethod("RaiseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu.MenuCommands(i).MenuCommands(j), New Object() {EventArgs.Empty})
+                        UI.Pump()
+                        Exit Sub
+                    End If
+                Next
+            End If
+        Next
+        Throw New ArgumentException(submenu & " > " & item)
+    End Sub
+
+    <Fact>
+    Public Sub OptionsTakeEffectAtOnceAndTheGridOptionsStayForTheNextStart()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   Dim edt As DLG.Editor = d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   Dim drawGrid As Boolean = GlobalOptions.DrawGrid
+                   Click(edt.AdditionalMenu, "&Options", "&Draw Grid")
+                   Assert.Equal(Not drawGrid, GlobalOptions.DrawGrid)
+                   ClickSub(edt.AdditionalMenu, "&Options", "&Grid Size", "16 x 16")
+                   Assert.Equal(New Size(16, 16), GlobalOptions.GridSize)
+                   ClickSub(edt.AdditionalMenu, "&Options", "&Workspace Dimensions", "640 x 480")
+                   Assert.Equal(New Size(640, 480), GlobalOptions.WorkspaceDimensions)
+                   Assert.Equal(New Size(660, 500), CType(dialog, Control).Parent.Size)
+                   GlobalOptions.Init()
+                   Assert.Equal(Not drawGrid, GlobalOptions.DrawGrid)
+                   Assert.Equal(New Size(16, 16), GlobalOptions.GridSize)
+                   ClickSub(edt.AdditionalMenu, "&Options", "&Grid Size", "8 x 8")
+                   Click(edt.AdditionalMenu, "&Options", "&Draw Grid")
+                   d.Close()
+               End Sub)
+    End Sub
+
+    Private Shared Sub ClickSub(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal submenu As String, ByVal item As String, ByVal subitem As String)
+        For i As Integer = 0 To menu.MenuCommands.Count - 1
+            If menu.MenuCommands(i).Text = submenu Then
+                Click(menu.MenuCommands(i), item, subitem)
+                Exit Sub
+            End If
+        Next
+    End Sub
+
+End Class
