@@ -454,6 +454,8 @@ Public Class MainFrame
 
     Private Sub Click_FileCloseMod(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Click_FileCloseAll(sender, e)
+        ' A cancelled close leaves the MOD open, saved as it was and with its tools initialised.
+        If _TabControl.ActiveLeaf.TabPages.Count > 0 Then Exit Sub
         Click_FileSaveMod(sender, e)
         If ModOpen Then
             Dim kvp As DictionaryEntry

@@ -42,6 +42,10 @@ Public Class MainFrameTests
         UI.ClickMenu(frame, "File", "Open MOD...")
     End Sub
 
+    Private Shared Function MainToolbar(ByVal frame As MainFrame) As ToolControl
+        Return frame.Controls.OfType(Of ToolControl)().First()
+    End Function
+
     Private Shared Function Workspace(ByVal frame As MainFrame) As Workspace
         Return UI.Find(Of Workspace)(frame)
     End Function
@@ -51,7 +55,7 @@ Public Class MainFrameTests
         UI.Run(Sub()
                    Dim frame As MainFrame = StartFrame()
                    Assert.Equal(New String() {"File", "Edit", "View", "Help"}, UI.Find(Of MenuStrip)(frame).Items.Cast(Of ToolStripItem)().Select(Function(i) i.Text.Replace("&", "")).ToArray())
-                   Assert.All(UI.Find(Of ToolControl)(frame).Commands.Cast(Of Crownwood.DotNetMagic.Controls.Command.CommandBase)(), Sub(c) Assert.False(c.Enabled))
+                   Assert.All(MainToolbar(frame).Commands.Cast(Of Crownwood.DotNetMagic.Controls.Command.CommandBase)(), Sub(c) Assert.False(c.Enabled))
                    Dim ws As Workspace = Workspace(frame)
                    Assert.True(ws.Visible)
                    Dim zone As Control = ws.Parent
@@ -127,20 +131,12 @@ Public Class MainFrameTests
     ''' Presses a button of the main toolbar with the mouse.
     ''' </summary>
     Private Shared Sub PressToolbar(ByVal frame As MainFrame, ByVal index As Integer)
-        Dim bar As ToolControl = UI.Find(Of ToolControl)(frame)
+        Dim bar As ToolControl = MainToolbar(frame)
         bar.Refresh()
-        Dim x As Integer = 0
-        Dim seen As Integer = -1
-        Dim last As CommandState = Nothing
-        ' The commands lie left to right in their order.
-        While seen < index
-            Dim state As CommandState = bar.CommandStateFromPoint(New Point(x, 5))
-            If state IsNot Nothing AndAlso state IsNot last Then
-                seen += 1
-                last = state
-            End If
-            x += 1
-        End While
+        ' The stand-in lays the commands out left to right when it paints.
+        Dim target As Object = bar.Commands(index)
+        Dim command As Reflection.PropertyInfo = GetType(CommandState).GetProperty("Command", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim last As CommandState = Enumerable.Range(0, bar.Width).Select(Function(x) bar.CommandStateFromPoint(New Point(x, bar.Height \ 2))).First(Function(c) c IsNot Nothing AndAlso command.GetValue(c) Is target)
         Dim at As Rectangle = last.DrawRect
         Dim center As New MouseEventArgs(MouseButtons.Left, 1, at.X + at.Width \ 2, at.Y + at.Height \ 2, 0)
         For Each handler As String In New String() {"OnMouseMove", "OnMouseDown", "OnMouseUp"}
@@ -183,6 +179,41 @@ Public Class MainFrameTests
     End Sub
 
     <Fact>
+    Public Sub CancelAtTheSavePromptKeepsTheModItsEditorAndTheWindow()
+        UI.Run(Sub()
+                   Dim gmi As String = Path.Combine(NewFolder(), "Delta.gmi")
+                   File.WriteAllText(gmi, "<MOD/>")
+                   Dim frame As MainFrame = StartFrame()
+                   OpenMod(frame, gmi)
+                   UI.ClickMenu(frame, "File", "New", "Dialog Resource")
+                   Dim pages As TabGroupLeaf = UI.Find(Of TabbedGroups)(frame).ActiveLeaf
+                   Assert.Equal(1, pages.TabPages.Count)
+
+                   Dim asked As New List(Of String)
+                   Dim answer As Action(Of String) = Sub(button) UI.WhenShown(Sub(box)
+                                                                                  asked.Add(box.Text)
+                                                                                  UI.Press(box, button)
+                                                                              End Sub)
+                   answer("Cancel")
+                   UI.ClickMenu(frame, "File", "Close MOD")
+                   answer("Cancel")
+                   frame.Close()
+                   UI.Pump()
+                   Assert.Equal(New String() {"Save changes", "Save changes"}, asked.ToArray())
+                   Assert.False(frame.IsDisposed)
+                   Assert.Equal(1, pages.TabPages.Count)
+                   Assert.Equal("Delta", Workspace(frame).Nodes(0).Text)
+                   Assert.True(UI.MenuItem(frame, "File", "Save MOD").Enabled)
+
+                   answer("No")
+                   UI.ClickMenu(frame, "File", "Close MOD")
+                   Assert.Equal(0, pages.TabPages.Count)
+                   Assert.Equal(0, Workspace(frame).Nodes.Count)
+                   frame.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AMalformedModFileLoadsAsAnEmptyMod()
         UI.Run(Sub()
                    Dim gmi As String = Path.Combine(NewFolder(), "Broken.gmi")
@@ -207,11 +238,12 @@ Public Class MainFrameTests
                    UI.ClickMenu(frame, "View", "Zoom")
                    Assert.True(UI.Find(Of Zoom)(frame).Visible)
                    UI.ClickMenu(frame, "View", "Toolbar")
-                   Assert.False(UI.Find(Of ToolControl)(frame).Visible)
+                   Assert.False(MainToolbar(frame).Visible)
                    UI.ClickMenu(frame, "View", "Lock positions")
                    frame.Close()
-
-                   frame = StartFrame(keepLayout:=True)
+               End Sub)
+        UI.Run(Sub()
+                   Dim frame As MainFrame = StartFrame(keepLayout:=True)
                    Assert.True(UI.MenuItem(frame, "View", "Lock positions").Checked)
                    Assert.True(UI.MenuItem(frame, "View", "Zoom").Checked)
                    Assert.False(UI.MenuItem(frame, "View", "Workspace").Checked)

@@ -1,44 +1,41 @@
-Imports System.Collections.Concurrent
-Imports System.Runtime.ExceptionServices
 Imports System.Threading
 
 ''' <summary>
-''' Windows Forms under Mono pumps a window's messages on the thread that made it, and the tools keep
-''' their windows from one test to the next, so every test runs its steps on this one thread. Modal
-''' dialogs are answered as a user would, by a timer that runs inside their message loop.
+''' Each test is a start of the program: its steps run in an application domain of their own, with
+''' the tools and the main window made afresh, on a thread of that domain. Modal dialogs are
+''' answered as a user would, by a timer that runs inside their message loop.
 ''' </summary>
 Public Module UI
 
-    Private ReadOnly Work As New BlockingCollection(Of Action)
-    Private ReadOnly Worker As Thread = StartWorker()
+    Private Class Start
+        Inherits MarshalByRefObject
 
-    Private Function StartWorker() As Thread
-        ' The layouts and settings the tests write go to a folder of their own.
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", IO.Path.Combine(IO.Path.GetTempPath(), "gleditor-tests-config"))
-        Dim t As New Thread(Sub()
-                                For Each a As Action In Work.GetConsumingEnumerable()
-                                    a()
-                                Next
-                            End Sub)
-        t.IsBackground = True
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        Return t
-    End Function
+        Public Function Run(ByVal body As Action) As String
+            Dim failure As String = Nothing
+            Dim t As New Thread(Sub()
+                                    Try
+                                        body()
+                                    Catch ex As Exception
+                                        failure = ex.ToString()
+                                    End Try
+                                End Sub)
+            t.SetApartmentState(ApartmentState.STA)
+            t.Start()
+            t.Join()
+            Return failure
+        End Function
+    End Class
 
     Public Sub Run(ByVal body As Action)
-        Dim failure As ExceptionDispatchInfo = Nothing
-        Dim done As New ManualResetEventSlim
-        Work.Add(Sub()
-                     Try
-                         body()
-                     Catch ex As Exception
-                         failure = ExceptionDispatchInfo.Capture(ex)
-                     End Try
-                     done.Set()
-                 End Sub)
-        done.Wait()
-        If failure IsNot Nothing Then failure.Throw()
+        ' The layouts and settings the tests write go to a folder of their own.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", IO.Path.Combine(IO.Path.GetTempPath(), "gleditor-tests-config"))
+        Dim domain As AppDomain = AppDomain.CreateDomain("GLEditor", Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory})
+        Try
+            Dim failure As String = CType(domain.CreateInstanceAndUnwrap(GetType(Start).Assembly.FullName, GetType(Start).FullName), Start).Run(body)
+            If failure IsNot Nothing Then Throw New Xunit.Sdk.XunitException(failure)
+        Finally
+            AppDomain.Unload(domain)
+        End Try
     End Sub
 
     ''' <summary>
