@@ -19,6 +19,28 @@ Namespace DB
         Private _Indices As Collections.DataIndexCollection
         Friend WithEvents _DataTable As DataTable
 
+        ''' <summary>
+        ''' Opens the table Title of Database, or a new empty one when the database has no such table.
+        ''' </summary>
+        Public Sub New(ByVal Tool As Tool, ByVal Database As GAuthoring, ByVal Title As String)
+            MyBase.New(Tool)
+            InitializeComponent()
+            _database = Database
+            Dim Table As DataTable
+            Try
+                Table = Database.Table(Title, AddressOf Tool.OnLoadProgress)
+                _Indices = Database.Indices(Title)
+                _Saved = True
+            Catch ex As Evvono.Data.DataException
+                Table = New DataTable(Title)
+                _Indices = New Collections.DataIndexCollection
+            End Try
+            _Title = Title
+            CreateTableMenu()
+            _DataTable = Table
+            _DataGrid.DataSource = _DataTable
+        End Sub
+
         Public Sub CreateTableMenu()
             _TableMenu = New Evvono.Windows.Forms.MenuCommand("Table", Nothing)
             With _TableMenu.MenuCommands
@@ -89,6 +111,7 @@ Namespace DB
                         _database.Save(_DataTable, CType(Lst.ToArray(GetType(DataIndex)), DataIndex()))
                         _Saved = True
                         NeedRefresh()
+                        Return True
                     Catch ex As Evvono.Data.DataException
                         Select Case ex.ErrorState
                             Case Evvono.Data.DBError.DBInvalidField
@@ -129,7 +152,8 @@ Namespace DB
                     Return Not _SomethingSelected
                 Case Tool.Action.Paste
                     ' Paste is offered only when the clipboard holds string data.
-                    Return Clipboard.GetDataObject.GetDataPresent(DataFormats.StringFormat)
+                    Dim Data As IDataObject = Clipboard.GetDataObject
+                    Return Data IsNot Nothing AndAlso Data.GetDataPresent(DataFormats.StringFormat)
             End Select
             Return False
         End Function
@@ -176,12 +200,16 @@ Namespace DB
             For Each SC In SCC
                 ' Only columns flagged New are added. Existing entries still go through
                 ' ToDataColumn, but its result is not added to the table.
-                If SC.New Then
+                If SC.[New] Then
                     _DataTable.Columns.Add(SC.ToDataColumn())
                 Else
                     SC.ToDataColumn()
                 End If
             Next
+
+            ' The grid builds its column styles when it is bound, so it is bound again to show new columns.
+            _DataGrid.DataSource = Nothing
+            _DataGrid.DataSource = _DataTable
 
             ' Set unconditionally, so the table reads as unsaved even if the schema editor was
             ' closed without changes.
@@ -263,13 +291,12 @@ Namespace DB
             ' text.
             If (keyData And Keys.Control) = Keys.Control Then
                 If (keyData And Keys.KeyCode) = Keys.Delete Then
-                    ' The grid's current row index is used directly as the position in
-                    ' _DataTable.Rows. Returning True consumes the key so the grid does not also
-                    ' handle it.
-                    _DataTable.Rows(_DataGrid.CurrentRowIndex).Item(_DataGrid.CurrentCell.ColumnNumber) = DBNull.Value
+                    ' The grid shows the rows of the table's default view, in its sort order.
+                    ' Returning True consumes the key so the grid does not also handle it.
+                    _DataTable.DefaultView(_DataGrid.CurrentRowIndex).Row.Item(_DataGrid.CurrentCell.ColumnNumber) = DBNull.Value
                     Return True
                 ElseIf (keyData And Keys.KeyCode) = Keys.Back Then
-                    _DataTable.Rows(_DataGrid.CurrentRowIndex).Item(_DataGrid.CurrentCell.ColumnNumber) = DBNull.Value
+                    _DataTable.DefaultView(_DataGrid.CurrentRowIndex).Row.Item(_DataGrid.CurrentCell.ColumnNumber) = DBNull.Value
                     Return True
                 End If
             End If
@@ -396,6 +423,10 @@ Namespace DB
             End Get
         End Property
 
+        Friend Sub OnLoadProgress(ByVal ProgressText As String, ByVal Progress As Single)
+            InvokeLoadProgress(ProgressText, Progress)
+        End Sub
+
         Private Sub OnEditorClosed(ByVal edt As Evvono.Interfaces.IEditor)
             Editors.Remove(edt)
         End Sub
@@ -420,8 +451,8 @@ Tryagain:
                 v = False
             End If
             ' Editors covers tables opened for creation but not yet saved. ExistingTables is a
-            ' snapshot taken once, before the first prompt.
-            If Editors.Contains(tName) Or ExistingTables.Contains(tName) Then
+            ' snapshot taken once, before the first prompt, of names the database keeps in upper case.
+            If Editors.Contains(tName) Or ExistingTables.Contains(tName.ToUpper) Then
                 MessageBox.Show("A table already have this name. Please chose another name", "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 v = False
             End If
@@ -493,7 +524,7 @@ Namespace Evvono.Windows.Forms
             Dim DC As DataColumn, dgc As DataGridColumnStyle
             For Each DC In CType(Me.DataSource, DataTable).Columns
                 If DC.DataType Is GetType(Char()) Then
-                    dgc = New DataGridFixedTextBoxColumn(DC.MaxLength * (-1))
+                    dgc = New DataGridFixedTextBoxColumn(CInt(DC.ExtendedProperties("Length")))
                 ElseIf DC.DataType Is GetType(UInteger) Then
                     dgc = New DataGridStringTableEntryTextBoxColumn()
                 Else

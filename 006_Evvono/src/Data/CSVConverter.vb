@@ -39,10 +39,10 @@ Public Class CSVConverter
           Dim TypeName As String = o.GetType().Name
           If TypeName = GetType(String).Name OrElse TypeName = GetType(Char()).Name Then
             Line.Append("""")
-            Line.Append(o.ToString())
+            Line.Append(If(TypeOf o Is Char(), New String(CType(o, Char())), o.ToString()))
             Line.Append("""")
           ElseIf TypeName = GetType(Date).Name Then
-            Line.Append(CType(o, Date).ToString("yyyy-MM-dd hh:mm:ss"))
+            Line.Append(CType(o, Date).ToString("yyyy-MM-dd HH:mm:ss"))
           Else
             Dim str As String = o.ToString()
             ' Any comma in a number, such as a decimal comma, becomes a dot so it cannot be read
@@ -73,14 +73,16 @@ Public Class CSVConverter
   ''' <param name="Row">The row to fill</param>
   ''' <param name="Position">Position of the next cell to fill in (incremented after placing Value)</param>
   ''' <param name="Value">The string to be converted and placed in the cell. RESET to empty after the call</param>
-  ''' <param name="IsString">Whether or not the cell may contain a string. If FALSE, Value is converted automatically</param>
+  ''' <param name="IsString">Whether or not the cell may contain a string. If FALSE, Value is converted automatically. RESET to FALSE after the call</param>
   ''' <param name="ExcelFormat">TRUE = delimited line uses , as pseudo-decimal separator (Excel's default format),
   ''' FALSE = data uses , as delimiter, . as decimal separator (which usually can't be introduced in a cell's value).
   ''' The behaviour is the same as in an european and US version of Excel respectively</param>
   ''' --------------------------------------------------------------------------------
-  Private Shared Sub FillRow(ByVal Row As DataRow, ByRef Position As Integer, ByRef Value As StringBuilder, ByVal IsString As Boolean, ByVal ExcelFormat As Boolean)
-    ' Quoted fields are stored as raw text, whatever the column type.
-    If IsString Then
+  Private Shared Sub FillRow(ByVal Row As DataRow, ByRef Position As Integer, ByRef Value As StringBuilder, ByRef IsString As Boolean, ByVal ExcelFormat As Boolean)
+    ' Quoted fields are stored as raw text, whatever the column type but Char(). An empty unquoted
+    ' field, as a null cell is written, leaves the cell null.
+    If Value.Length = 0 And Not IsString Then
+    ElseIf IsString And Not Row.Table.Columns(Position).DataType Is GetType(Char()) Then
       Row(Position) = Value.ToString()
     Else
       Select Case Row.Table.Columns(Position).DataType.Name
@@ -90,9 +92,9 @@ Public Class CSVConverter
           Row(Position) = Value.ToString()
 
         Case GetType(Char()).Name
-          ' Char() columns keep a negative MaxLength, so it is negated before comparing.
-          If -Row.Table.Columns(Position).MaxLength < Value.Length Then Throw New ArgumentException()
-          Row(Position) = Value.ToString()
+          ' Char() columns keep their length in ExtendedProperties("Length").
+          If CInt(Row.Table.Columns(Position).ExtendedProperties("Length")) < Value.Length Then Throw New ArgumentException()
+          Row(Position) = Value.ToString().ToCharArray()
 
         Case GetType(Date).Name
           Row(Position) = CDate(Value.ToString())
@@ -106,11 +108,13 @@ Public Class CSVConverter
           End If
 
           Select Case Row.Table.Columns(Position).DataType.Name
-            ' Short and Integer conversion throws on empty or non-numeric text. Single, Double and
-            ' Decimal go through Val, which reads the leading number and gives 0 for empty text.
+            ' Short, Integer and UInteger conversion throws on non-numeric text. Single, Double and
+            ' Decimal go through Val, which reads the leading number.
             ' Columns of other types are left unset.
             Case GetType(Short).Name
               Row(Position) = CType(Value.ToString(), Short)
+            Case GetType(UInteger).Name
+              Row(Position) = CType(Value.ToString(), UInteger)
             Case GetType(Integer).Name
               Row(Position) = CType(Value.ToString(), Integer)
             Case GetType(Single).Name
@@ -126,6 +130,7 @@ Public Class CSVConverter
 
     ' The caller relies on this reset and advance to start the next field.
     Value = New StringBuilder
+    IsString = False
     Position += 1
   End Sub
 

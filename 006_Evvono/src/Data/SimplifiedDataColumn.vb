@@ -24,9 +24,13 @@ Public Class SimplifiedDataColumn
     Column.Caption = _name
     Column.DataType = _type
     Column.MaxLength = -1  ' Avoiding a System.ArgumentException if we're switching from a string to a different type
-    ' For Char() columns the stored length is negative (see Length), and that negative value is
-    ' written as MaxLength; CSV import negates it back.
-    Column.MaxLength = _length
+    ' For Char() columns the stored length is negative (see Length). A Char() column takes no
+    ' MaxLength, so its length goes into ExtendedProperties("Length"), where the database reads it.
+    If _type Is GetType(Char()) Then
+      Column.ExtendedProperties("Length") = -_length
+    Else
+      Column.MaxLength = _length
+    End If
     Column.AllowDBNull = _allownull
 
     Return Column
@@ -54,6 +58,7 @@ Public Class SimplifiedDataColumn
     _allownull = Column.AllowDBNull
     _type = Column.DataType
     _length = Column.MaxLength
+    If _type Is GetType(Char()) Then _length = -CInt(Column.ExtendedProperties("Length"))
     _isnew = False
   End Sub
 

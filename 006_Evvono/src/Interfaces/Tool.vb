@@ -84,5 +84,9 @@ Public MustInherit Class Tool
         RaiseEvent RequireEditorClose(Me, edt)
     End Sub
 
+    Protected Sub InvokeLoadProgress(ByVal ProcessText As String, ByVal progress As Single)
+        RaiseEvent LoadProgress(ProcessText, progress)
+    End Sub
+
 End Class
 End Namespace

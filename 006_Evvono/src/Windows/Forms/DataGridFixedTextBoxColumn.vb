@@ -51,6 +51,20 @@ Public Class DataGridFixedTextBoxColumn : Inherits DataGridTextBoxColumn
     Protected Overrides Sub Edit(ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal bounds As Rectangle, ByVal [readOnly] As Boolean, ByVal instantText As String, ByVal cellIsVisible As Boolean)
         MyBase.Edit(source, rowNum, bounds, [readOnly], instantText, cellIsVisible)
     End Sub
+
+    ''' <summary>
+    ''' The Char() values are shown and edited as text.
+    ''' </summary>
+    Protected Overrides Function GetColumnValueAtRow(ByVal source As CurrencyManager, ByVal rowNum As Integer) As Object
+        Dim value As Object = MyBase.GetColumnValueAtRow(source, rowNum)
+        If TypeOf value Is Char() Then Return New String(CType(value, Char()))
+        Return value
+    End Function
+
+    Protected Overrides Sub SetColumnValueAtRow(ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal value As Object)
+        If TypeOf value Is String Then value = CStr(value).ToCharArray()
+        MyBase.SetColumnValueAtRow(source, rowNum, value)
+    End Sub
 End Class
 
 Public Class DataGrid

@@ -9,10 +9,15 @@ namespace Evvono.ComponentModel.Design {
     {
 
         #region Public methods
-        /// <summary>
-        /// Adds no conversions of its own, so TypeConverter's default behaviour applies.
-        /// </summary>
         public ColumnConverter() {
+        }
+
+        /// <summary>
+        /// Shows the columns as "A, B".
+        /// </summary>
+        public override object ConvertTo(ITypeDescriptorContext context, System.Globalization.CultureInfo culture, object value, Type destinationType) {
+            if (destinationType == typeof(string) && value is string[]) return string.Join(", ", (string[])value);
+            return base.ConvertTo(context, culture, value, destinationType);
         }
         #endregion
     }

@@ -44,6 +44,25 @@ namespace Evvono.ComponentModel.Design {
             return false;
         }
 
+        /// <summary>
+        /// Drops down the columns: those of the index first, checked and in their order, then the
+        /// other AvailableColumns. Gives back the checked names in the order of the list.
+        /// </summary>
+        public override object EditValue(ITypeDescriptorContext context, IServiceProvider provider, object value)
+        {
+            IWindowsFormsEditorService service = provider == null ? null : (IWindowsFormsEditorService)provider.GetService(typeof(IWindowsFormsEditorService));
+            if (service == null || _AvailableColumns == null) return value;
+            string[] columns = value as string[] ?? new string[0];
+            ColumnSelectorForm form = new ColumnSelectorForm();
+            foreach (string column in columns) form.ColumnList.Items.Add(column, true);
+            foreach (DataColumn column in _AvailableColumns)
+                if (Array.IndexOf(columns, column.ColumnName) < 0) form.ColumnList.Items.Add(column.ColumnName, false);
+            service.DropDownControl(form);
+            columns = new string[form.ColumnList.CheckedItems.Count];
+            form.ColumnList.CheckedItems.CopyTo(columns, 0);
+            return columns;
+        }
+
         #endregion
     }
 }
