@@ -8,7 +8,7 @@ Friend Class Tools
     Public Shared ReadOnly Tools As New Specialized.ListDictionary
 
     Shared Sub New()
-        For Each tool As Evvono.Interfaces.Tool In New Evvono.Interfaces.Tool() {New STR.Tool}
+        For Each tool As Evvono.Interfaces.Tool In New Evvono.Interfaces.Tool() {New STR.Tool, New DB.Tool}
             Tools.Add(tool.ToolName, tool)
         Next
     End Sub
