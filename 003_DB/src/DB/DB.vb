@@ -95,9 +95,15 @@ Namespace DB
                     For i = 0 To _DataTable.Rows.Count
                         _DataGrid.Select(i)
                     Next
+                    ' Selecting rows from code raises no SelectionChanged, so the grid is asked to test it.
+                    _DataGrid.TestSelection()
 
                 Case Tool.Action.Save
                     'Saves the database
+                    ' The cell and the row being typed are committed first, as the grid does when it
+                    ' loses focus.
+                    If _DataTable.Columns.Count > 0 Then _DataGrid.EndEdit(_DataGrid.TableStyles(0).GridColumnStyles(_DataGrid.CurrentCell.ColumnNumber), _DataGrid.CurrentRowIndex, False)
+                    _DataGrid.BindingContext(_DataTable).EndCurrentEdit()
                     _DataTable.AcceptChanges()
                     Try
                         Dim dbi As DataIndex
