@@ -1,0 +1,175 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Xml
+
+''' <summary>
+''' A MOD folder of the test's own with a table in its database, the String Table and Database Table
+''' tools started on it as the program does, and the editors they hand out shown in a window.
+''' </summary>
+Public Module [Mod]
+
+    ''' <summary>
+    ''' A new MOD folder, written as the program passes it to the tools: ending with "\".
+    ''' </summary>
+    Public Function NewFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "db-test-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir & "\"
+    End Function
+
+    ''' <summary>
+    ''' ITEMS: CODE CHAR(4) NOT NULL, ID, NAME VARCHAR(20), PRICE and a string-table entry TEXTID.
+    ''' </summary>
+    Public Function Items() As DataTable
+        Dim t As New DataTable("ITEMS")
+        t.Columns.Add("CODE", GetType(Char())).ExtendedProperties("Length") = 4
+        t.Columns("CODE").AllowDBNull = False
+        t.Columns.Add("ID", GetType(Integer))
+        t.Columns.Add("NAME", GetType(String)).MaxLength = 20
+        t.Columns.Add("PRICE", GetType(Decimal))
+        t.Columns.Add("TEXTID", GetType(UInteger))
+        t.Rows.Add("SWRD".ToCharArray(), 1, "Sword", 12.75D, 42UI)
+        t.Rows.Add("AXE ".ToCharArray(), 2, DBNull.Value, DBNull.Value, DBNull.Value)
+        Return t
+    End Function
+
+    ''' <summary>
+    ''' A new MOD folder whose database holds ITEMS.
+    ''' </summary>
+    Public Function ItemsMod() As String
+        Dim dir As String = NewFolder()
+        Dim db As GAuthoring = GAuthoring.Create(dir & "database.gdb")
+        db.Save(Items(), New DataIndex() {})
+        db.__dtor()
+        Return dir
+    End Function
+
+    ''' <summary>
+    ''' Starts the String Table tool, then the Database Table tool, on Basedir; DBTool is the TOOL
+    ''' element the MOD file gives the latter.
+    ''' </summary>
+    Public Function StartTools(ByVal Basedir As String, Optional ByVal DBTool As String = "<TOOL/>") As DB.Tool
+        Dim xml As New XmlDocument
+        xml.LoadXml("<TOOL><DefaultLanguage>english</DefaultLanguage></TOOL>")
+        Assert.True(New STR.Tool().Init(Basedir, xml.DocumentElement, 16))
+        xml.LoadXml(DBTool)
+        Dim t As New DB.Tool
+        Assert.True(t.Init(Basedir, xml.DocumentElement, 14))
+        Return t
+    End Function
+
+    Public Function Names(ByVal t As DB.Tool) As String()
+        Return t.ToolNode.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray()
+    End Function
+
+    Public Function Node(ByVal t As DB.Tool, ByVal name As String) As Evvono.Windows.Forms.TreeNode
+        Return t.ToolNode.Nodes.Cast(Of Evvono.Windows.Forms.TreeNode)().First(Function(n) n.Text = name)
+    End Function
+
+    ''' <summary>
+    ''' Runs act, then shows in a window the editor the tool hands out meanwhile.
+    ''' </summary>
+    Public Function Capture(ByVal t As DB.Tool, ByVal act As Action) As DB.Editor
+        Dim edt As DB.Editor = Nothing
+        Dim take As Evvono.Interfaces.Tool.NewEditorCreatedEventHandler = Sub(tl, e) edt = CType(e, DB.Editor)
+        AddHandler t.NewEditorCreated, take
+        act()
+        RemoveHandler t.NewEditorCreated, take
+        Dim f As New Form With {.Size = New Size(800, 600)}
+        edt.Dock = DockStyle.Fill
+        f.Controls.Add(edt)
+        f.Show()
+        UI.Pump()
+        Return edt
+    End Function
+
+    ''' <summary>
+    ''' Double-clicks the table's Workspace node.
+    ''' </summary>
+    Public Function OpenTable(ByVal t As DB.Tool, ByVal name As String) As DB.Editor
+        Return Capture(t, Sub() Node(t, name).InvokeDoubleClick(Nothing, EventArgs.Empty))
+    End Function
+
+    ''' <summary>
+    ''' Closes the editor's window as the program closes its tab.
+    ''' </summary>
+    Public Sub CloseEditor(ByVal edt As DB.Editor)
+        Dim f As Form = edt.FindForm()
+        edt.NotifyClosed()
+        f.Controls.Remove(edt)
+        f.Dispose()
+    End Sub
+
+    Public Function GridOf(ByVal edt As DB.Editor) As DataGrid
+        Return UI.Find(Of DataGrid)(edt, "_DataGrid")
+    End Function
+
+    Public Function TableOf(ByVal edt As DB.Editor) As DataTable
+        Return CType(GridOf(edt).DataSource, DataTable)
+    End Function
+
+    ''' <summary>
+    ''' Clicks a command of the editor's Table menu, as the menu bar does.
+    ''' </summary>
+    Public Sub Click(ByVal edt As DB.Editor, ByVal text As String)
+        Click(edt.AdditionalMenu.MenuCommands(text))
+    End Sub
+
+    Public Sub Click(ByVal cmd As Crownwood.DotNetMagic.Menus.MenuCommand)
+        GetType(Crownwood.DotNetMagic.Menus.MenuCommand).GetMethod("RaiseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(cmd, New Object() {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Hands each modal form that shows from now on, in turn, to the next of steps; titles gets
+    ''' their titles.
+    ''' </summary>
+    Public Sub Answers(ByVal titles As List(Of String), ByVal ParamArray steps() As Action(Of Form))
+        Dim shown As Form = Nothing
+        Dim i As Integer = 0
+        Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               If shown IsNot Nothing AndAlso shown.Visible Then Exit Sub
+                               For Each f As Form In Application.OpenForms
+                                   If f.Visible AndAlso f.Modal Then
+                                       shown = f
+                                       titles.Add(f.Text)
+                                       i += 1
+                                       If i = steps.Length Then t.Stop()
+                                       steps(i - 1)(f)
+                                       Exit Sub
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+
+    Public Function Press(ByVal button As String) As Action(Of Form)
+        Return Sub(f) UI.Find(Of Button)(f, button).PerformClick()
+    End Function
+
+    ''' <summary>
+    ''' Types text in the name prompt and presses Ok.
+    ''' </summary>
+    Public Function Typed(ByVal text As String) As Action(Of Form)
+        Return Sub(f)
+                   UI.Find(Of TextBox)(f, "TxtValue").Text = text
+                   UI.Find(Of Button)(f, "BtnOk").PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>
+    ''' The item the collection editor's Add button gives.
+    ''' </summary>
+    Public Function Added(ByVal f As Form) As Object
+        UI.Find(Of Button)(f, "BtnAdd").PerformClick()
+        Return UI.Find(Of ListBox)(f, "MembersList").SelectedItem
+    End Function
+
+    ''' <summary>
+    ''' Presses Ctrl and key in the editor.
+    ''' </summary>
+    Public Sub CtrlKey(ByVal edt As DB.Editor, ByVal key As Keys)
+        GetType(DB.Editor).GetMethod("ProcessCmdKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(edt, New Object() {New Message, Keys.Control Or key})
+    End Sub
+
+End Module
