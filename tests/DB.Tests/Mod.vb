@@ -49,6 +49,15 @@ Public Module [Mod]
     ''' element the MOD file gives the latter.
     ''' </summary>
     Public Function StartTools(ByVal Basedir As String, Optional ByVal DBTool As String = "<TOOL/>") As DB.Tool
+        ' What a failed test left open goes first.
+        If Answering IsNot Nothing Then Answering.Stop()
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            f.Dispose()
+        Next
+        If Watchdog Is Nothing Then
+            Watchdog = New System.Windows.Forms.Timer With {.Interval = 2000}
+            Watchdog.Start()
+        End If
         Dim xml As New XmlDocument
         xml.LoadXml("<TOOL><DefaultLanguage>english</DefaultLanguage></TOOL>")
         Assert.True(New STR.Tool().Init(Basedir, xml.DocumentElement, 16))
@@ -127,6 +136,7 @@ Public Module [Mod]
         Dim shown As Form = Nothing
         Dim i As Integer = 0
         Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
+        Answering = t
         AddHandler t.Tick, Sub()
                                If shown IsNot Nothing AndAlso shown.Visible Then Exit Sub
                                For Each f As Form In Application.OpenForms
@@ -135,12 +145,36 @@ Public Module [Mod]
                                        titles.Add(f.Text)
                                        i += 1
                                        If i = steps.Length Then t.Stop()
-                                       steps(i - 1)(f)
+                                       ' A failing step is noted among the titles, and its form closed, rather
+                                       ' than thrown through the form's modal loop.
+                                       Try
+                                           steps(i - 1)(f)
+                                       Catch ex As Exception
+                                           titles.Add(ex.Message)
+                                           f.DialogResult = DialogResult.Cancel
+                                       End Try
                                        Exit Sub
                                    End If
                                Next
                            End Sub
         t.Start()
+    End Sub
+
+    ''' <summary>
+    ''' The steps of the last Answers, stopped when the next test starts its tools.
+    ''' </summary>
+    Private Answering As System.Windows.Forms.Timer
+
+    ''' <summary>
+    ''' Closes a modal form that no step answers, so that its test fails instead of waiting forever.
+    ''' </summary>
+    Private WithEvents Watchdog As System.Windows.Forms.Timer
+    Private Waiting As Form
+
+    Private Sub Watchdog_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watchdog.Tick
+        Dim modal As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal)
+        If modal IsNot Nothing AndAlso modal Is Waiting Then modal.DialogResult = DialogResult.Cancel
+        Waiting = modal
     End Sub
 
     Public Function Press(ByVal button As String) As Action(Of Form)
