@@ -74,8 +74,11 @@ Public Class JobTests
                    Dim code As DataGridTextBoxColumn = CType(grid.TableStyles(0).GridColumnStyles(0), DataGridTextBoxColumn)
                    Assert.Equal("SWRD", code.TextBox.Text)
                    code.TextBox.Text = "MACE"
-                   grid.EndEdit(code, 0, False)
-                   table.Rows.Add("BOW ".ToCharArray(), 3, "Bow", 7.5D, 7UI)
+                   ' A new row, typed cell after cell; Save takes the cell being typed too.
+                   For Each cell As Object() In New Object()() {New Object() {0, "BOW "}, New Object() {1, "3"}, New Object() {2, "Bow"}}
+                       grid.CurrentCell = New DataGridCell(2, CInt(cell(0)))
+                       CType(grid.TableStyles(0).GridColumnStyles(CInt(cell(0))), DataGridTextBoxColumn).TextBox.Text = CStr(cell(1))
+                   Next
                    Assert.False(edt.Saved)
                    Assert.True(edt.DoAction(Action.Save))
                    Assert.True(edt.Saved)
@@ -84,7 +87,8 @@ Public Class JobTests
                    Dim back As DataTable = TableOf(OpenTable(StartTools(dir), "ITEMS"))
                    Assert.Equal(table.Columns.Cast(Of DataColumn)().Select(Function(c) c.DataType), back.Columns.Cast(Of DataColumn)().Select(Function(c) c.DataType))
                    Assert.Equal(table.Rows.Cast(Of DataRow)().Select(Function(r) r.ItemArray), back.Rows.Cast(Of DataRow)().Select(Function(r) r.ItemArray))
-                   Assert.Equal("MACE".ToCharArray(), back.Rows(0)("CODE"))
+                   Assert.Equal(New Object() {"MACE".ToCharArray(), "BOW ".ToCharArray()}, New Object() {back.Rows(0)("CODE"), back.Rows(2)("CODE")})
+                   Assert.Equal("Bow", back.Rows(2)("NAME"))
                End Sub)
     End Sub
 
