@@ -109,6 +109,15 @@ Public Module [Mod]
         f.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' Closes the editor and the MOD, opens the MOD again and gives ITEMS as it comes back.
+    ''' </summary>
+    Public Function Reopened(ByVal Basedir As String, ByVal t As DB.Tool, ByVal edt As DB.Editor) As DataTable
+        CloseEditor(edt)
+        t.UnInit()
+        Return TableOf(OpenTable(StartTools(Basedir), "ITEMS"))
+    End Function
+
     Public Function GridOf(ByVal edt As DB.Editor) As DataGrid
         Return UI.Find(Of DataGrid)(edt, "_DataGrid")
     End Function
