@@ -9,7 +9,7 @@ Public Class MainFrameTests
     ''' <summary>
     ''' The tools of the registry, in its order.
     ''' </summary>
-    Private Shared ReadOnly ToolNames() As String = {"String Table", "Images Resources", "Dialog Resource"}
+    Private Shared ReadOnly ToolNames() As String = {"String Table", "Images Resources", "Database Table", "Dialog Resource"}
 
     Private Shared ReadOnly Property LayoutFile() As String
         Get
