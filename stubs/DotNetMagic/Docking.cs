@@ -282,6 +282,11 @@ namespace Crownwood.DotNetMagic.Docking
             Extent = Vertical ? 200 : 150;
         }
 
+        /// <summary>The form's font scaling leaves the zone alone: its size is the one the user gave it.</summary>
+        protected override void ScaleControl(SizeF factor, BoundsSpecified specified) { }
+
+        protected override void ScaleCore(float dx, float dy) { }
+
         /// <summary>True for a column of windows (left and right edges).</summary>
         internal bool Vertical => Dock == DockStyle.Left || Dock == DockStyle.Right;
 

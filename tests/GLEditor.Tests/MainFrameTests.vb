@@ -243,9 +243,16 @@ Public Class MainFrameTests
                    frame.Close()
                End Sub)
         UI.Run(Sub()
+                   Dim layout As New XmlDocument
+                   layout.Load(LayoutFile)
                    Dim frame As MainFrame = StartFrame(keepLayout:=True)
                    Assert.True(UI.MenuItem(frame, "View", "Lock positions").Checked)
                    Assert.True(UI.MenuItem(frame, "View", "Zoom").Checked)
+                   Dim zoom As Control = UI.Find(Of Zoom)(frame)
+                   While Not TypeOf zoom Is Zone
+                       zoom = zoom.Parent
+                   End While
+                   Assert.Equal(layout.SelectSingleNode("//Zone[@Edge='Right']/@Size").Value, zoom.Width.ToString())
                    Assert.False(UI.MenuItem(frame, "View", "Workspace").Checked)
                    frame.Close()
                End Sub)
