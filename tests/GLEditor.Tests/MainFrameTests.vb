@@ -63,6 +63,8 @@ Public Class MainFrameTests
                        zone = zone.Parent
                    End While
                    Assert.Equal(DockStyle.Right, zone.Dock)
+                   ' The Dialog tool's toolbars share one window, docked left.
+                   Assert.Equal(DockStyle.Left, UI.Find(Of WindowContent)(frame, Function(w) w.Text = "Dialogs").ParentZone.Dock)
                    frame.Close()
                End Sub)
     End Sub
