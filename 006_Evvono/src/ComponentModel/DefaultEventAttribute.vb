@@ -6,10 +6,11 @@ Namespace ComponentModel
 
         ''' <summary>
         ''' Indexed by eCategories, so the order must match the enum. Add a new category to both
-        ''' lists at the same position.
+        ''' lists at the same position. No category is named like a property ("Text"): Mono's grid
+        ''' looks a category up among the property names and loses both when they are alike.
         ''' </summary>
         Public Shared ReadOnly Categories As String() = New String() {
-        "Text",
+        "Text Settings",
         "Global Settings",
         "Appearance",
         "Design",

@@ -37,6 +37,8 @@ Namespace Drawing.Design
         Friend WithEvents SatValue As Evvono.Windows.Forms.NumericTextBox
         Friend WithEvents HueValue As Evvono.Windows.Forms.NumericTextBox
         Friend WithEvents NONE As System.Windows.Forms.TabPage
+        Friend WithEvents SYSCOLOR As System.Windows.Forms.TabPage
+        Friend WithEvents SystemTypes As System.Windows.Forms.ListBox
 
         'NOTE: The following procedure is required by the Windows Form Designer
         'It can be modified using the Windows Form Designer.  
@@ -64,6 +66,8 @@ Namespace Drawing.Design
             Me.CTSat = New Evvono.Windows.Forms.ColorTrack()
             Me.CTHue = New Evvono.Windows.Forms.ColorTrack()
             Me.NONE = New System.Windows.Forms.TabPage()
+            Me.SYSCOLOR = New System.Windows.Forms.TabPage()
+            Me.SystemTypes = New System.Windows.Forms.ListBox()
             Me.HTMLValue = New Evvono.Windows.Forms.HexTextBox()
             Me.ColorSample = New System.Windows.Forms.Label()
             Me.ColorTab.SuspendLayout()
@@ -76,6 +80,7 @@ Namespace Drawing.Design
             Me.ColorTab.Controls.Add(Me.RGB)
             Me.ColorTab.Controls.Add(Me.HSB)
             Me.ColorTab.Controls.Add(Me.NONE)
+            Me.ColorTab.Controls.Add(Me.SYSCOLOR)
             Me.ColorTab.Dock = System.Windows.Forms.DockStyle.Fill
             Me.ColorTab.Location = New System.Drawing.Point(0, 0)
             Me.ColorTab.Name = "ColorTab"
@@ -340,6 +345,23 @@ Namespace Drawing.Design
             Me.NONE.Size = New System.Drawing.Size(338, 130)
             Me.NONE.TabIndex = 3
             Me.NONE.Text = "None"
+            '
+            'SYSCOLOR
+            '
+            Me.SYSCOLOR.Controls.Add(Me.SystemTypes)
+            Me.SYSCOLOR.Location = New System.Drawing.Point(4, 22)
+            Me.SYSCOLOR.Name = "SYSCOLOR"
+            Me.SYSCOLOR.Size = New System.Drawing.Size(338, 130)
+            Me.SYSCOLOR.TabIndex = 4
+            Me.SYSCOLOR.Text = "System"
+            '
+            'SystemTypes
+            '
+            Me.SystemTypes.Items.AddRange(New Object() {"Default", "Auto", "Transparent"})
+            Me.SystemTypes.Location = New System.Drawing.Point(80, 16)
+            Me.SystemTypes.Name = "SystemTypes"
+            Me.SystemTypes.Size = New System.Drawing.Size(208, 56)
+            Me.SystemTypes.TabIndex = 0
             '
             'HTMLValue
             '

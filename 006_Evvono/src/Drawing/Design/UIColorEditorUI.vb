@@ -15,6 +15,10 @@ Namespace Drawing.Design
 
         Private Context As ITypeDescriptorContext
         Public ColorValue As New UIColor(UIColor.eColorType.None)
+        ''' <summary>
+        ''' The colour types of the System tab, in the order of its list.
+        ''' </summary>
+        Private Shared ReadOnly SystemColorTypes As UIColor.eColorType() = {UIColor.eColorType.UseDefault, UIColor.eColorType.Auto, UIColor.eColorType.Transparent}
 
         ''' <summary>
         ''' Skips the write when the track already holds the value.
@@ -65,6 +69,11 @@ Namespace Drawing.Design
             Else
                 ColorTab.TabPages.Remove(NONE)
             End If
+            If (ColorFlags And UIColorEditor.eColorTypeFlags.System) = UIColorEditor.eColorTypeFlags.System Then
+                SystemTypes.SelectedIndex = Array.IndexOf(SystemColorTypes, OldColor.ColorType)
+            Else
+                ColorTab.TabPages.Remove(SYSCOLOR)
+            End If
 
             ' Set after seeding and tab removal. SetSampleColor and the tab handler write to
             ' ColorValue only when Context is set, so until now they only update the display.
@@ -83,6 +92,10 @@ Namespace Drawing.Design
                 Case UIColor.eColorType.None
                     If ColorTab.TabPages.Contains(NONE) Then
                         ColorTab.SelectedTab = NONE
+                    End If
+                Case UIColor.eColorType.UseDefault, UIColor.eColorType.Auto, UIColor.eColorType.Transparent
+                    If ColorTab.TabPages.Contains(SYSCOLOR) Then
+                        ColorTab.SelectedTab = SYSCOLOR
                     End If
             End Select
 
@@ -325,10 +338,25 @@ Namespace Drawing.Design
             ElseIf Me.ColorTab.SelectedTab Is Me.NONE Then
                 If Not Context Is Nothing Then Me.ColorValue.ColorType = UIColor.eColorType.None
                 Me.HTMLValue.ReadOnly = True
+            ElseIf Me.ColorTab.SelectedTab Is Me.SYSCOLOR Then
+                ' The tab opens on its first type when the colour is of none of them.
+                If SystemTypes.SelectedIndex < 0 Then SystemTypes.SelectedIndex = 0
+                If Not Context Is Nothing Then Me.ColorValue.ColorType = SystemColorTypes(SystemTypes.SelectedIndex)
+                Me.HTMLValue.ReadOnly = True
             End If
 
             SetSampleColor(ColorValue)
 
+        End Sub
+
+        ''' <summary>
+        ''' The chosen type keeps the colour's components, which are what it paints with.
+        ''' </summary>
+        Private Sub SystemTypes_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SystemTypes.SelectedIndexChanged
+            If Not Context Is Nothing AndAlso SystemTypes.SelectedIndex >= 0 Then
+                Me.ColorValue.ColorType = SystemColorTypes(SystemTypes.SelectedIndex)
+                SetSampleColor(ColorValue)
+            End If
         End Sub
 
         Private Sub UIColorEditorUI_Leave(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Leave
