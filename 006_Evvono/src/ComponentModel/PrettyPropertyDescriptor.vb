@@ -48,10 +48,17 @@ Namespace ComponentModel
         Public Overrides Sub SetValue(ByVal component As Object, ByVal value As Object)
             Try
                 m_Base.SetValue(component, value)
-            Catch
+            Catch first As Exception
                 ' If the raw value is rejected, the value is converted to the property type and
                 ' set again, for example text typed into the grid.
-                m_Base.SetValue(component, TypeDescriptor.GetConverter(m_Base.PropertyType).ConvertFrom(Nothing, Nothing, value))
+                Try
+                    m_Base.SetValue(component, TypeDescriptor.GetConverter(m_Base.PropertyType).ConvertFrom(Nothing, Nothing, value))
+                Catch
+                    ' Mono's grid drops a refused value without a word, so the setter's reason is
+                    ' shown here.
+                    Evvono.Windows.Forms.MessageBox.Show(If(first.InnerException, first).Message, DisplayName, Evvono.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+                    Throw
+                End Try
             End Try
         End Sub
 
