@@ -465,7 +465,15 @@ Namespace DLG.Base
       End Set
     End Property
 
-    Private _CustomProperties As CustomPropertyCollection = New CustomPropertyCollection(Nothing)
+    Private WithEvents _CustomProperties As CustomPropertyCollection = New CustomPropertyCollection(Nothing)
+
+    ''' <summary>
+    ''' The grid's collection editor changes the collection in place, which Mono's grid does not
+    ''' report as a changed value, so the editor is told here.
+    ''' </summary>
+    Private Sub CustomProperties_Changed() Handles _CustomProperties.Changed
+      If Tool.CurrentEditor IsNot Nothing Then Tool.CurrentEditor.SetUnsaved()
+    End Sub
 
     <EnumCategory(EnumCategoryAttribute.eCategories.Behavior)> _
     <Evvono.ComponentModel.DisplayName("Custom Properties")> _

@@ -330,6 +330,14 @@ Namespace DLG.Embedded
             Return _Name
         End Function
         ''' <summary>
+        ''' Two wrappers of one kind naming the same definition are the same value: each read of an
+        ''' embedded property builds a new wrapper, and Mono's grid counts a value as set only when
+        ''' it reads back equal.
+        ''' </summary>
+        Public Overrides Function Equals(ByVal obj As Object) As Boolean
+            Return obj IsNot Nothing AndAlso obj.GetType Is Me.GetType AndAlso obj.ToString = _Name
+        End Function
+        ''' <summary>
         ''' The definition is looked up by name on every call, so getters reflect its current state.
         ''' </summary>
         Protected Function Obj() As Definition

@@ -380,6 +380,12 @@ Namespace Evvono.Collections
         Inherits CollectionBase
         Implements ICloneable
 
+        ''' <summary>
+        ''' Raised when the collection is cleared or an item is added, as the grid's collection
+        ''' editor does when it refills the collection in place.
+        ''' </summary>
+        Public Event Changed()
+
         Public Sub New(Optional ByVal initial() As ComponentModel.CustomProperty = Nothing)
             If initial IsNot Nothing Then
                 Dim i As Integer
@@ -442,12 +448,14 @@ Namespace Evvono.Collections
             DLG.Instancer.UniqueName(CType(value, ComponentModel.CustomProperty).Name, Names.ToArray)
             Names.Add(CType(value, ComponentModel.CustomProperty).Name)
             MyBase.OnInsert(index, value)
+            RaiseEvent Changed()
         End Sub
 
         ' Overridden to empty name array
         Protected Overrides Sub OnClearComplete()
             ' Only Clear empties Names. Removing a single item leaves its name recorded.
             Names.Clear()
+            RaiseEvent Changed()
         End Sub
 
         Public Overridable Overloads Sub CopyTo(ByVal array As Array, ByVal index As Integer)
