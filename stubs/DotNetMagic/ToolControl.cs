@@ -35,6 +35,8 @@ namespace Crownwood.DotNetMagic.Controls
             details = new Details(this);
             Commands = new CommandBaseCollection(this);
             SetStyle(ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer | ControlStyles.UserPaint | ControlStyles.ResizeRedraw, true);
+            // A click on a command leaves the focus where it was, in the editor the command acts on.
+            SetStyle(ControlStyles.Selectable, false);
         }
 
         public CommandBaseCollection Commands { get; }
