@@ -79,6 +79,56 @@ Public Class Dialogs
     End Property
 
     ''' <summary>
+    ''' The rows of the Properties window by category, as it shows them now.
+    ''' </summary>
+    Public Function Rows() As IEnumerable(Of GridItem)
+        ' Refresh rebuilds the rows; the selected row the editor keeps may belong to the previous
+        ' object's rows.
+        Grid.Refresh()
+        Dim root As GridItem = Grid.SelectedGridItem
+        Do While root.Parent IsNot Nothing
+            root = root.Parent
+        Loop
+        Return root.GridItems.Cast(Of GridItem)()
+    End Function
+
+    Public Function Row(ByVal label As String) As GridItem
+        Return Rows().SelectMany(Function(c) c.GridItems.Cast(Of GridItem)()).First(Function(r) r.Label = label)
+    End Function
+
+    ''' <summary>
+    ''' Enters text in the row as the grid's edit box hands it over (Mono's internal GridEntry).
+    ''' </summary>
+    Public Sub Type(ByVal label As String, ByVal text As String)
+        Dim r As GridItem = Row(label)
+        r.GetType().GetMethod("SetValue", New Type() {GetType(Object), GetType(String).MakeByRefType()}).Invoke(r, New Object() {text, Nothing})
+        UI.Pump()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the row's drop-down editor, where choose acts as the user does.
+    ''' </summary>
+    Public Sub DropDown(ByVal label As String, ByVal choose As Action(Of Control))
+        Dim r As GridItem = Row(label)
+        r.GetType().GetMethod("EditValue", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance, Nothing, New Type() {GetType(Design.IWindowsFormsEditorService)}, Nothing) _
+            .Invoke(r, New Object() {New EditorService With {.Choose = choose}})
+        UI.Pump()
+    End Sub
+
+    Private Class EditorService
+        Implements Design.IWindowsFormsEditorService
+        Public Choose As Action(Of Control)
+        Public Sub CloseDropDown() Implements Design.IWindowsFormsEditorService.CloseDropDown
+        End Sub
+        Public Sub DropDownControl(ByVal control As Control) Implements Design.IWindowsFormsEditorService.DropDownControl
+            Choose(control)
+        End Sub
+        Public Function ShowDialog(ByVal dialog As Form) As DialogResult Implements Design.IWindowsFormsEditorService.ShowDialog
+            Return DialogResult.Cancel
+        End Function
+    End Class
+
+    ''' <summary>
     ''' Picks item in the menu of the Dialogs toolbar's button of type, and gives the object made.
     ''' </summary>
     Public Function Add(ByVal type As eBaseTypes, Optional ByVal item As String = Nothing) As DLG.Base.Object
@@ -124,6 +174,10 @@ Public Class Dialogs
     Public Sub Close()
         Evvono.Windows.Forms.ResizeHandles.DeselectAll()
         Tool.UnInit()
+        ' The toolbars are the tool's shared ones, which the next MOD shows again.
+        For Each bar As Control In Tool.Toolbars
+            Window.Controls.Remove(bar)
+        Next
         Window.Close()
         Window.Dispose()
     End Sub

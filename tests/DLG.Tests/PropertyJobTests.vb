@@ -12,6 +12,76 @@ Imports Evvono.Windows.Forms
 Public Class PropertyJobTests
 
     <Fact>
+    Public Sub ThePropertiesWindowListsEveryPropertyInItsCategoryAndTheObjectListPicksAnother()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   Dim label As Base.Object = d.Add(eBaseTypes.Label)
+                   Dim expected As String() = CType(label.Properties, ComponentModel.ICustomTypeDescriptor).GetProperties(New Attribute() {ComponentModel.BrowsableAttribute.Yes}) _
+                       .Cast(Of ComponentModel.PropertyDescriptor)().Select(Function(p) p.Category & ": " & If(p.Attributes.Contains(New ComponentModel.ParenthesizePropertyNameAttribute(True)), "(" & p.DisplayName & ")", p.DisplayName)) _
+                       .OrderBy(Function(s) s).ToArray()
+                   Dim shown As String() = d.Rows().SelectMany(Function(c) c.GridItems.Cast(Of GridItem)().Select(Function(r) c.Label & ": " & r.Label)).OrderBy(Function(s) s).ToArray()
+                   Assert.Equal(expected, shown)
+                   ' The object list offers the editor's objects and selects the one picked.
+                   Dim list As System.Windows.Forms.ComboBox = Assert.Single(UI.All(Of System.Windows.Forms.ComboBox)(CType(d.Tool.Toolbars(1), Control)))
+                   GetType(System.Windows.Forms.ComboBox).GetMethod("OnDropDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, New Object() {EventArgs.Empty})
+                   Assert.Equal(2, list.Items.Count)
+                   list.SelectedItem = dialog.Properties
+                   GetType(System.Windows.Forms.ComboBox).GetMethod("OnSelectionChangeCommitted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, New Object() {EventArgs.Empty})
+                   Assert.Same(dialog.Properties, d.Grid.SelectedObject)
+                   Assert.Same(dialog, Assert.Single(ResizeHandles.All()).CurrentAnchoredObject)
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ValuesPickedInThePropertiesWindowMarkTheDialogUnsavedAndComeBack()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   d.Add(eBaseTypes.VScrollbar)
+                   d.Save()
+                   d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   Dim list As ListBox.ClassProperties = CType(d.Add(eBaseTypes.ListBox).Properties, ListBox.ClassProperties)
+                   d.Save()
+                   ResizeHandles.SelectObject(list.BaseObject)
+                   d.Type("Vertical ScrollBar", "VScrollbar1")
+                   Assert.False(d.Editor.Saved)
+                   ResizeHandles.SelectObject(dialog)
+                   Dim label As Label.ClassProperties = CType(d.Add(eBaseTypes.Label).Properties, Label.ClassProperties)
+                   ' The colour editor offers the System choice where the property allows it.
+                   Dim tabs As New List(Of String)
+                   d.DropDown("Disabled Color", Sub(editor) tabs.AddRange(UI.All(Of System.Windows.Forms.TabPage)(editor).Select(Function(t) t.Text)))
+                   Assert.DoesNotContain("System", tabs)
+                   d.DropDown("Normal Color", Sub(editor)
+                                                  Dim tab As TabControl = UI.All(Of TabControl)(editor).Single()
+                                                  tab.SelectedTab = tab.TabPages.Cast(Of System.Windows.Forms.TabPage)().Single(Function(t) t.Text = "System")
+                                                  UI.All(Of System.Windows.Forms.ListBox)(tab.SelectedTab).Single().SelectedItem = "Transparent"
+                                              End Sub)
+                   Assert.Equal(UIColor.eColorType.Transparent, label.Color_Normal.ColorType)
+                   d.Save()
+                   ' The collection editor refills the custom properties in place.
+                   label.CustomProperties.Clear()
+                   label.CustomProperties.Add(New CustomProperty("Speed", "slow"))
+                   Assert.False(d.Editor.Saved)
+                   Dim listName As String = list.Name, labelName As String = label.Name, dialogName As String = dialog.Properties.Name
+                   d.Save()
+                   d.Close()
+
+                   Dim again As New Dialogs(d.Folder)
+                   Dim loaded As Control = CType(again.Open(dialogName).Items(0), Control)
+                   list = CType(CType(loaded.Controls(listName), Base.Object).Properties, ListBox.ClassProperties)
+                   Assert.Equal("VScrollbar1", list.VScrollBar.ToString)
+                   label = CType(CType(loaded.Controls(labelName), Base.Object).Properties, Label.ClassProperties)
+                   Assert.Equal(UIColor.eColorType.Transparent, label.Color_Normal.ColorType)
+                   Assert.Equal("slow", label.CustomProperties(0).Value)
+                   again.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub EditedValuesComeBackAfterSaveAndReload()
         UI.Run(Sub()
                    Dim d As New Dialogs
@@ -114,7 +184,7 @@ Public Class PropertyJobTests
     ''' <summary>
     ''' Clicks the item of the menu's submenu.
     ''' </summary>
-    Private Shared Sub Click(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal submenu As String, ByVal item As String)
+    Friend Shared Sub Click(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal submenu As String, ByVal item As String)
         For i As Integer = 0 To menu.MenuCommands.Count - 1
             If menu.MenuCommands(i).Text = submenu Then
                 For j As Integer = 0 To menu.MenuCommands(i).MenuCommands.Count - 1

@@ -1,8 +1,12 @@
 Imports System.ComponentModel
+Imports DLG
+Imports Evvono.ComponentModel.BaseTypes
 Imports Evvono.Drawing
+Imports Evvono.Windows.Forms
 
 ''' <summary>
-''' The rules the property jobs rest on: colours written as text and read back.
+''' The rules the property jobs rest on: colours written as text and read back, refused names,
+''' and where the Dialogs menu's format commands put the selected controls.
 ''' </summary>
 Public Class PropertyRuleTests
 
@@ -20,6 +24,51 @@ Public Class PropertyRuleTests
         Assert.Equal("(auto)", conv.ConvertToString(colours(3)))
         Assert.Equal(UIColor.eColorType.None, CType(conv.ConvertFromString(""), UIColor).ColorType)
         Assert.Throws(Of ArgumentException)(Sub() conv.ConvertFromString("RGB: 300, 0, 0"))
+    End Sub
+
+    <Fact>
+    Public Sub ANameTheDialogRefusesIsShownInThePropertiesWindow()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   d.Add(eBaseTypes.Container)
+                   Dim button As DLG.Base.Object = d.Add(eBaseTypes.Button)
+                   Dim shown As New List(Of String)
+                   UI.Answer("OK", shown)
+                   d.Type("(Name)", "1")
+                   ' The message box is titled with the property; Mono draws its text.
+                   Assert.Equal("Name: OK", Assert.Single(shown))
+                   Assert.Equal("Button1", button.Properties.Name)
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SpacingAndCenteringPlaceTheSelectedControls()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   Dim edt As Editor = d.NewDialog()
+                   Dim dialog As DLG.Base.Object = d.Add(eBaseTypes.Container)
+                   CType(dialog, Control).Size = New Size(400, 300)
+                   Dim labels As New List(Of Control)
+                   For Each top As Integer In New Integer() {16, 56, 200}
+                       ResizeHandles.SelectObject(dialog)
+                       Dim label As DLG.Base.Object = d.Add(eBaseTypes.Label)
+                       label.Properties.LocationTop = CStr(top)
+                       label.Properties.LocationLeft = CStr(top)
+                       labels.Add(CType(label, Control))
+                   Next
+                   For Each label As Control In labels
+                       ResizeHandles.SelectObject(CType(label, DLG.Base.Object), label IsNot labels(0))
+                   Next
+                   PropertyJobTests.Click(edt.AdditionalMenu, "&Vertical Spacing", "&Make Equal")
+                   PropertyJobTests.Click(edt.AdditionalMenu, "&Center in Form", "&Horizontally")
+                   ResizeHandles.DeselectAll()
+                   ' Every gap takes the first one: 56 - (16 + 23) = 17.
+                   Assert.Equal(New Integer() {16, 56, 96}, labels.Select(Function(l) l.Top).ToArray())
+                   Assert.All(labels, Sub(l) Assert.Equal((400 - l.Width) \ 2, l.Left))
+                   d.Close()
+               End Sub)
     End Sub
 
 End Class
