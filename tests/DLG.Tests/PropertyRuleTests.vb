@@ -37,7 +37,7 @@ Public Class PropertyRuleTests
                    UI.Answer("OK", shown)
                    d.Type("(Name)", "1")
                    ' The message box is titled with the property; Mono draws its text.
-                   Assert.Equal("Name: OK", Assert.Single(shown))
+                   Assert.Equal("Name", Assert.Single(shown))
                    Assert.Equal("Button1", button.Properties.Name)
                    d.Close()
                End Sub)

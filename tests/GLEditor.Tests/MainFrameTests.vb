@@ -35,9 +35,9 @@ Public Class MainFrameTests
     End Function
 
     Private Shared Sub OpenMod(ByVal frame As MainFrame, ByVal gmi As String)
-        UI.WhenShown(Sub(dialog)
+        UI.OnNextForm(Sub(dialog)
                          UI.Find(Of ComboBox)(dialog, Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = gmi
-                         UI.Press(dialog, "Open")
+                         UI.Find(Of Button)(dialog, "Open").PerformClick()
                      End Sub)
         UI.ClickMenu(frame, "File", "Open MOD...")
     End Sub
@@ -52,7 +52,7 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub StartShowsTheMenusTheDisabledToolbarAndTheWorkspaceDockedRight()
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim frame As MainFrame = StartFrame()
                    Assert.Equal(New String() {"File", "Edit", "View", "Help"}, UI.Find(Of MenuStrip)(frame).Items.Cast(Of ToolStripItem)().Select(Function(i) i.Text.Replace("&", "")).ToArray())
                    Assert.All(MainToolbar(frame).Commands.Cast(Of Crownwood.DotNetMagic.Controls.Command.CommandBase)(), Sub(c) Assert.False(c.Enabled))
@@ -71,16 +71,16 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub NewModAsksForAFolderAndANameThenWritesTheModFile()
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim dir As String = NewFolder()
                    Environment.CurrentDirectory = dir
                    Dim frame As MainFrame = StartFrame()
-                   UI.WhenShown(Sub(folders)
-                                    UI.WhenShown(Sub(name)
+                   UI.OnNextForm(Sub(folders)
+                                    UI.OnNextForm(Sub(name)
                                                      UI.Find(Of TextBox)(name).Text = "Alpha"
-                                                     UI.Press(name, "Ok")
+                                                     UI.Find(Of Button)(name, "Ok").PerformClick()
                                                  End Sub)
-                                    UI.Press(folders, "OK")
+                                    UI.Find(Of Button)(folders, "OK").PerformClick()
                                 End Sub)
                    UI.ClickMenu(frame, "File", "New MOD...")
 
@@ -96,7 +96,7 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub OpenModShowsTheModAndSaveModKeepsThePreviousFile()
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim dir As String = NewFolder()
                    Dim gmi As String = Path.Combine(dir, "Beta.gmi")
                    File.WriteAllText(gmi, "<?xml version=""1.0""?><MOD></MOD>")
@@ -149,7 +149,7 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub EditMenuAndToolbarReachTheActiveEditor()
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim dir As String = NewFolder()
                    Directory.CreateDirectory(Path.Combine(dir, "images"))
                    For Each name As String In New String() {"a.png", "b.png"}
@@ -169,9 +169,9 @@ Public Class MainFrameTests
                    Assert.True(UI.MenuItem(frame, "Edit", "Clear").Enabled)
 
                    Dim asked As String = Nothing
-                   UI.WhenShown(Sub(box)
+                   UI.OnNextForm(Sub(box)
                                     asked = box.Text
-                                    UI.Press(box, "No")
+                                    UI.Find(Of Button)(box, "No").PerformClick()
                                 End Sub)
                    PressToolbar(frame, 12)
                    Assert.NotNull(asked)
@@ -182,7 +182,7 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub CancelAtTheSavePromptKeepsTheModItsEditorAndTheWindow()
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim gmi As String = Path.Combine(NewFolder(), "Delta.gmi")
                    File.WriteAllText(gmi, "<MOD/>")
                    Dim frame As MainFrame = StartFrame()
@@ -192,13 +192,9 @@ Public Class MainFrameTests
                    Assert.Equal(1, pages.TabPages.Count)
 
                    Dim asked As New List(Of String)
-                   Dim answer As Action(Of String) = Sub(button) UI.WhenShown(Sub(box)
-                                                                                  asked.Add(box.Text)
-                                                                                  UI.Press(box, button)
-                                                                              End Sub)
-                   answer("Cancel")
+                   UI.Answer("Cancel", asked)
                    UI.ClickMenu(frame, "File", "Close MOD")
-                   answer("Cancel")
+                   UI.Answer("Cancel", asked)
                    frame.Close()
                    UI.Pump()
                    Assert.Equal(New String() {"Save changes", "Save changes"}, asked.ToArray())
@@ -207,7 +203,7 @@ Public Class MainFrameTests
                    Assert.Equal("Delta", Workspace(frame).Nodes(0).Text)
                    Assert.True(UI.MenuItem(frame, "File", "Save MOD").Enabled)
 
-                   answer("No")
+                   UI.Answer("No", asked)
                    UI.ClickMenu(frame, "File", "Close MOD")
                    Assert.Equal(0, pages.TabPages.Count)
                    Assert.Equal(0, Workspace(frame).Nodes.Count)
@@ -217,7 +213,7 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub AMalformedModFileLoadsAsAnEmptyMod()
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim gmi As String = Path.Combine(NewFolder(), "Broken.gmi")
                    File.WriteAllText(gmi, "<MOD><TOOL ToolName=")
                    Dim frame As MainFrame = StartFrame()
@@ -230,7 +226,7 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub ViewShowsAndHidesTheWindowsAndTheLockIsRestoredAtTheNextStart()
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim frame As MainFrame = StartFrame()
                    Assert.True(UI.MenuItem(frame, "View", "Workspace").Checked)
                    UI.ClickMenu(frame, "View", "Workspace")
@@ -244,7 +240,7 @@ Public Class MainFrameTests
                    UI.ClickMenu(frame, "View", "Lock positions")
                    frame.Close()
                End Sub)
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim layout As New XmlDocument
                    layout.Load(LayoutFile)
                    Dim frame As MainFrame = StartFrame(keepLayout:=True)
@@ -262,10 +258,10 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub HelpAboutShowsTheProductAndVersion()
-        UI.Run(Sub()
+        UI.Start(Sub()
                    Dim frame As MainFrame = StartFrame()
                    Dim shown As Form = Nothing
-                   UI.WhenShown(Sub(dialog)
+                   UI.OnNextForm(Sub(dialog)
                                     shown = dialog
                                     dialog.Close()
                                 End Sub)

@@ -1,0 +1,111 @@
+Imports System.Collections.Concurrent
+Imports System.Runtime.ExceptionServices
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Windows Forms under Mono pumps a window's messages on the thread that made it, and the tools keep
+''' their editors, toolbars and data in shared fields, so every test runs on this one thread, one
+''' after the other. Modal dialogs are answered by a timer that runs inside their modal loop.
+''' </summary>
+Partial Public Class UI
+
+    Private Shared ReadOnly Work As New BlockingCollection(Of Action)
+    Private Shared ReadOnly Worker As Thread = StartWorker()
+
+    Private Shared Function StartWorker() As Thread
+        Dim t As New Thread(Sub()
+                                For Each a As Action In Work.GetConsumingEnumerable()
+                                    a()
+                                Next
+                            End Sub)
+        t.IsBackground = True
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        Return t
+    End Function
+
+    Public Shared Sub Run(ByVal body As Action)
+        Dim failure As ExceptionDispatchInfo = Nothing
+        Dim done As New ManualResetEventSlim
+        Work.Add(Sub()
+                     Try
+                         body()
+                     Catch ex As Exception
+                         failure = ExceptionDispatchInfo.Capture(ex)
+                     End Try
+                     AfterEach()
+                     done.Set()
+                 End Sub)
+        done.Wait()
+        If failure IsNot Nothing Then failure.Throw()
+    End Sub
+
+    ''' <summary>
+    ''' What a project's tests leave to tidy up after each test, on the same thread.
+    ''' </summary>
+    Partial Private Shared Sub AfterEach()
+    End Sub
+
+    ''' <summary>
+    ''' Runs act on the next form that shows, from inside its modal loop; titles gets its title.
+    ''' </summary>
+    Public Shared Function OnNextForm(ByVal act As Action(Of Form), Optional ByVal titles As List(Of String) = Nothing) As System.Windows.Forms.Timer
+        Dim before As New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+        Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If Not before.Contains(f) AndAlso f.Visible Then
+                                       t.Stop()
+                                       If titles IsNot Nothing Then titles.Add(f.Text)
+                                       act(f)
+                                       Exit Sub
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    ''' <summary>
+    ''' Presses the button showing text in the next form that shows (a message box).
+    ''' </summary>
+    Public Shared Function Answer(ByVal text As String, ByVal titles As List(Of String)) As System.Windows.Forms.Timer
+        Return OnNextForm(Sub(f) Find(Of Button)(f, text).PerformClick(), titles)
+    End Function
+
+    ''' <summary>
+    ''' Every control of type T under parent.
+    ''' </summary>
+    Public Shared Function All(Of T As Control)(ByVal parent As Control) As List(Of T)
+        Dim found As New List(Of T)
+        For Each c As Control In parent.Controls
+            If TypeOf c Is T Then found.Add(CType(c, T))
+            found.AddRange(All(Of T)(c))
+        Next
+        Return found
+    End Function
+
+    ''' <summary>
+    ''' The first control of type T under parent that match accepts (any, without match).
+    ''' </summary>
+    Public Shared Function Find(Of T As Control)(ByVal parent As Control, Optional ByVal match As Func(Of T, Boolean) = Nothing) As T
+        Return All(Of T)(parent).FirstOrDefault(Function(c) match Is Nothing OrElse match(c))
+    End Function
+
+    ''' <summary>
+    ''' The control of type T named name (or, for a Button, showing name) under parent.
+    ''' </summary>
+    Public Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return Find(Of T)(parent, Function(c) c.Name = name OrElse (TypeOf c Is Button AndAlso c.Text.Replace("&", "") = name))
+    End Function
+
+    Public Shared Sub Pump()
+        For i As Integer = 1 To 10
+            Application.DoEvents()
+            Thread.Sleep(20)
+        Next
+    End Sub
+
+End Class
