@@ -158,8 +158,7 @@ Namespace DB
                     Return Not _SomethingSelected
                 Case Tool.Action.Paste
                     ' Paste is offered only when the clipboard holds string data.
-                    Dim Data As IDataObject = Clipboard.GetDataObject
-                    Return Data IsNot Nothing AndAlso Data.GetDataPresent(DataFormats.StringFormat)
+                    Return Clipboard.ContainsData(DataFormats.StringFormat)
             End Select
             Return False
         End Function

@@ -48,9 +48,11 @@ namespace Evvono.Drawing {
             int width = FreeImage_GetWidth(dib32), height = FreeImage_GetHeight(dib32);
             Bitmap result = new Bitmap(width, height, PixelFormat.Format32bppArgb);
             BitmapData data = result.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb);
+            IntPtr bits = FreeImage_GetBits(dib32);
+            int pitch = FreeImage_GetPitch(dib32);
             byte[] row = new byte[width * 4];
             for (int y = 0; y < height; y++) {
-                Marshal.Copy(FreeImage_GetBits(dib32) + (flipRows ? height - 1 - y : y) * FreeImage_GetPitch(dib32), row, 0, row.Length);
+                Marshal.Copy(bits + (flipRows ? height - 1 - y : y) * pitch, row, 0, row.Length);
                 Marshal.Copy(row, 0, data.Scan0 + y * data.Stride, row.Length);
             }
             result.UnlockBits(data);

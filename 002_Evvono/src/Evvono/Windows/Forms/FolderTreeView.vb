@@ -210,19 +210,19 @@ Public Class FolderTreeView
         Dim pt As Point = New Point(e.X, e.Y)
         pt = Folders.PointToClient(pt)
         Dim n As System.Windows.Forms.TreeNode = Folders.GetNodeAt(pt)
+        Dim sa As Array = DroppedFiles(e.Data)
         ' DragEnter cleared this, so the first DragOver records the selection at entry. Hovering
         ' changes the selection, and this lets it be restored.
         If CurDragDrop Is Nothing Then CurDragDrop = Folders.SelectedNode
         e.Effect = DragDropEffects.None
         ' Three payloads are accepted: a tree node, a list view selection and shell file names.
         ' Hovering a node expands it.
-        If (e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) Or e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Or Not DroppedFiles(e.Data) Is Nothing) And Not n Is Nothing Then
+        If (e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) Or e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Or Not sa Is Nothing) And Not n Is Nothing Then
             If Not n.IsExpanded Then n.Expand()
 
-            If Not DroppedFiles(e.Data) Is Nothing Then
+            If Not sa Is Nothing Then
                 e.Effect = DragDropEffects.Copy
                 ' A single dropped file that is not a supported image rejects the whole drop.
-                Dim sa As Array = DroppedFiles(e.Data)
                 For Each s As String In sa
                     If Not IMG.Tool.AllImages.IsMatch(s) Then
                         e.Effect = DragDropEffects.None
