@@ -101,6 +101,24 @@ Partial Public Class UI
         Return Find(Of T)(parent, Function(c) c.Name = name OrElse (TypeOf c Is Button AndAlso c.Text.Replace("&", "") = name))
     End Function
 
+    ''' <summary>
+    ''' Runs act (a double-click on a Workspace node, say), then shows in a window of the given width the
+    ''' editor the tool hands out meanwhile.
+    ''' </summary>
+    Public Shared Function ShowEditor(ByVal t As Evvono.Interfaces.Tool, ByVal act As Action, Optional ByVal width As Integer = 800) As Control
+        Dim edt As Control = Nothing
+        Dim take As Evvono.Interfaces.Tool.NewEditorCreatedEventHandler = Sub(tl, e) edt = CType(e, Control)
+        AddHandler t.NewEditorCreated, take
+        act()
+        RemoveHandler t.NewEditorCreated, take
+        Dim f As New Form With {.Size = New Size(width, 600)}
+        edt.Dock = DockStyle.Fill
+        f.Controls.Add(edt)
+        f.Show()
+        Pump()
+        Return edt
+    End Function
+
     Public Shared Sub Pump()
         For i As Integer = 1 To 10
             Application.DoEvents()

@@ -79,17 +79,7 @@ Public Module [Mod]
     ''' Runs act, then shows in a window the editor the tool hands out meanwhile.
     ''' </summary>
     Public Function Capture(ByVal t As DB.Tool, ByVal act As Action) As DB.Editor
-        Dim edt As DB.Editor = Nothing
-        Dim take As Evvono.Interfaces.Tool.NewEditorCreatedEventHandler = Sub(tl, e) edt = CType(e, DB.Editor)
-        AddHandler t.NewEditorCreated, take
-        act()
-        RemoveHandler t.NewEditorCreated, take
-        Dim f As New Form With {.Size = New Size(800, 600)}
-        edt.Dock = DockStyle.Fill
-        f.Controls.Add(edt)
-        f.Show()
-        UI.Pump()
-        Return edt
+        Return CType(UI.ShowEditor(t, act), DB.Editor)
     End Function
 
     ''' <summary>

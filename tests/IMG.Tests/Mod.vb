@@ -57,17 +57,7 @@ Public Module [Mod]
     ''' Double-clicks the tool's Workspace node and shows the editor it hands out in a window.
     ''' </summary>
     Public Function OpenEditor(ByVal t As Tool) As Editor
-        Dim edt As Editor = Nothing
-        Dim take As Evvono.Interfaces.Tool.NewEditorCreatedEventHandler = Sub(tl, e) edt = CType(e, Editor)
-        AddHandler t.NewEditorCreated, take
-        t.ToolNode.InvokeDoubleClick(Nothing, EventArgs.Empty)
-        RemoveHandler t.NewEditorCreated, take
-        Dim f As New Form With {.Size = New Size(900, 600)}
-        edt.Dock = DockStyle.Fill
-        f.Controls.Add(edt)
-        f.Show()
-        Pump()
-        Return edt
+        Return CType(ShowEditor(t, Sub() t.ToolNode.InvokeDoubleClick(Nothing, EventArgs.Empty), 900), Editor)
     End Function
 
     ''' <summary>
