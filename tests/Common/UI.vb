@@ -119,6 +119,29 @@ Partial Public Class UI
         Return edt
     End Function
 
+    ''' <summary>
+    ''' Presses key in c as the message loop hands a key-down over: PreProcessMessage first, then
+    ''' the control's window procedure if that leaves it.
+    ''' </summary>
+    Public Shared Sub SendKey(ByVal c As Control, ByVal key As Keys)
+        Send(c, &H100, key)
+    End Sub
+
+    ''' <summary>
+    ''' Types text in c, a character message each.
+    ''' </summary>
+    Public Shared Sub SendText(ByVal c As Control, ByVal text As String)
+        For Each ch As Char In text
+            Send(c, &H102, AscW(ch))
+        Next
+    End Sub
+
+    Private Shared Sub Send(ByVal c As Control, ByVal msg As Integer, ByVal wparam As Integer)
+        Dim m As Message = Message.Create(c.Handle, msg, New IntPtr(wparam), New IntPtr(1))
+        If Not c.PreProcessMessage(m) Then GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, New Object() {m})
+        Pump()
+    End Sub
+
     Public Shared Sub Pump()
         For i As Integer = 1 To 10
             Application.DoEvents()

@@ -1,5 +1,6 @@
 ''' <summary>
-''' The rules GetID and the string table keep, which the other tools and the editor rely on.
+''' The rules GetID and the string table keep, which the other tools and the editor rely on, and
+''' those of the editor's By ID tab.
 ''' </summary>
 Public Class RuleTests
 
@@ -59,6 +60,25 @@ Public Class RuleTests
         Assert.Equal("", t(1, "english"))
         Assert.False(t.StringTable("francais").Contains(1))
         Assert.False(t.StringTable("english").Contains(1))
+    End Sub
+
+    <Fact>
+    Public Sub EnterInTheTextOfTheLastIdKeepsTheTextAndAddsAnId()
+        UI.Run(Sub()
+                   Dim t As Tool = StartTool(NewFolder())
+                   Table().AddLanguage("english")
+                   Table()(1, "english") = "One"
+                   Dim edt As Editor = OpenEditor(t)
+                   Dim ids As ListBox = UI.Find(Of ListBox)(edt, "_ListByID")
+                   Dim grid As DataGrid = UI.Find(Of DataGrid)(edt, "_DataGridByID")
+                   Dim box As TextBox = CType(grid.TableStyles(0).GridColumnStyles(2), DataGridTextBoxColumn).TextBox
+                   UI.SendText(box, "Uno")
+                   UI.SendKey(box, Keys.Enter)
+                   Assert.Equal("Uno", Table()(1, "english"))
+                   Assert.Equal(New String() {"000001", "000002"}, ids.Items.Cast(Of String)().ToArray())
+                   Assert.Equal("000002", ids.SelectedItem)
+                   CloseEditor(edt)
+               End Sub)
     End Sub
 
 End Class

@@ -140,6 +140,15 @@ Public Class DataGrid
         End Get
     End Property
 
+    ''' <summary>
+    ''' Mono gives Enter to the grid as a dialog key, and its edit box keeps it, so ProcessKeyPreview
+    ''' would never see it: it is handed there first.
+    ''' </summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As Keys) As Boolean
+        If keyData = Keys.Enter AndAlso Me._RaiseNavigationEvents Then Return ProcessKeyPreview(msg)
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
+
     Protected Overrides Function ProcessKeyPreview(ByRef m As System.Windows.Forms.Message) As Boolean
         ' This runs before the key is processed, so a selection change caused by this key is
         ' reported on the next key or mouse event.
