@@ -250,6 +250,9 @@ Public Class Editor
            Next
 
            _InTransition = False
+           ' Mono's grid hears of rows changed in its table only while it edits one: the refilled
+           ' rows are redrawn here.
+           _DataGridByID.Invalidate()
 
            'Force edit of the current row/col
            _DataGridByID.Focus()
@@ -340,6 +343,9 @@ Public Class Editor
                _DataGridByID.DataSource = DVID
                _InTransition = False
 
+               ' IDs may have been added or removed meanwhile, on the By Language tab or by the
+               ' other tools.
+               RefreshListBox()
                ' Going through -1 first makes SelectedIndexChanged fire even when item 0 was
                ' already selected, so the string column is reloaded for the rebuilt rows.
                _ListByID.SelectedIndex = -1

@@ -81,4 +81,35 @@ Public Class RuleTests
                End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ByIdTabListsTheIdsAsChangedElsewhereAndRedrawsTheRowsOfTheIdPicked()
+        UI.Run(Sub()
+                   Dim t As Tool = StartTool(NewFolder())
+                   Table().AddLanguage("english")
+                   Table().AddLanguage("french")
+                   Table()(1, "english") = "One"
+                   Table()(2, "english") = "Two"
+                   Dim edt As Editor = OpenEditor(t)
+                   ' ID 1 is deleted on the By Language tab, and another tool adds a text.
+                   ShowTab(edt, "_TabPageByLanguage")
+                   UI.Find(Of DataGrid)(edt, "_DataGridByLanguage").Select(0)
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Delete)
+                   Assert.Equal(3, Tool.GetID("Three"))
+                   ShowTab(edt, "_TabPageByID")
+                   Dim ids As ListBox = UI.Find(Of ListBox)(edt, "_ListByID")
+                   Assert.Equal(New String() {"000002", "000003"}, ids.Items.Cast(Of String)().ToArray())
+                   ' A click in the list takes the focus there, then picks the ID.
+                   Dim grid As DataGrid = UI.Find(Of DataGrid)(edt, "_DataGridByID")
+                   ids.Focus()
+                   UI.Pump()
+                   Dim redrawn As New List(Of Rectangle)
+                   AddHandler grid.Invalidated, Sub(s, e) redrawn.Add(e.InvalidRect)
+                   ids.SelectedIndex = 1
+                   UI.Pump()
+                   Assert.Equal(New Object() {3, "Three", 3, ""}, New Object() {grid(0, 0), grid(0, 2), grid(1, 0), grid(1, 2)})
+                   Assert.True(Enumerable.Range(0, 2).All(Function(row) redrawn.Any(Function(r) r.Contains(grid.GetCellBounds(row, 2)))))
+                   CloseEditor(edt)
+               End Sub)
+    End Sub
+
 End Class
