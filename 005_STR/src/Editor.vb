@@ -675,7 +675,7 @@ Public Class Editor
                    Return Not _SomethingSelected
 
                Case Evvono.Interfaces.Tool.Action.Paste
-                   Return Clipboard.ContainsData(DataFormats.StringFormat)
+                   Return Clipboard.ContainsText()
 
                Case Evvono.Interfaces.Tool.Action.SelectAll
 

@@ -272,4 +272,15 @@ Public Class JobTests
                End Sub)
     End Sub
 
+    <Fact>
+    Public Sub PasteIsOfferedWhenTheClipboardHoldsText()
+        UI.Run(Sub()
+                   Dim edt As DB.Editor = OpenTable(StartTools(ItemsMod()), "ITEMS")
+                   Clipboard.Clear()
+                   Assert.False(edt.IsCapableOf(Action.Paste))
+                   Clipboard.SetText("Sword")
+                   Assert.True(edt.IsCapableOf(Action.Paste))
+               End Sub)
+    End Sub
+
 End Class

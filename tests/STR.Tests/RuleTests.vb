@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The rules GetID and the string table keep, which the other tools and the editor rely on, and
-''' those of the editor's By ID tab.
+''' those of the editor's By ID tab and Paste.
 ''' </summary>
 Public Class RuleTests
 
@@ -108,6 +108,18 @@ Public Class RuleTests
                    UI.Pump()
                    Assert.Equal(New Object() {3, "Three", 3, ""}, New Object() {grid(0, 0), grid(0, 2), grid(1, 0), grid(1, 2)})
                    Assert.True(Enumerable.Range(0, 2).All(Function(row) redrawn.Any(Function(r) r.Contains(grid.GetCellBounds(row, 2)))))
+                   CloseEditor(edt)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PasteIsOfferedWhenTheClipboardHoldsText()
+        UI.Run(Sub()
+                   Dim edt As Editor = OpenEditor(StartTool(NewFolder()))
+                   Clipboard.Clear()
+                   Assert.False(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Paste))
+                   Clipboard.SetText("hello")
+                   Assert.True(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Paste))
                    CloseEditor(edt)
                End Sub)
     End Sub

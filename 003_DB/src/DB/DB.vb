@@ -158,7 +158,7 @@ Namespace DB
                     Return Not _SomethingSelected
                 Case Tool.Action.Paste
                     ' Paste is offered only when the clipboard holds string data.
-                    Return Clipboard.ContainsData(DataFormats.StringFormat)
+                    Return Clipboard.ContainsText()
             End Select
             Return False
         End Function
