@@ -266,9 +266,38 @@ Public Class JobTests
                    Dim box As TextBox = grid.Controls.OfType(Of DataGridTextBox)().First(Function(b) b.Visible)
                    Assert.Equal("#000042: Excalibur", box.Text)
                    Assert.Contains("Longbow [#000007]", box.AutoCompleteCustomSource.Cast(Of String)())
-                   box.Text = "#000007: Longbow"
+                   UI.SendText(box, "#000007: Longbow")
                    grid.EndEdit(grid.TableStyles(0).GridColumnStyles(4), 0, False)
                    Assert.Equal(7UI, TableOf(edt).Rows(0)("TEXTID"))
+                   ' A cell passed through without typing keeps its entry.
+                   grid.CurrentCell = New DataGridCell(1, 4)
+                   grid.CurrentCell = New DataGridCell(1, 0)
+                   Assert.Equal(DBNull.Value, TableOf(edt).Rows(1)("TEXTID"))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StringTableEntriesTypedInNewRowsAreKept()
+        UI.Run(Sub()
+                   Dim dir As String = NewFolder()
+                   IO.File.WriteAllText(dir & "strings.gst", "<STRINGTABLE><LANGUAGE Name=""english""/></STRINGTABLE>")
+                   Dim words As New DataTable("WORDS")
+                   words.Columns.Add("NAME", GetType(String)).MaxLength = 20
+                   words.Columns.Add("TEXTID", GetType(UInteger))
+                   Dim db As GAuthoring = GAuthoring.Create(dir & "database.gdb")
+                   db.Save(words, New DataIndex() {})
+                   db.__dtor()
+                   Dim edt As DB.Editor = OpenTable(StartTools(dir), "WORDS")
+                   Dim grid As DataGrid = GridOf(edt)
+                   ' A click in the entry of the first row, typed and left with Tab; a click in the
+                   ' second row's, typed, then Down; the third row's typed, then Down.
+                   For Each typed As Object() In New Object()() {New Object() {0, "Sword", Keys.Tab}, New Object() {1, "Axe", Keys.Down}, New Object() {Nothing, "Bow", Keys.Down}}
+                       If typed(0) IsNot Nothing Then grid.CurrentCell = New DataGridCell(CInt(typed(0)), 1)
+                       Dim box As TextBox = grid.Controls.OfType(Of DataGridTextBox)().First(Function(b) b.Focused)
+                       UI.SendText(box, CStr(typed(1)))
+                       UI.SendKey(box, CType(typed(2), Keys))
+                   Next
+                   Assert.Equal(New String() {"Sword", "Axe", "Bow"}, TableOf(edt).Rows.Cast(Of DataRow)().Select(Function(r) STR.Tool.String(CInt(r("TEXTID")))).ToArray())
                End Sub)
     End Sub
 

@@ -78,6 +78,8 @@ Public Class DataGridStringTableEntryTextBoxColumn
     Protected Overrides Sub Edit(ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal bounds As Rectangle, ByVal [readOnly] As Boolean, ByVal instantText As String, ByVal cellIsVisible As Boolean)
         Dim v As Object = GetColumnValueAtRow(source, rowNum)
         Dim id As Integer = 0
+        ' Only what is typed from here on marks the box modified; the text set below does not.
+        Textbox.Modified = False
         Try
             ' Val reads only the leading number, so "12abc" gives 12. Text that is not a number
             ' gives 0, and a value too large for Integer is caught and also leaves 0.
@@ -108,10 +110,14 @@ Public Class DataGridStringTableEntryTextBoxColumn
 
     End Sub 'Edit
     Private Sub Textbox_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Textbox.TextChanged
-        ' Only text typed while the box is shown counts as an edit. Text loaded into a hidden box
-        ' does not make Commit write.
-        If Textbox.Visible Then isEditing = True
+        ' Only text typed in the box counts as an edit. Text loaded by Edit does not make Commit
+        ' write.
+        If Not Textbox.Modified Then Exit Sub
+        isEditing = True
         MyBase.ColumnStartedEditing(Textbox)
+        ' Mono's grid keeps a new row only when told so by this member, which its own text column
+        ' calls on each change; the base call above does nothing there.
+        GetType(System.Windows.Forms.DataGrid).GetMethod("EditRowChanged", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.Invoke(DataGridTableStyle.DataGrid, New Object() {Me})
     End Sub 'TextBox_TextChanged
 #End Region
 
