@@ -68,6 +68,7 @@ Public Class DialogRuleTests
                    Assert.Equal("Button2", b.Properties.Name)
                    Assert.Throws(Of ArgumentException)(Sub() dialog.Properties.Name = "container1")
                    Assert.Throws(Of ArgumentException)(Sub() dialog.Properties.Name = "1")
+                   Assert.Throws(Of ArgumentException)(Sub() b.Properties.Name = "2nd button")
                    d.Close()
                End Sub)
     End Sub

@@ -22,10 +22,10 @@ Namespace DLG.Base
     Inherits ITypeDescriptor
 
     ''' <summary>
-    ''' Matched with IsMatch and IgnoreCase, so lower-case letters are accepted; any match needs at
-    ''' least two characters.
+    ''' Matched with IsMatch and IgnoreCase, so lower-case letters are accepted; the whole name must
+    ''' match, so it needs at least two characters.
     ''' </summary>
-    Protected Const NameRegex As String = "[A-Z_][A-Z0-9_]+"
+    Protected Const NameRegex As String = "^[A-Z_][A-Z0-9_]+$"
 
     Public MustOverride Property Name As String
 
