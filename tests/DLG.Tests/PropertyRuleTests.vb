@@ -13,7 +13,7 @@ Public Class PropertyRuleTests
     <Fact>
     Public Sub EveryColourTypeIsWrittenAsTextAndReadBack()
         Dim conv As TypeConverter = TypeDescriptor.GetConverter(GetType(UIColor))
-        Dim colours As UIColor() = {UIColor.FromRGB(255, 128, 0), UIColor.FromHSB(120, 0.5, 0.25), New UIColor(UIColor.eColorType.None), _
+        Dim colours As UIColor() = {UIColor.FromRGB(255, 128, 0), UIColor.FromHSB(300, 0.5, 0.25), New UIColor(UIColor.eColorType.None), _
                                     New UIColor(UIColor.eColorType.Auto), New UIColor(UIColor.eColorType.Transparent), New UIColor(UIColor.eColorType.UseDefault)}
         For Each c As UIColor In colours
             Dim text As String = conv.ConvertToString(c)

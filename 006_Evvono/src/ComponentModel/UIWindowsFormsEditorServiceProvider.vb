@@ -84,7 +84,7 @@ Friend Class UIColorConverter
         vSat = CInt(Val(m.Groups(2).Value))
         vLum = CInt(Val(m.Groups(3).Value))
 
-        If IsByte(vHue) And IsPercent(vSat) And IsPercent(vLum) Then
+        If vHue <= 360 And IsPercent(vSat) And IsPercent(vLum) Then
           ' Saturation and brightness are percentages passed as fractions: "hsb: 10, 50%, 75%"
           ' gives 10, 0.5 and 0.75, since Val stops at the %.
           Return UIColor.FromHSB(vHue, vSat / 100, vLum / 100)
