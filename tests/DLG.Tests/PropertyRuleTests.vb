@@ -27,6 +27,20 @@ Public Class PropertyRuleTests
     End Sub
 
     <Fact>
+    Public Sub AListBoxScrollBarKeepsTheMaximumTyped()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   d.Add(eBaseTypes.Container)
+                   Dim list As DLG.Base.ListBox.ClassProperties = CType(d.Add(eBaseTypes.ListBox).Properties, DLG.Base.ListBox.ClassProperties)
+                   list.VScrollBar.Maximum = 40
+                   Assert.Equal(40, list.VScrollBar.Maximum)
+                   Assert.Equal(40, CType(list.ScrollBarV.Properties, DLG.Base.ScrollBar.IClassProperties).Maximum)
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ANameTheDialogRefusesIsShownInThePropertiesWindow()
         UI.Run(Sub()
                    Dim d As New Dialogs

@@ -113,13 +113,6 @@ Namespace DLG.Base
                     New Embedded.HScrollbar(Evvono.ComponentModel.BaseTypes.DefaultTypeStr(Evvono.ComponentModel.BaseTypes.eBaseTypes.HScrollbar)))
                 ScrollBarV.Visible = True
                 ScrollBarH.Visible = False
-                ' Both ranges start empty at 0..0. Nothing in this class widens them as items are
-                ' added.
-                CType(ScrollBarV.Properties, VScrollbar.ClassProperties).Minimum = 0
-                CType(ScrollBarV.Properties, VScrollbar.ClassProperties).Maximum = 0
-
-                CType(ScrollBarH.Properties, HScrollbar.ClassProperties).Minimum = 0
-                CType(ScrollBarH.Properties, HScrollbar.ClassProperties).Maximum = 0
             End Sub
 
             ''' <summary>

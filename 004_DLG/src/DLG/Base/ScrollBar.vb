@@ -427,20 +427,20 @@ Namespace DLG.Base
                     Return _Minimum
                 End Get
                 Set(ByVal Value As Integer)
-                    If Me.Minimum > Me.Maximum Then
+                    If Value > Me.Maximum Then
                         Throw New ArgumentException("Minimum must be smaller than Maximum")
                     End If
 
-                    If Me.LargeChange > Me.Maximum - Me.Minimum Then
-                        Me.LargeChange = Me.Maximum - Me.Minimum
+                    If Me.LargeChange > Me.Maximum - Value Then
+                        Me.LargeChange = Me.Maximum - Value
                     End If
 
-                    If Me.SmallChange > Me.Maximum - Me.Minimum Then
-                        Me.SmallChange = Me.Maximum - Me.Minimum
+                    If Me.SmallChange > Me.Maximum - Value Then
+                        Me.SmallChange = Me.Maximum - Value
                     End If
 
-                    If Me.Value < Me.Minimum Then
-                        Me.Value = Me.Minimum
+                    If Me.Value < Value Then
+                        Me.Value = Value
                     End If
                     _Minimum = Value
                     ResizeHandler(Me, Nothing)
@@ -456,20 +456,20 @@ Namespace DLG.Base
                     Return _Maximum
                 End Get
                 Set(ByVal Value As Integer)
-                    If Me.Minimum > Me.Maximum Then
+                    If Me.Minimum > Value Then
                         Throw New ArgumentException("Maximum must be larger than Minimum")
                     End If
 
-                    If Me.LargeChange > Me.Maximum - Me.Minimum Then
-                        Me.LargeChange = Me.Maximum - Me.Minimum
+                    If Me.LargeChange > Value - Me.Minimum Then
+                        Me.LargeChange = Value - Me.Minimum
                     End If
 
-                    If Me.SmallChange > Me.Maximum - Me.Minimum Then
-                        Me.SmallChange = Me.Maximum - Me.Minimum
+                    If Me.SmallChange > Value - Me.Minimum Then
+                        Me.SmallChange = Value - Me.Minimum
                     End If
 
-                    If Me.Value > Me.Maximum Then
-                        Me.Value = Me.Maximum
+                    If Me.Value > Value Then
+                        Me.Value = Value
                     End If
                     _Maximum = Value
                     ResizeHandler(Me, Nothing)
