@@ -134,7 +134,11 @@ Public Class PropertyJobTests
                    Assert.False(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Copy))
                    ResizeHandles.SelectObject(button)
                    Assert.True(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Copy))
+                   ' The host is told, so its Paste is enabled at once.
+                   Dim pasteOffered As Boolean = False
+                   AddHandler edt.CapabilitiesChanged, Sub(e) pasteOffered = e.IsCapableOf(Evvono.Interfaces.Tool.Action.Paste)
                    edt.DoAction(Evvono.Interfaces.Tool.Action.Copy)
+                   Assert.True(pasteOffered)
                    edt.DoAction(Evvono.Interfaces.Tool.Action.Paste)
                    Dim names As String() = CType(dialog, Control).Controls.OfType(Of Base.Object)().Select(Function(o) o.Properties.Name).OrderBy(Function(n) n).ToArray()
                    Assert.Equal(New String() {"Button1", "Button2"}, names)

@@ -1125,6 +1125,7 @@ Public Class Editor : Implements IContainer
                 ' The clipboard holds Definition objects, not controls. Paste therefore builds
                 ' fresh instances, and one copy can be pasted many times.
                 Tool.InternalClipboard = Copies.ToArray
+                InvokeCapabilitiesChanged()
                 IsCopying = True
                 ' Cut is copy followed by delete, so the clipboard is filled before the objects
                 ' go.
