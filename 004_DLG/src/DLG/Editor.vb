@@ -237,6 +237,7 @@ Public Class Editor : Implements IContainer
         Dim str As String = CType(sender, Evvono.Windows.Forms.MenuCommand).Text
         Dim Sz As New Size(CInt(Val(str)), CInt(Val(str.Substring(str.IndexOf("x") + 1))))
         GlobalOptions.WorkspaceDimensions = Sz
+        _Saved = False
     End Sub
 
 #End Region
@@ -247,12 +248,14 @@ Public Class Editor : Implements IContainer
         For Each obj In FormattableObjects()
             obj.Properties.BaseControl.BringToFront()
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatO_SendToBack(ByVal sender As Object, ByVal e As EventArgs)
         Dim obj As Base.Object
         For Each obj In FormattableObjects()
             obj.Properties.BaseControl.SendToBack()
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatC_CenterH(ByVal sender As Object, ByVal e As EventArgs)
         Dim obj As Base.Object
@@ -478,21 +481,27 @@ Public Class Editor : Implements IContainer
         Dim o As Base.Object
         For Each o In RealObj
             o.Properties._ResizeHandles.Width = RealObj(0).Properties._ResizeHandles.Width
+            o.Properties.RecalcRelativeValues()
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatM_Height(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
         Dim o As Base.Object
         For Each o In RealObj
             o.Properties._ResizeHandles.Height = RealObj(0).Properties._ResizeHandles.Height
+            o.Properties.RecalcRelativeValues()
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatM_Both(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
         Dim o As Base.Object
         For Each o In RealObj
             o.Properties._ResizeHandles.Size = RealObj(0).Properties._ResizeHandles.Size
+            o.Properties.RecalcRelativeValues()
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatM_Grid(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -501,7 +510,9 @@ Public Class Editor : Implements IContainer
             ' Only the bottom-right anchors are passed, unlike align to grid, which also passes
             ' the top-left anchors.
             o.Properties._ResizeHandles.Bounds = Evvono.Windows.Forms.ResizeHandles.AdjustRectWithGrid(o.Properties._ResizeHandles.Bounds, AnchorStyles.Bottom Or AnchorStyles.Right)
+            o.Properties.RecalcRelativeValues()
         Next
+        _Saved = False
     End Sub
 #End Region
 
