@@ -86,6 +86,7 @@ Public Class DialogJobTests
                    a.Properties._ResizeHandles.KeyMove(Keys.Down, False, True)
                    Assert.Equal(a0.Size.Width, Bounds(a).Width)
                    Assert.True(Bounds(a).Height > a0.Height)
+                   Assert.Equal(Bounds(a).Height, a.Properties.Height)
                    d.Close()
                End Sub)
     End Sub

@@ -628,7 +628,11 @@ Public Class ResizeHandles
 
 			newbounds = AdjustRectWithMinMax(newbounds)
 			Bounds = newbounds
-			If Bounds <> oldbounds Then Tool.CurrentEditor.SetUnsaved()
+			If Bounds <> oldbounds Then
+				Tool.CurrentEditor.SetUnsaved()
+				_SelectedObject.Properties.RecalcRelativeValues()
+				If Not _SelectedObject.Properties._CurrentPropertyView Is Nothing Then _SelectedObject.Properties._CurrentPropertyView.Refresh()
+			End If
 
 			If _AllResizeHandles.Count > 1 Then
 				Dim movement As System.Drawing.Point = New System.Drawing.Point(Location.X - oldbounds.Location.X, Location.Y - oldbounds.Location.Y)
