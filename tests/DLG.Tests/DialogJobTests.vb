@@ -108,6 +108,9 @@ Public Class DialogJobTests
                    ResizeHandles.DeselectAll()
                    CType(dialog, Control).Controls.SetChildIndex(CType(dialog, Control).Controls(names(0)), 0)
                    Dim before As String() = CType(dialog, Control).Controls.Cast(Of Control)().Select(Function(c) c.Name & c.Bounds.ToString).ToArray()
+                   ' The list's bars and rows, shown or hidden.
+                   Dim parts As Func(Of Control, String()) = Function(l) l.Controls.Cast(Of Control)().Select(Function(c) c.GetType().Name & c.Bounds.ToString & c.Visible).OrderBy(Function(t) t).ToArray()
+                   Dim listParts As String() = parts(CType(dialog, Control).Controls(names(0)))
                    d.Save()
                    Assert.True(File.Exists(d.File))
                    d.Close()
@@ -117,8 +120,7 @@ Public Class DialogJobTests
                    Dim loaded As Control = CType(edt.Items(0), Control)
                    ResizeHandles.DeselectAll()
                    Assert.Equal(before, loaded.Controls.Cast(Of Control)().Select(Function(c) c.Name & c.Bounds.ToString).ToArray())
-                   Dim list As Control = loaded.Controls(names(0))
-                   Assert.Equal(17, list.Controls.OfType(Of Base.VScrollbar)().Single().Width)
+                   Assert.Equal(listParts, parts(loaded.Controls(names(0))))
                    again.Close()
                End Sub)
     End Sub

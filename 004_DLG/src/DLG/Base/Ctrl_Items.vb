@@ -113,6 +113,8 @@ Namespace DLG.Base
                     New Embedded.HScrollbar(Evvono.ComponentModel.BaseTypes.DefaultTypeStr(Evvono.ComponentModel.BaseTypes.eBaseTypes.HScrollbar)))
                 ScrollBarV.Visible = True
                 ScrollBarH.Visible = False
+                ' The rows show from the start, as a resize or a reload builds them.
+                RefreshItems()
             End Sub
 
             ''' <summary>

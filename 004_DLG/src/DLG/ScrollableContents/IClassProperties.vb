@@ -32,8 +32,8 @@ Public MustInherit Class IClassProperties
                 _ScrollBarV.Left = Me.BaseControl.Width - _ScrollBarV.Width
                 _ScrollBarV.Top = 0
 
-                If _ScrollBarH IsNot Nothing Then
-                    ' With both bars present, each is shortened by the other's thickness so they
+                If _ScrollBarH IsNot Nothing AndAlso _ScrollBarH.Visible Then
+                    ' With both bars shown, each is shortened by the other's thickness so they
                     ' don't overlap in the corner. For a 200x150 panel with 17-pixel bars, the
                     ' vertical bar is 133 high and the horizontal bar is 183 wide.
                     _ScrollBarV.Height = Me.BaseControl.Height - _ScrollBarH.Height
@@ -90,7 +90,7 @@ Public MustInherit Class IClassProperties
                 _ScrollBarH.Top = Me.BaseControl.Height - _ScrollBarH.Height
                 _ScrollBarH.Left = 0
 
-                If _ScrollBarV IsNot Nothing Then
+                If _ScrollBarV IsNot Nothing AndAlso _ScrollBarV.Visible Then
                     _ScrollBarH.Width = Me.BaseControl.Width - _ScrollBarV.Width
                     _ScrollBarV.Height = Me.BaseControl.Height - _ScrollBarH.Height
                 Else
