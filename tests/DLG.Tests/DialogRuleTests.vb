@@ -90,7 +90,19 @@ Public Class DialogRuleTests
                    d.Add(eBaseTypes.Container, "Container1")
                    d.Add(eBaseTypes.Container, "Container1")
                    Assert.Equal(2, d.Editor.Items.Count(Function(o) o.Properties.BaseType = "Container1"))
+                   ' Nor one holding it, which would nest it in itself through the other.
+                   d.NewDialog()
+                   Dim holder As Base.Object = d.Add(eBaseTypes.Container)
+                   d.Add(eBaseTypes.Container, "Container1")
+                   d.Save()
                    d.Close()
+                   Dim again As New Dialogs(d.Folder)
+                   again.Open("Container1")
+                   UI.Answer("OK", shown)
+                   again.Add(eBaseTypes.Container, holder.Properties.Name)
+                   Assert.Equal(2, shown.Count)
+                   Assert.Single(again.Editor.Items)
+                   again.Close()
                End Sub)
     End Sub
 

@@ -913,9 +913,12 @@ Public Class Editor : Implements IContainer
             Container = BaseParent.Controls
         Else
             ' Rejects a child whose base type has the root's own definition (saved under the
-            ' root's name) as an ancestor. Nesting it inside itself would recurse when the
-            ' definition is instantiated.
-            If Evvono.ComponentModel.BaseTypes.IsSomewhatAncestorOf((FirstComponent.Properties.Name), Child.Properties.BaseType) Then
+            ' root's name) as an ancestor, or uses it as FindFirstDependentOf sees it (through its
+            ' children, say). Nesting it inside itself would recurse when the definition is
+            ' instantiated.
+            Dim RootName As String = FirstComponent.Properties.Name, ChildType As String = Child.Properties.BaseType
+            If Evvono.ComponentModel.BaseTypes.IsSomewhatAncestorOf(RootName, ChildType) OrElse (Instancer.Defs.Contains(RootName) AndAlso Instancer.Defs.Contains(ChildType) AndAlso _
+                DefinitionDependenciesSorter.FindFirstDependentOf(New Evvono.Collections.DefinitionDictionary(New Definition() {Instancer.Defs(RootName), Instancer.Defs(ChildType)}), RootName) IsNot Nothing) Then
                 Throw New ApplicationException("An object can't be a child of itself")
             End If
 
