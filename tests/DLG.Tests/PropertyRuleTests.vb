@@ -13,7 +13,7 @@ Public Class PropertyRuleTests
     <Fact>
     Public Sub EveryColourTypeIsWrittenAsTextAndReadBack()
         Dim conv As TypeConverter = TypeDescriptor.GetConverter(GetType(UIColor))
-        Dim colours As UIColor() = {UIColor.FromRGB(255, 128, 0), UIColor.FromHSB(120, 0.5, 0.25), New UIColor(UIColor.eColorType.None), _
+        Dim colours As UIColor() = {UIColor.FromRGB(255, 128, 0), UIColor.FromHSB(300, 0.5, 0.25), New UIColor(UIColor.eColorType.None), _
                                     New UIColor(UIColor.eColorType.Auto), New UIColor(UIColor.eColorType.Transparent), New UIColor(UIColor.eColorType.UseDefault)}
         For Each c As UIColor In colours
             Dim text As String = conv.ConvertToString(c)
@@ -24,6 +24,20 @@ Public Class PropertyRuleTests
         Assert.Equal("(auto)", conv.ConvertToString(colours(3)))
         Assert.Equal(UIColor.eColorType.None, CType(conv.ConvertFromString(""), UIColor).ColorType)
         Assert.Throws(Of ArgumentException)(Sub() conv.ConvertFromString("RGB: 300, 0, 0"))
+    End Sub
+
+    <Fact>
+    Public Sub AListBoxScrollBarKeepsTheMaximumTyped()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   d.Add(eBaseTypes.Container)
+                   Dim list As DLG.Base.ListBox.ClassProperties = CType(d.Add(eBaseTypes.ListBox).Properties, DLG.Base.ListBox.ClassProperties)
+                   list.VScrollBar.Maximum = 40
+                   Assert.Equal(40, list.VScrollBar.Maximum)
+                   Assert.Equal(40, CType(list.ScrollBarV.Properties, DLG.Base.ScrollBar.IClassProperties).Maximum)
+                   d.Close()
+               End Sub)
     End Sub
 
     <Fact>
