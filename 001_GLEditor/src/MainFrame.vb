@@ -1045,7 +1045,7 @@ Public Class MainFrame
     Private Sub _TabControl_PageCloseRequest(ByVal tg As TabbedGroups, ByVal e As TGCloseRequestEventArgs) Handles _TabControl.PageCloseRequest
         If Not e.TabPage Is Nothing Then
             ' The page is not removed here. Remove is False.
-            CloseEditor(CType(e.TabPage.Control, IEditor), False, False)
+            e.Cancel = Not CloseEditor(CType(e.TabPage.Control, IEditor), False, False)
         End If
     End Sub
 

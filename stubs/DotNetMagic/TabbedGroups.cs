@@ -61,7 +61,7 @@ namespace Crownwood.DotNetMagic.Controls
         }
     }
 
-    /// <summary>The page the user asked to close.</summary>
+    /// <summary>The page the user asked to close; a handler sets Cancel to keep it.</summary>
     public class TGCloseRequestEventArgs : EventArgs
     {
         internal TGCloseRequestEventArgs(TabPage page)
@@ -70,6 +70,7 @@ namespace Crownwood.DotNetMagic.Controls
         }
 
         public TabPage TabPage { get; }
+        public bool Cancel { get; set; }
     }
 
     /// <summary>The pages of a leaf, in tab order.</summary>
@@ -239,7 +240,7 @@ namespace Crownwood.DotNetMagic.Controls
     /// <summary>
     /// Tabbed documents: one leaf of tabs, created with the control. Raises PageChanged whenever the
     /// selected page changes and PageCloseRequest when the user asks to close a page, which is then
-    /// removed.
+    /// removed unless a handler cancelled.
     /// </summary>
     public class TabbedGroups : Control
     {
@@ -288,11 +289,13 @@ namespace Crownwood.DotNetMagic.Controls
 
         internal void RaisePageChanged(TabPage page) => PageChanged?.Invoke(this, page);
 
-        /// <summary>Asks the handlers to close the page, then removes it.</summary>
+        /// <summary>Asks the handlers to close the page, then removes it unless they cancelled.</summary>
         internal void RequestClose(TabPage page)
         {
-            PageCloseRequest?.Invoke(this, new TGCloseRequestEventArgs(page));
-            leaf.TabPages.Remove(page);
+            TGCloseRequestEventArgs e = new TGCloseRequestEventArgs(page);
+            PageCloseRequest?.Invoke(this, e);
+            if (!e.Cancel)
+                leaf.TabPages.Remove(page);
         }
 
         protected override bool ProcessCmdKey(ref Message msg, Keys keyData)

@@ -192,12 +192,18 @@ Public Class MainFrameTests
                    Assert.Equal(1, pages.TabPages.Count)
 
                    Dim asked As New List(Of String)
+                   Dim editor As Control = pages.TabControl.SelectedTab.Control
+                   UI.Answer("Cancel", asked)
+                   ' The close button at the right end of the tabs.
+                   GetType(LeafTabControl).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pages.TabControl, New Object() {New MouseEventArgs(MouseButtons.Left, 1, pages.TabControl.ClientSize.Width - 12, 12, 0)})
+                   UI.Pump()
+                   Assert.Same(editor, pages.TabControl.SelectedTab.Control)
                    UI.Answer("Cancel", asked)
                    UI.ClickMenu(frame, "File", "Close MOD")
                    UI.Answer("Cancel", asked)
                    frame.Close()
                    UI.Pump()
-                   Assert.Equal(New String() {"Save changes", "Save changes"}, asked.ToArray())
+                   Assert.Equal(New String() {"Save changes", "Save changes", "Save changes"}, asked.ToArray())
                    Assert.False(frame.IsDisposed)
                    Assert.Equal(1, pages.TabPages.Count)
                    Assert.Equal("Delta", Workspace(frame).Nodes(0).Text)
