@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
+using System.Threading;
 using System.Windows.Forms;
 using Crownwood.DotNetMagic.Common;
 
@@ -112,40 +113,69 @@ namespace Crownwood.DotNetMagic.Menus
     /// <summary>Builds Windows Forms menu items for commands, afresh each time a menu opens.</summary>
     internal static class MenuItems
     {
-        /// <summary>Fills items with the visible commands; highlight(command, true/false) follows the mouse.</summary>
-        internal static void Fill(ToolStripItemCollection items, MenuCommandCollection commands, bool topLevel, Action<MenuCommand, bool> highlight)
+        /// <summary>
+        /// Fills items with the visible commands; highlight(command, true/false) follows the mouse in their
+        /// submenus; a command clicked runs, or is handed to chosen(command) where given.
+        /// </summary>
+        internal static void Fill(ToolStripItemCollection items, MenuCommandCollection commands, bool topLevel, Action<MenuCommand, bool> highlight, Action<MenuCommand> chosen = null)
         {
             items.Clear();
             foreach (MenuCommand command in commands)
                 if (command.Visible)
-                    items.Add(Create(command, topLevel, highlight));
+                    items.Add(Create(command, topLevel, highlight, chosen));
         }
 
-        private static ToolStripItem Create(MenuCommand command, bool topLevel, Action<MenuCommand, bool> highlight)
+        /// <summary>
+        /// Calls highlight(command, true/false) as the mouse enters and leaves the strip's items. The strip's
+        /// own mouse moves are followed: Mono raises no MouseEnter on a disabled item.
+        /// </summary>
+        internal static void FollowMouse(ToolStrip strip, Action<MenuCommand, bool> highlight)
+        {
+            ToolStripItem over = null;
+            Action<ToolStripItem> move = item =>
+            {
+                if (item == over)
+                    return;
+                if (over?.Tag is MenuCommand left)
+                    highlight(left, false);
+                over = item;
+                if (item?.Tag is MenuCommand entered)
+                    highlight(entered, true);
+            };
+            strip.MouseMove += (s, e) => move(strip.GetItemAt(e.Location));
+            strip.MouseLeave += (s, e) => move(null);
+        }
+
+        private static ToolStripItem Create(MenuCommand command, bool topLevel, Action<MenuCommand, bool> highlight, Action<MenuCommand> chosen)
         {
             if (command.Text == "-")
                 return new ToolStripSeparator();
-            ToolStripMenuItem item = new ToolStripMenuItem(command.Text) { Enabled = command.Enabled, Checked = command.Checked };
+            ToolStripMenuItem item = new ToolStripMenuItem(command.Text) { Enabled = command.Enabled, Checked = command.Checked, Tag = command };
             ImageList images = command.MenuImages;
             if (images != null && command.MenuImageIndex >= 0 && command.MenuImageIndex < images.Images.Count)
                 item.Image = images.Images[command.MenuImageIndex];
             if (command.Shortcut != Shortcut.None)
                 item.ShortcutKeyDisplayString = TypeDescriptor.GetConverter(typeof(Keys)).ConvertToString((Keys)command.Shortcut);
-            item.MouseEnter += (s, e) => highlight(command, true);
-            item.MouseLeave += (s, e) => highlight(command, false);
             if (topLevel || command.MenuCommands.Count > 0)
             {
+                FollowMouse(item.DropDown, highlight);
                 // A placeholder makes the item open a drop-down; the real items are built on opening,
                 // after PopupStart has had its say.
                 item.DropDownItems.Add(new ToolStripSeparator());
                 item.DropDownOpening += (s, e) =>
                 {
                     command.RaisePopupStart();
-                    Fill(item.DropDownItems, command.MenuCommands, false, highlight);
+                    Fill(item.DropDownItems, command.MenuCommands, false, highlight, chosen);
                 };
             }
             else
-                item.Click += (s, e) => command.RaiseClick(EventArgs.Empty);
+                item.Click += (s, e) =>
+                {
+                    if (chosen != null)
+                        chosen(command);
+                    else
+                        command.RaiseClick(EventArgs.Empty);
+                };
             return item;
         }
 
@@ -179,6 +209,7 @@ namespace Crownwood.DotNetMagic.Menus
         {
             filter = new ShortcutFilter(this);
             MenuCommands.Changed += (s, e) => MenuItems.Fill(strip.Items, MenuCommands, true, Highlight);
+            MenuItems.FollowMouse(strip, Highlight);
             Controls.Add(strip);
             Height = strip.PreferredSize.Height;
         }
@@ -255,7 +286,7 @@ namespace Crownwood.DotNetMagic.Menus
         }
     }
 
-    /// <summary>A context menu of MenuCommands, shown at a screen point by TrackPopup.</summary>
+    /// <summary>A context menu of MenuCommands, shown at a screen point by TrackPopup until it closes.</summary>
     public class PopupMenu
     {
         private ContextMenuStrip strip;
@@ -267,16 +298,59 @@ namespace Crownwood.DotNetMagic.Menus
         /// <summary>Raised when the highlight leaves an item.</summary>
         public event CommandHandler Deselected;
 
-        public void TrackPopup(Point screenPos)
+        /// <summary>Shows the menu; once it has closed, runs the command chosen and returns it (Nothing when dismissed).</summary>
+        public MenuCommand TrackPopup(Point screenPos)
         {
             if (strip == null)
-                strip = new ContextMenuStrip();
-            MenuItems.Fill(strip.Items, MenuCommands, false, (command, on) =>
             {
-                if (!on)
-                    Deselected?.Invoke(command);
-            });
+                strip = new ContextMenuStrip();
+                MenuItems.FollowMouse(strip, Highlight);
+            }
+            MenuCommand chosen = null;
+            MenuItems.Fill(strip.Items, MenuCommands, false, Highlight, command => chosen = command);
+            List<Control> watched = new List<Control>();
+            foreach (Form form in Application.OpenForms)
+                Watch(form, watched);
             strip.Show(screenPos);
+            while (strip.Visible)
+            {
+                Application.DoEvents();
+                Thread.Sleep(10);
+            }
+            foreach (Control control in watched)
+            {
+                control.MouseDown -= Dismiss;
+                control.KeyDown -= Dismiss;
+            }
+            chosen?.RaiseClick(EventArgs.Empty);
+            return chosen;
+        }
+
+        /// <summary>
+        /// Until the menu closes, a press elsewhere in the program's windows, or Escape, closes it. The press
+        /// that opened it may have left its control holding the mouse: the menu takes it.
+        /// </summary>
+        private void Watch(Control control, List<Control> watched)
+        {
+            if (control.Capture)
+                control.Capture = false;
+            control.MouseDown += Dismiss;
+            control.KeyDown += Dismiss;
+            watched.Add(control);
+            foreach (Control child in control.Controls)
+                Watch(child, watched);
+        }
+
+        private void Dismiss(object sender, EventArgs e)
+        {
+            if (!(e is KeyEventArgs key) || key.KeyCode == Keys.Escape)
+                strip.Close(ToolStripDropDownCloseReason.AppClicked);
+        }
+
+        private void Highlight(MenuCommand command, bool on)
+        {
+            if (!on)
+                Deselected?.Invoke(command);
         }
     }
 }

@@ -164,6 +164,12 @@ Public Class JobTests
                                    Key(List(picker), Keys.Escape)
                                End Sub
                    Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 42))
+                   host.Pick = Sub(picker)
+                                   Tree(picker).SelectedNode = Tree(picker).Nodes(0)
+                                   Item(picker, "tree.RC#000042.png").Selected = True
+                                   UI.ContextMenu(All(Of Evvono.Windows.Forms.ImageView)(picker).Single(), List(picker), Item(picker, "tree.RC#000042.png").Position, "Select")
+                               End Sub
+                   Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 43))
                    Dim converter As New ImageResourceTypeConverter
                    Assert.Equal("RC#000042", converter.ConvertTo(Nothing, Nothing, 42, GetType(String)))
                    Assert.Equal("(none)", converter.ConvertTo(Nothing, Nothing, 0, GetType(String)))

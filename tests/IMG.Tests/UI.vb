@@ -25,21 +25,30 @@ Partial Public Class UI
 
     ''' <summary>
     ''' Right-clicks the control at the point, as the mouse does, and clicks the item at path (such
-    ''' as "Convert To", "PNG") in the context menu the owner then shows.
+    ''' as "Convert To", "PNG") in the context menu the owner then shows, while the menu holds the
+    ''' right-click.
     ''' </summary>
     Public Shared Sub ContextMenu(ByVal owner As Control, ByVal target As Control, ByVal at As Point, ByVal ParamArray path As String())
-        Raise(target, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
         Dim popup As Object = owner.GetType().GetField("CtxMenu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
-        Dim items As ToolStripItemCollection = CType(popup.GetType().GetField("strip", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(popup), ContextMenuStrip).Items
-        Dim item As ToolStripMenuItem = Nothing
-        For Each text As String In path
-            If item IsNot Nothing Then
-                item.ShowDropDown()
-                items = item.DropDownItems
-            End If
-            item = items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = text)
-        Next
-        item.PerformClick()
+        Dim choose As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler choose.Tick, Sub()
+                                    Dim strip As ContextMenuStrip = CType(popup.GetType().GetField("strip", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(popup), ContextMenuStrip)
+                                    If strip Is Nothing OrElse Not strip.Visible Then Exit Sub
+                                    choose.Stop()
+                                    Dim items As ToolStripItemCollection = strip.Items
+                                    Dim item As ToolStripMenuItem = Nothing
+                                    For Each text As String In path
+                                        If item IsNot Nothing Then
+                                            item.ShowDropDown()
+                                            items = item.DropDownItems
+                                        End If
+                                        item = items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = text)
+                                    Next
+                                    item.PerformClick()
+                                End Sub
+        choose.Start()
+        Raise(target, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
+        choose.Stop()
         Pump()
     End Sub
 
