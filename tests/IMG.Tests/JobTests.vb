@@ -78,6 +78,23 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub TheSelectedFolderDraggedAcrossItsRenameBoxOntoAnotherMoves()
+        UI.Run(Sub()
+                   Dim d As String = NewFolder()
+                   Dim images As String = Path.Combine(d.TrimEnd("\"c), "images")
+                   Directory.CreateDirectory(Path.Combine(images, "icons"))
+                   Directory.CreateDirectory(Path.Combine(images, "sprites"))
+                   Dim tv As TreeView = Tree(OpenEditor(StartTool(d)))
+                   ' Mono begins renaming the selected folder at the press: the drag leaves the tree over the
+                   ' rename box and enters it again, and the drop follows with no DragOver between.
+                   tv.SelectedNode = Node(tv, "icons")
+                   Node(tv, "icons").BeginEdit()
+                   DragFolder(tv, Node(tv, "icons"), Node(tv, "sprites"), "OnDragEnter", "OnDragOver", "OnDragLeave", "OnDragEnter", "OnDragDrop")
+                   Assert.True(Directory.Exists(Path.Combine(images, "sprites", "icons")))
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ImageListShowsTheSelectedTgaInThePreviewListsSubfoldersFlatAndConvertsAndDeletesThroughItsMenu()
         UI.Run(Sub()
                    Dim d As String = NewFolder()

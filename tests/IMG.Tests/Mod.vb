@@ -153,13 +153,13 @@ Public Module [Mod]
 
     ''' <summary>
     ''' Drags the source node onto the target node: the tree gets the drag's enter, over and drop
-    ''' events as a mouse drag brings them.
+    ''' events as a mouse drag brings them, or the events named.
     ''' </summary>
-    Public Sub DragFolder(ByVal tv As TreeView, ByVal source As TreeNode, ByVal target As TreeNode)
+    Public Sub DragFolder(ByVal tv As TreeView, ByVal source As TreeNode, ByVal target As TreeNode, ByVal ParamArray events As String())
         tv.SelectedNode = source
         Dim at As Point = tv.PointToScreen(Center(target))
         Dim data As New DataObject(source)
-        For Each e As String In New String() {"OnDragEnter", "OnDragOver", "OnDragDrop"}
+        For Each e As String In If(events.Length > 0, events, New String() {"OnDragEnter", "OnDragOver", "OnDragDrop"})
             Raise(tv, e, New DragEventArgs(data, 0, at.X, at.Y, DragDropEffects.Move, DragDropEffects.Move))
         Next
         Pump()

@@ -253,6 +253,7 @@ Public Class FolderTreeView
         Dim n As System.Windows.Forms.TreeNode = Folders.GetNodeAt(pt)
         If (e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) Or e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Or Not DroppedFiles(e.Data) Is Nothing) AndAlso Not n Is Nothing Then
             If e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) Then
+                If CurDragDrop Is Nothing Then CurDragDrop = e.Data.GetData(GetType(System.Windows.Forms.TreeNode))
                 If Not n Is CurDragDrop Then
                     Try
                         ' The dragged folder becomes a subfolder of the target and keeps its own
