@@ -78,6 +78,23 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub TheSelectedFolderDraggedAcrossItsRenameBoxOntoAnotherMoves()
+        UI.Run(Sub()
+                   Dim d As String = NewFolder()
+                   Dim images As String = Path.Combine(d.TrimEnd("\"c), "images")
+                   Directory.CreateDirectory(Path.Combine(images, "icons"))
+                   Directory.CreateDirectory(Path.Combine(images, "sprites"))
+                   Dim tv As TreeView = Tree(OpenEditor(StartTool(d)))
+                   ' Mono begins renaming the selected folder at the press: the drag leaves the tree over the
+                   ' rename box and enters it again, and the drop follows with no DragOver between.
+                   tv.SelectedNode = Node(tv, "icons")
+                   Node(tv, "icons").BeginEdit()
+                   DragFolder(tv, Node(tv, "icons"), Node(tv, "sprites"), "OnDragEnter", "OnDragOver", "OnDragLeave", "OnDragEnter", "OnDragDrop")
+                   Assert.True(Directory.Exists(Path.Combine(images, "sprites", "icons")))
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ImageListShowsTheSelectedTgaInThePreviewListsSubfoldersFlatAndConvertsAndDeletesThroughItsMenu()
         UI.Run(Sub()
                    Dim d As String = NewFolder()
@@ -164,6 +181,12 @@ Public Class JobTests
                                    Key(List(picker), Keys.Escape)
                                End Sub
                    Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 42))
+                   host.Pick = Sub(picker)
+                                   Tree(picker).SelectedNode = Tree(picker).Nodes(0)
+                                   Item(picker, "tree.RC#000042.png").Selected = True
+                                   UI.ContextMenu(All(Of Evvono.Windows.Forms.ImageView)(picker).Single(), List(picker), Item(picker, "tree.RC#000042.png").Position, "Select")
+                               End Sub
+                   Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 43))
                    Dim converter As New ImageResourceTypeConverter
                    Assert.Equal("RC#000042", converter.ConvertTo(Nothing, Nothing, 42, GetType(String)))
                    Assert.Equal("(none)", converter.ConvertTo(Nothing, Nothing, 0, GetType(String)))
