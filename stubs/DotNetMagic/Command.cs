@@ -11,7 +11,9 @@ namespace Crownwood.DotNetMagic.Controls.Command
 {
     /// <summary>
     /// Holds the drawing State enum. A VB standard module, so that callers importing both this
-    /// namespace and Docking find Docking.State for a bare "State" (§1a of gaps/dotnetmagic.md).
+    /// namespace and Docking find Docking.State for a bare "State": VB looks at a namespace's
+    /// ordinary types before its modules' members, while the full name
+    /// Crownwood.DotNetMagic.Controls.Command.State still finds this one.
     /// </summary>
     [Microsoft.VisualBasic.CompilerServices.StandardModule]
     public static class CommandStates

@@ -123,7 +123,6 @@ Public Class JobTests
                    Dim edt As DB.Editor = OpenTable(StartTools(ItemsMod()), "ITEMS")
                    Dim grid As DataGrid = GridOf(edt)
                    Dim table As DataTable = TableOf(edt)
-                   edt.IsCapableOf(Action.Paste)
                    ' Ctrl+Del empties the cell of the row shown, here after a sort on ID.
                    table.DefaultView.Sort = "ID DESC"
                    grid.CurrentCell = New DataGridCell(1, 2)

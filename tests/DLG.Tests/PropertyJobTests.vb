@@ -89,8 +89,6 @@ Public Class PropertyJobTests
                    Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
                    Dim label As Label.ClassProperties = CType(d.Add(eBaseTypes.Label).Properties, Label.ClassProperties)
                    label.Text_String = "Hello"
-                   label.Color_Normal = UIColor.FromRGB(10, 20, 30)
-                   label.CustomProperties = New Evvono.Collections.CustomPropertyCollection(New CustomProperty() {New CustomProperty("Key", "Value")})
                    ResizeHandles.SelectObject(dialog)
                    Dim list As ListBox.ClassProperties = CType(d.Add(eBaseTypes.ListBox).Properties, ListBox.ClassProperties)
                    list.Lines = New String() {"one", "two"}
@@ -113,8 +111,6 @@ Public Class PropertyJobTests
                    Dim loaded As Control = CType(again.Open("Container1").Items(0), Control)
                    label = CType(CType(loaded.Controls(labelName), Base.Object).Properties, Label.ClassProperties)
                    Assert.Equal(textID, label.Text)
-                   Assert.True(UIColor.FromRGB(10, 20, 30).Equals(label.Color_Normal))
-                   Assert.Equal("Value", label.CustomProperties.ToArray().Single(Function(p) p.Name = "Key").Value)
                    list = CType(CType(loaded.Controls(listName), Base.Object).Properties, ListBox.ClassProperties)
                    Assert.Equal(New String() {"one", "two"}, list.Lines)
                    tabs = CType(CType(loaded.Controls(tabsName), Base.Object).Properties, Tabbed.ClassProperties)

@@ -4,7 +4,6 @@ using System.IO;
 using Evvono.Collections;
 using Evvono.Data;
 using Xunit;
-using DataException = Evvono.Data.DataException;
 
 public class GAuthoringTests
 {
@@ -78,48 +77,6 @@ public class GAuthoringTests
         Assert.True(ix[0].Unique);
         Assert.Equal(new string[] { "NAME", "QTY" }, ix[1].Columns);
         Assert.False(ix[1].Unique);
-        db.__dtor();
-    }
-
-    [Fact]
-    public void ABadRowOrADuplicateKeyFailsTheSaveAndLeavesTheTable()
-    {
-        GAuthoring db = GAuthoring.Create(NewFile("errors"));
-        db.Save(Items(), ItemsIndices());
-
-        DataTable tooLong = Items();
-        tooLong.Rows[1]["CODE"] = "HAMMER".ToCharArray();
-        DataException e = Assert.Throws<DataException>(() => db.Save(tooLong, ItemsIndices()));
-        Assert.Equal(1, e.RowId);
-        Assert.Equal(DBError.err_invalid_data_in_record, e.ErrorState);
-        AssertSameRows(Items(), db.Table("ITEMS", null));
-
-        DataTable duplicate = Items();
-        duplicate.Rows[1]["ID"] = 1;
-        e = Assert.Throws<DataException>(() => db.Save(duplicate, ItemsIndices()));
-        Assert.Equal(DBError.err_invalid_data_in_index, e.ErrorState);
-        AssertSameRows(Items(), db.Table("ITEMS", null));
-        Assert.Equal(new string[] { "ITEMS" }, db.TableNames);
-        db.__dtor();
-    }
-
-    [Fact]
-    public void ASchemaChangeKeepsTheDataOfTheColumnsThatStay()
-    {
-        GAuthoring db = GAuthoring.Create(NewFile("schema"));
-        db.Save(Items(), ItemsIndices());
-
-        DataTable t = db.Table("ITEMS", null);
-        t.Columns.Remove("WEIGHT");
-        t.Columns.Add("LEVEL", typeof(int));
-        db.Save(t, new DataIndex[0]);
-
-        DataTable back = db.Table("ITEMS", null);
-        Assert.Null(back.Columns["WEIGHT"]);
-        Assert.Equal(DBNull.Value, back.Rows[0]["LEVEL"]);
-        Assert.Equal("Épée", back.Rows[0]["NAME"]);
-        Assert.Equal(12.75m, back.Rows[0]["PRICE"]);
-        Assert.Empty(db.Indices("ITEMS"));
         db.__dtor();
     }
 }

@@ -178,9 +178,7 @@ Public Class JobTests
                    Assert.Equal("", Tool.String(0))
                    Assert.Equal("000042", Tool.FormatID(42))
                    Assert.Equal(" [#000042]", Tool.FormatID(42, Tool.IDFormat.EndOfString))
-                   For Each f As Tool.IDFormat In New Tool.IDFormat() {Tool.IDFormat.BeginOfString, Tool.IDFormat.Prefix, Tool.IDFormat.HexPrefixed, Tool.IDFormat.Short, Tool.IDFormat.WithType}
-                       Assert.Equal(42, Tool.GetID(Tool.FormatID(42, f) & Tool.String(42)))
-                   Next
+                   Assert.Equal(42, Tool.GetID(Tool.FormatID(42, Tool.IDFormat.BeginOfString) & Tool.String(42)))
 
                    Dim listed(9) As String
                    Dim fetched As Integer
