@@ -30,11 +30,16 @@ Partial Public Class UI
         Dim failure As ExceptionDispatchInfo = Nothing
         Dim done As New ManualResetEventSlim
         Work.Add(Sub()
+                     If Watchdog Is Nothing Then
+                         Watchdog = New System.Windows.Forms.Timer With {.Interval = 2000}
+                         Watchdog.Start()
+                     End If
                      Try
                          body()
                      Catch ex As Exception
                          failure = ExceptionDispatchInfo.Capture(ex)
                      End Try
+                     If Answering IsNot Nothing Then Answering.Stop()
                      AfterEach()
                      done.Set()
                  End Sub)
@@ -49,17 +54,30 @@ Partial Public Class UI
     End Sub
 
     ''' <summary>
-    ''' Runs act on the next form that shows, from inside its modal loop; titles gets its title.
+    ''' Hands each modal form that shows from now on, in turn, to the next of steps; titles, where
+    ''' given, gets their titles. A failing step is noted among the titles, and its form closed,
+    ''' rather than thrown through the form's modal loop.
     ''' </summary>
-    Public Shared Function OnNextForm(ByVal act As Action(Of Form), Optional ByVal titles As List(Of String) = Nothing) As System.Windows.Forms.Timer
+    Public Shared Function Answers(ByVal titles As List(Of String), ByVal ParamArray steps() As Action(Of Form)) As System.Windows.Forms.Timer
         Dim before As New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+        Dim shown As Form = Nothing
+        Dim i As Integer = 0
         Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
+        Answering = t
         AddHandler t.Tick, Sub()
+                               If shown IsNot Nothing AndAlso shown.Visible Then Exit Sub
                                For Each f As Form In Application.OpenForms
-                                   If Not before.Contains(f) AndAlso f.Visible Then
-                                       t.Stop()
+                                   If f.Visible AndAlso f.Modal AndAlso Not before.Contains(f) Then
+                                       shown = f
                                        If titles IsNot Nothing Then titles.Add(f.Text)
-                                       act(f)
+                                       i += 1
+                                       If i = steps.Length Then t.Stop()
+                                       Try
+                                           steps(i - 1)(f)
+                                       Catch ex As Exception
+                                           If titles IsNot Nothing Then titles.Add(ex.Message)
+                                           f.DialogResult = DialogResult.Cancel
+                                       End Try
                                        Exit Sub
                                    End If
                                Next
@@ -69,10 +87,31 @@ Partial Public Class UI
     End Function
 
     ''' <summary>
-    ''' Presses the button showing text in the next form that shows (a message box).
+    ''' The steps of the last Answers, stopped when its test ends.
+    ''' </summary>
+    Private Shared Answering As System.Windows.Forms.Timer
+
+    ''' <summary>
+    ''' Closes a modal form that no step answers, so that its test fails instead of waiting forever.
+    ''' </summary>
+    Private Shared WithEvents Watchdog As System.Windows.Forms.Timer
+    Private Shared Waiting As Form
+
+    Private Shared Sub Watchdog_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watchdog.Tick
+        Dim modal As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal)
+        If modal IsNot Nothing AndAlso modal Is Waiting Then modal.DialogResult = DialogResult.Cancel
+        Waiting = modal
+    End Sub
+
+    ''' <summary>
+    ''' Presses the button showing text in the next modal form that shows (a message box).
     ''' </summary>
     Public Shared Function Answer(ByVal text As String, ByVal titles As List(Of String)) As System.Windows.Forms.Timer
-        Return OnNextForm(Sub(f) Find(Of Button)(f, text).PerformClick(), titles)
+        Return Answers(titles, Press(text))
+    End Function
+
+    Public Shared Function Press(ByVal button As String) As Action(Of Form)
+        Return Sub(f) Find(Of Button)(f, button).PerformClick()
     End Function
 
     ''' <summary>
@@ -139,6 +178,53 @@ Partial Public Class UI
     Private Shared Sub Send(ByVal c As Control, ByVal msg As Integer, ByVal wparam As Integer)
         Dim m As Message = Message.Create(c.Handle, msg, New IntPtr(wparam), New IntPtr(1))
         If Not c.PreProcessMessage(m) Then GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, New Object() {m})
+        Pump()
+    End Sub
+
+    ''' <summary>
+    ''' A new empty folder of the test's own, written as the program passes a MOD folder to the
+    ''' tools: ending with "\".
+    ''' </summary>
+    Public Shared Function NewFolder() As String
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "gleditor-test-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Return dir & "\"
+    End Function
+
+    ''' <summary>
+    ''' Closes the editor's window as the program closes its tab, keeping the editor.
+    ''' </summary>
+    Public Shared Sub CloseEditor(ByVal edt As Evvono.Interfaces.IEditor)
+        Dim f As Form = CType(edt, Control).FindForm()
+        edt.NotifyClosed()
+        f.Controls.Remove(CType(edt, Control))
+        f.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' The item at path (such as "File", "New", "Dialog Resource") among items, each menu on the
+    ''' way opened as a click on it opens it.
+    ''' </summary>
+    Public Shared Function MenuItem(ByVal items As ToolStripItemCollection, ByVal ParamArray path() As String) As ToolStripMenuItem
+        Dim item As ToolStripMenuItem = Nothing
+        For Each text As String In path
+            If item IsNot Nothing Then
+                item.ShowDropDown()
+                items = item.DropDownItems
+            End If
+            item = items.OfType(Of ToolStripMenuItem)().First(Function(m) m.Text.Replace("&", "") = text)
+        Next
+        Return item
+    End Function
+
+    ''' <summary>
+    ''' Clicks the command at path under menu (menu itself, with no path), as the menu bar does.
+    ''' </summary>
+    Public Shared Sub Click(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal ParamArray path() As String)
+        For Each text As String In path
+            menu = menu.MenuCommands(text)
+        Next
+        GetType(Crownwood.DotNetMagic.Menus.MenuCommand).GetMethod("RaiseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(menu, New Object() {EventArgs.Empty})
         Pump()
     End Sub
 

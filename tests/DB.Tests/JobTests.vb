@@ -106,7 +106,7 @@ Public Class JobTests
                                       c.DataType = GetType(Short)
                                       UI.Find(Of Button)(f, "BtnOk").PerformClick()
                                   End Sub)
-                   Click(edt, "Edit Table schema...")
+                   Click(edt.AdditionalMenu, "Edit Table schema...")
                    Assert.Equal(New String() {"CODE", "ID", "PRICE", "TEXTID", "LEVEL"}, GridOf(edt).TableStyles(0).GridColumnStyles.Cast(Of DataGridColumnStyle)().Select(Function(c) c.MappingName).ToArray())
                    TableOf(edt).Rows(0)("LEVEL") = 9
                    Assert.True(edt.DoAction(Action.Save))
@@ -194,7 +194,7 @@ Public Class JobTests
                                       index.Unique = True
                                       UI.Find(Of Button)(f, "BtnOk").PerformClick()
                                   End Sub, Press("OK"))
-                   Click(edt, "Edit Indices...")
+                   Click(edt.AdditionalMenu, "Edit Indices...")
                    Assert.Equal(New String() {"CODE", "ID", "NAME", "PRICE", "TEXTID"}, dropDown.Offered)
                    Assert.Equal("ID", shown)
                    Assert.Equal("Warning: Limitation of the editor", titles(1))
@@ -225,11 +225,11 @@ Public Class JobTests
                                                      CType(f.AcceptButton, Button).PerformClick()
                                                  End Sub
                    Answers(titles, pick)
-                   Click(edt, "Export CSV...")
+                   Click(edt.AdditionalMenu, "Export CSV...")
                    Dim rows As Object()() = table.Rows.Cast(Of DataRow)().Select(Function(r) r.ItemArray).ToArray()
                    table.Rows.Clear()
                    Answers(titles, pick)
-                   Click(edt, "Import CSV...")
+                   Click(edt.AdditionalMenu, "Import CSV...")
                    Assert.Equal(New String() {"Export to CSV File", "Import from CSV File"}, titles.ToArray())
                    Assert.Equal(rows, table.Rows.Cast(Of DataRow)().Select(Function(r) r.ItemArray).ToArray())
                End Sub)

@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Reflection
 Imports System.Xml
 
@@ -7,15 +6,6 @@ Imports System.Xml
 ''' tools started on it as the program does, and the editors they hand out shown in a window.
 ''' </summary>
 Public Module [Mod]
-
-    ''' <summary>
-    ''' A new MOD folder, written as the program passes it to the tools: ending with "\".
-    ''' </summary>
-    Public Function NewFolder() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "db-test-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Return dir & "\"
-    End Function
 
     ''' <summary>
     ''' ITEMS: CODE CHAR(4) NOT NULL, ID, NAME VARCHAR(20), PRICE and a string-table entry TEXTID.
@@ -50,14 +40,9 @@ Public Module [Mod]
     ''' </summary>
     Public Function StartTools(ByVal Basedir As String, Optional ByVal DBTool As String = "<TOOL/>") As DB.Tool
         ' What a failed test left open goes first.
-        If Answering IsNot Nothing Then Answering.Stop()
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
             f.Dispose()
         Next
-        If Watchdog Is Nothing Then
-            Watchdog = New System.Windows.Forms.Timer With {.Interval = 2000}
-            Watchdog.Start()
-        End If
         Dim xml As New XmlDocument
         xml.LoadXml("<TOOL><DefaultLanguage>english</DefaultLanguage></TOOL>")
         Assert.True(New STR.Tool().Init(Basedir, xml.DocumentElement, 16))
@@ -90,16 +75,6 @@ Public Module [Mod]
     End Function
 
     ''' <summary>
-    ''' Closes the editor's window as the program closes its tab.
-    ''' </summary>
-    Public Sub CloseEditor(ByVal edt As DB.Editor)
-        Dim f As Form = edt.FindForm()
-        edt.NotifyClosed()
-        f.Controls.Remove(edt)
-        f.Dispose()
-    End Sub
-
-    ''' <summary>
     ''' Closes the editor and the MOD, opens the MOD again and gives ITEMS as it comes back.
     ''' </summary>
     Public Function Reopened(ByVal Basedir As String, ByVal t As DB.Tool, ByVal edt As DB.Editor) As DataTable
@@ -114,70 +89,6 @@ Public Module [Mod]
 
     Public Function TableOf(ByVal edt As DB.Editor) As DataTable
         Return CType(GridOf(edt).DataSource, DataTable)
-    End Function
-
-    ''' <summary>
-    ''' Clicks a command of the editor's Table menu, as the menu bar does.
-    ''' </summary>
-    Public Sub Click(ByVal edt As DB.Editor, ByVal text As String)
-        Click(edt.AdditionalMenu.MenuCommands(text))
-    End Sub
-
-    Public Sub Click(ByVal cmd As Crownwood.DotNetMagic.Menus.MenuCommand)
-        GetType(Crownwood.DotNetMagic.Menus.MenuCommand).GetMethod("RaiseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(cmd, New Object() {EventArgs.Empty})
-    End Sub
-
-    ''' <summary>
-    ''' Hands each modal form that shows from now on, in turn, to the next of steps; titles gets
-    ''' their titles.
-    ''' </summary>
-    Public Sub Answers(ByVal titles As List(Of String), ByVal ParamArray steps() As Action(Of Form))
-        Dim shown As Form = Nothing
-        Dim i As Integer = 0
-        Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
-        Answering = t
-        AddHandler t.Tick, Sub()
-                               If shown IsNot Nothing AndAlso shown.Visible Then Exit Sub
-                               For Each f As Form In Application.OpenForms
-                                   If f.Visible AndAlso f.Modal Then
-                                       shown = f
-                                       titles.Add(f.Text)
-                                       i += 1
-                                       If i = steps.Length Then t.Stop()
-                                       ' A failing step is noted among the titles, and its form closed, rather
-                                       ' than thrown through the form's modal loop.
-                                       Try
-                                           steps(i - 1)(f)
-                                       Catch ex As Exception
-                                           titles.Add(ex.Message)
-                                           f.DialogResult = DialogResult.Cancel
-                                       End Try
-                                       Exit Sub
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-    End Sub
-
-    ''' <summary>
-    ''' The steps of the last Answers, stopped when the next test starts its tools.
-    ''' </summary>
-    Private Answering As System.Windows.Forms.Timer
-
-    ''' <summary>
-    ''' Closes a modal form that no step answers, so that its test fails instead of waiting forever.
-    ''' </summary>
-    Private WithEvents Watchdog As System.Windows.Forms.Timer
-    Private Waiting As Form
-
-    Private Sub Watchdog_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watchdog.Tick
-        Dim modal As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal)
-        If modal IsNot Nothing AndAlso modal Is Waiting Then modal.DialogResult = DialogResult.Cancel
-        Waiting = modal
-    End Sub
-
-    Public Function Press(ByVal button As String) As Action(Of Form)
-        Return Sub(f) UI.Find(Of Button)(f, button).PerformClick()
     End Function
 
     ''' <summary>

@@ -23,11 +23,7 @@ Public Class Dialogs
     ''' it: ending with "\").
     ''' </summary>
     Public Sub New(Optional ByVal folder As String = Nothing)
-        If folder Is Nothing Then
-            folder = Path.Combine(Path.GetTempPath(), "dlg-test-" & Guid.NewGuid().ToString("N"))
-            Directory.CreateDirectory(folder)
-            folder &= "\"
-        End If
+        If folder Is Nothing Then folder = UI.NewFolder()
         Me.Folder = folder
         Dim strings As New STR.Tool
         Assert.True(strings.Init(folder, Nothing, 16))
@@ -68,7 +64,7 @@ Public Class Dialogs
     ''' File > New > Dialog Resource.
     ''' </summary>
     Public Function NewDialog() As Editor
-        GetType(Crownwood.DotNetMagic.Menus.MenuCommand).GetMethod("RaiseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Tool.NewItems(0), New Object() {EventArgs.Empty})
+        UI.Click(Tool.NewItems(0))
         Return Editor
     End Function
 

@@ -189,24 +189,6 @@ Public Class PropertyJobTests
                End Sub)
     End Sub
 
-    ''' <summary>
-    ''' Clicks the item of the menu's submenu.
-    ''' </summary>
-    Friend Shared Sub Click(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal submenu As String, ByVal item As String)
-        For i As Integer = 0 To menu.MenuCommands.Count - 1
-            If menu.MenuCommands(i).Text = submenu Then
-                For j As Integer = 0 To menu.MenuCommands(i).MenuCommands.Count - 1
-                    If menu.MenuCommands(i).MenuCommands(j).Text = item Then
-                        GetType(Crownwood.DotNetMagic.Menus.MenuCommand).GetMethod("RaiseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu.MenuCommands(i).MenuCommands(j), New Object() {EventArgs.Empty})
-                        UI.Pump()
-                        Exit Sub
-                    End If
-                Next
-            End If
-        Next
-        Throw New ArgumentException(submenu & " > " & item)
-    End Sub
-
     <Fact>
     Public Sub OptionsTakeEffectAtOnceAndTheGridOptionsStayForTheNextStart()
         UI.Run(Sub()
@@ -216,29 +198,20 @@ Public Class PropertyJobTests
                    Dim drawGrid As Boolean = GlobalOptions.DrawGrid
                    Click(edt.AdditionalMenu, "&Options", "&Draw Grid")
                    Assert.Equal(Not drawGrid, GlobalOptions.DrawGrid)
-                   ClickSub(edt.AdditionalMenu, "&Options", "&Grid Size", "16 x 16")
+                   Click(edt.AdditionalMenu, "&Options", "&Grid Size", "16 x 16")
                    Assert.Equal(New Size(16, 16), GlobalOptions.GridSize)
                    d.Save()
-                   ClickSub(edt.AdditionalMenu, "&Options", "&Workspace Dimensions", "640 x 480")
+                   Click(edt.AdditionalMenu, "&Options", "&Workspace Dimensions", "640 x 480")
                    Assert.Equal(New Size(640, 480), GlobalOptions.WorkspaceDimensions)
                    Assert.False(edt.Saved)
                    Assert.Equal(New Size(660, 500), CType(dialog, Control).Parent.Size)
                    GlobalOptions.Init()
                    Assert.Equal(Not drawGrid, GlobalOptions.DrawGrid)
                    Assert.Equal(New Size(16, 16), GlobalOptions.GridSize)
-                   ClickSub(edt.AdditionalMenu, "&Options", "&Grid Size", "8 x 8")
+                   Click(edt.AdditionalMenu, "&Options", "&Grid Size", "8 x 8")
                    Click(edt.AdditionalMenu, "&Options", "&Draw Grid")
                    d.Close()
                End Sub)
-    End Sub
-
-    Private Shared Sub ClickSub(ByVal menu As Crownwood.DotNetMagic.Menus.MenuCommand, ByVal submenu As String, ByVal item As String, ByVal subitem As String)
-        For i As Integer = 0 To menu.MenuCommands.Count - 1
-            If menu.MenuCommands(i).Text = submenu Then
-                Click(menu.MenuCommands(i), item, subitem)
-                Exit Sub
-            End If
-        Next
     End Sub
 
 End Class

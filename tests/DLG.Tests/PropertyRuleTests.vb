@@ -75,8 +75,8 @@ Public Class PropertyRuleTests
                    For Each label As Control In labels
                        ResizeHandles.SelectObject(CType(label, DLG.Base.Object), label IsNot labels(0))
                    Next
-                   PropertyJobTests.Click(edt.AdditionalMenu, "&Vertical Spacing", "&Make Equal")
-                   PropertyJobTests.Click(edt.AdditionalMenu, "&Center in Form", "&Horizontally")
+                   Click(edt.AdditionalMenu, "&Vertical Spacing", "&Make Equal")
+                   Click(edt.AdditionalMenu, "&Center in Form", "&Horizontally")
                    ResizeHandles.DeselectAll()
                    ' Every gap takes the first one: 56 - (16 + 23) = 17.
                    Assert.Equal(New Integer() {16, 56, 96}, labels.Select(Function(l) l.Top).ToArray())

@@ -28,17 +28,11 @@ Public Class MainFrameTests
         Return frame
     End Function
 
-    Private Shared Function NewFolder() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "gleditor-test-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Return dir
-    End Function
-
     Private Shared Sub OpenMod(ByVal frame As MainFrame, ByVal gmi As String)
-        UI.OnNextForm(Sub(dialog)
-                         UI.Find(Of ComboBox)(dialog, Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = gmi
-                         UI.Find(Of Button)(dialog, "Open").PerformClick()
-                     End Sub)
+        UI.Answers(Nothing, Sub(dialog)
+                                  UI.Find(Of ComboBox)(dialog, Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = gmi
+                                  UI.Find(Of Button)(dialog, "Open").PerformClick()
+                              End Sub)
         UI.ClickMenu(frame, "File", "Open MOD...")
     End Sub
 
@@ -72,16 +66,16 @@ Public Class MainFrameTests
     <Fact>
     Public Sub NewModAsksForAFolderAndANameThenWritesTheModFile()
         UI.Start(Sub()
-                   Dim dir As String = NewFolder()
+                   Dim dir As String = UI.NewFolder().TrimEnd("\"c)
                    Environment.CurrentDirectory = dir
                    Dim frame As MainFrame = StartFrame()
-                   UI.OnNextForm(Sub(folders)
-                                    UI.OnNextForm(Sub(name)
-                                                     UI.Find(Of TextBox)(name).Text = "Alpha"
-                                                     UI.Find(Of Button)(name, "Ok").PerformClick()
-                                                 End Sub)
-                                    UI.Find(Of Button)(folders, "OK").PerformClick()
-                                End Sub)
+                   UI.Answers(Nothing, Sub(folders)
+                                             UI.Answers(Nothing, Sub(name)
+                                                                       UI.Find(Of TextBox)(name).Text = "Alpha"
+                                                                       UI.Find(Of Button)(name, "Ok").PerformClick()
+                                                                   End Sub)
+                                             UI.Find(Of Button)(folders, "OK").PerformClick()
+                                         End Sub)
                    UI.ClickMenu(frame, "File", "New MOD...")
 
                    Dim gmi As New XmlDocument
@@ -97,7 +91,7 @@ Public Class MainFrameTests
     <Fact>
     Public Sub OpenModShowsTheModAndSaveModKeepsThePreviousFile()
         UI.Start(Sub()
-                   Dim dir As String = NewFolder()
+                   Dim dir As String = UI.NewFolder().TrimEnd("\"c)
                    Dim gmi As String = Path.Combine(dir, "Beta.gmi")
                    File.WriteAllText(gmi, "<?xml version=""1.0""?><MOD></MOD>")
                    Dim frame As MainFrame = StartFrame()
@@ -150,7 +144,7 @@ Public Class MainFrameTests
     <Fact>
     Public Sub EditMenuAndToolbarReachTheActiveEditor()
         UI.Start(Sub()
-                   Dim dir As String = NewFolder()
+                   Dim dir As String = UI.NewFolder().TrimEnd("\"c)
                    Directory.CreateDirectory(Path.Combine(dir, "images"))
                    For Each name As String In New String() {"a.png", "b.png"}
                        Using bmp As New Bitmap(4, 4)
@@ -169,10 +163,10 @@ Public Class MainFrameTests
                    Assert.True(UI.MenuItem(frame, "Edit", "Clear").Enabled)
 
                    Dim asked As String = Nothing
-                   UI.OnNextForm(Sub(box)
-                                    asked = box.Text
-                                    UI.Find(Of Button)(box, "No").PerformClick()
-                                End Sub)
+                   UI.Answers(Nothing, Sub(box)
+                                             asked = box.Text
+                                             UI.Find(Of Button)(box, "No").PerformClick()
+                                         End Sub)
                    PressToolbar(frame, 12)
                    Assert.NotNull(asked)
                    Assert.Equal(2, Directory.GetFiles(Path.Combine(dir, "images")).Length)
@@ -183,7 +177,7 @@ Public Class MainFrameTests
     <Fact>
     Public Sub CancelAtTheSavePromptKeepsTheModItsEditorAndTheWindow()
         UI.Start(Sub()
-                   Dim gmi As String = Path.Combine(NewFolder(), "Delta.gmi")
+                   Dim gmi As String = Path.Combine(UI.NewFolder().TrimEnd("\"c), "Delta.gmi")
                    File.WriteAllText(gmi, "<MOD/>")
                    Dim frame As MainFrame = StartFrame()
                    OpenMod(frame, gmi)
@@ -220,7 +214,7 @@ Public Class MainFrameTests
     <Fact>
     Public Sub AMalformedModFileLoadsAsAnEmptyMod()
         UI.Start(Sub()
-                   Dim gmi As String = Path.Combine(NewFolder(), "Broken.gmi")
+                   Dim gmi As String = Path.Combine(UI.NewFolder().TrimEnd("\"c), "Broken.gmi")
                    File.WriteAllText(gmi, "<MOD><TOOL ToolName=")
                    Dim frame As MainFrame = StartFrame()
                    OpenMod(frame, gmi)
@@ -267,10 +261,10 @@ Public Class MainFrameTests
         UI.Start(Sub()
                    Dim frame As MainFrame = StartFrame()
                    Dim shown As Form = Nothing
-                   UI.OnNextForm(Sub(dialog)
-                                    shown = dialog
-                                    dialog.Close()
-                                End Sub)
+                   UI.Answers(Nothing, Sub(dialog)
+                                             shown = dialog
+                                             dialog.Close()
+                                         End Sub)
                    UI.ClickMenu(frame, "Help", "About...")
                    Assert.IsType(Of About)(shown)
                    Assert.Equal("GLEditor version " & GetType(MainFrame).Assembly.GetName().Version.ToString(3), UI.Find(Of Label)(shown).Text)
@@ -281,7 +275,7 @@ Public Class MainFrameTests
     <Fact>
     Public Sub ADamagedLayoutFileIsDeletedAtStart()
         ' The program ends after its message, so it runs as a process of its own.
-        Dim home As String = NewFolder()
+        Dim home As String = UI.NewFolder().TrimEnd("\"c)
         Dim layout As String = Path.Combine(home, "GLEditor", "GLEditor", "Toolbars.xml")
         Directory.CreateDirectory(Path.GetDirectoryName(layout))
         File.WriteAllText(layout, "<DockingConfig><Zone Edge=")

@@ -41,16 +41,7 @@ Partial Public Class UI
     ''' Opens the menus of the frame's menu bar along path, as a click on each would, and gives the last item.
     ''' </summary>
     Public Shared Function MenuItem(ByVal frame As Form, ByVal ParamArray path() As String) As ToolStripMenuItem
-        Dim items As ToolStripItemCollection = Find(Of MenuStrip)(frame).Items
-        Dim item As ToolStripMenuItem = Nothing
-        For Each text As String In path
-            If item IsNot Nothing Then
-                item.ShowDropDown()
-                items = item.DropDownItems
-            End If
-            item = items.OfType(Of ToolStripMenuItem)().First(Function(m) m.Text.Replace("&", "") = text)
-        Next
-        Return item
+        Return MenuItem(Find(Of MenuStrip)(frame).Items, path)
     End Function
 
     Public Shared Sub ClickMenu(ByVal frame As Form, ByVal ParamArray path() As String)

@@ -66,7 +66,7 @@ Public Class JobTests
                    UI.ContextMenu(folders, tv, Center(Node(tv, "sprites")), "Delete")
                    Assert.Equal(New String() {"Delete"}, titles.ToArray())
                    Assert.False(Directory.Exists(Path.Combine(images, "sprites")))
-                   OnNextForm(Sub(f) ChooseFile(f, outside))
+                   Answers(Nothing, Sub(f) ChooseFile(f, outside))
                    UI.ContextMenu(folders, tv, Center(Node(tv, "icons")), "Add Images...")
                    Assert.Matches("^icons/logo\.RC#\d{6}\.png$", Files(d).Single())
                    Assert.True(IO.File.Exists(outside))
@@ -154,7 +154,7 @@ Public Class JobTests
                    Pump()
                    Tree(edt).Nodes(0).Nodes(0).EndEdit(True)
                    Assert.Equal(New String() {"images", "  made"}, Labels(Tree(edt).Nodes).ToArray())
-                   Key(List(edt), Keys.F5)
+                   SendKey(List(edt), Keys.F5)
                    Assert.Equal(New String() {"  later", "  made", "images"}, Labels(Tree(edt).Nodes).OrderBy(Function(l) l).ToArray())
                End Sub)
     End Sub
@@ -178,7 +178,7 @@ Public Class JobTests
                    Assert.Equal("icons 000043", seen)
                    host.Pick = Sub(picker)
                                    Item(picker, "tree.RC#000042.png").Selected = False
-                                   Key(List(picker), Keys.Escape)
+                                   SendKey(List(picker), Keys.Escape)
                                End Sub
                    Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 42))
                    host.Pick = Sub(picker)

@@ -5,15 +5,6 @@
 Public Module [Mod]
 
     ''' <summary>
-    ''' A new MOD folder, written as the program passes it to the tools: ending with "\".
-    ''' </summary>
-    Public Function NewFolder() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "img-test-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Path.Combine(dir, "images"))
-        Return dir & "\"
-    End Function
-
-    ''' <summary>
     ''' Writes a picture of the size and colour under the MOD's images folder (or at a full path), in
     ''' the format its extension names; ".tga" is an uncompressed 24-bit TARGA file.
     ''' </summary>

@@ -35,29 +35,11 @@ Partial Public Class UI
                                     Dim strip As ContextMenuStrip = CType(popup.GetType().GetField("strip", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(popup), ContextMenuStrip)
                                     If strip Is Nothing OrElse Not strip.Visible Then Exit Sub
                                     choose.Stop()
-                                    Dim items As ToolStripItemCollection = strip.Items
-                                    Dim item As ToolStripMenuItem = Nothing
-                                    For Each text As String In path
-                                        If item IsNot Nothing Then
-                                            item.ShowDropDown()
-                                            items = item.DropDownItems
-                                        End If
-                                        item = items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = text)
-                                    Next
-                                    item.PerformClick()
+                                    MenuItem(strip.Items, path).PerformClick()
                                 End Sub
         choose.Start()
         Raise(target, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
         choose.Stop()
-        Pump()
-    End Sub
-
-    ''' <summary>
-    ''' Hands the control a key press, as its window does with the key-down message.
-    ''' </summary>
-    Public Shared Sub Key(ByVal target As Control, ByVal pressed As Keys)
-        Dim m As Message = Message.Create(target.Handle, &H100, New IntPtr(pressed), IntPtr.Zero)
-        GetType(Control).GetMethod("ProcessKeyMessage", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, New Object() {m})
         Pump()
     End Sub
 
