@@ -46,7 +46,7 @@ Public Class JobTests
         UI.Run(Sub()
                    Dim d As String = NewFolder()
                    Dim images As String = Path.Combine(d.TrimEnd("\"c), "images")
-                   Directory.CreateDirectory(Path.Combine(images, "icons"))
+                   Directory.CreateDirectory(Path.Combine(images, "icons", "small"))
                    Dim outside As String = Picture(d, Path.Combine(NewFolder().TrimEnd("\"c), "logo.png"), 8, 8, Color.Orange)
                    Dim edt As Editor = OpenEditor(StartTool(d))
                    Dim folders As Evvono.Windows.Forms.FolderTreeView = All(Of Evvono.Windows.Forms.FolderTreeView)(edt).Single()
@@ -57,6 +57,14 @@ Public Class JobTests
                    Node(tv, "New Folder").EndEdit(False)
                    Pump()
                    Assert.Equal(New String() {"icons", "sprites"}, Directory.GetDirectories(images).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+                   ' A collapsed folder with subfolders gets its New Folder too, in the rename box.
+                   UI.ContextMenu(folders, tv, Center(Node(tv, "icons")), "Create Subfolder")
+                   Assert.True(Directory.Exists(Path.Combine(images, "icons", "New Folder")))
+                   Assert.Same(Node(tv, "icons"), Node(tv, "New Folder").Parent)
+                   All(Of TextBox)(tv).Single(Function(b) b.Visible).Text = "large"
+                   Node(tv, "New Folder").EndEdit(False)
+                   Pump()
+                   Assert.True(Directory.Exists(Path.Combine(images, "icons", "large")))
                    Dim titles As New List(Of String)
                    Dim guard As System.Windows.Forms.Timer = Answer("No", titles)
                    UI.ContextMenu(folders, tv, Center(tv.Nodes(0)), "Delete")

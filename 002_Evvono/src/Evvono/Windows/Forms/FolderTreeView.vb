@@ -58,6 +58,8 @@ Public Class FolderTreeView
         While (Directory.Exists(System.IO.Path.Combine(_RightClickNode.Tag.ToString, NewName)))
             NewName = NewName & "(1)"
         End While
+        ' Expanded first, so that listing its subfolders from disk does not drop the new node.
+        _RightClickNode.Expand()
         Dim n As System.Windows.Forms.TreeNode = _RightClickNode.Nodes.Add(NewName)
         n.Tag = System.IO.Path.Combine(_RightClickNode.Tag.ToString, NewName)
         Directory.CreateDirectory(n.Tag.ToString)
