@@ -154,7 +154,7 @@ Public Class PropertyJobTests
     End Sub
 
     <Fact>
-    Public Sub TheDialogsMenuAlignsSizesAndOrdersTheSelectedControls()
+    Public Sub TheDialogsMenuAlignsSizesSpacesAndOrdersTheSelectedControlsAndMarksTheDialogUnsaved()
         UI.Run(Sub()
                    Dim d As New Dialogs
                    Dim edt As DLG.Editor = d.NewDialog()
@@ -166,10 +166,12 @@ Public Class PropertyJobTests
                    Dim b As Base.Object = d.Add(eBaseTypes.Button)
                    b.Properties.LocationLeft = "120"
                    b.Properties.SizeWidth = "40"
+                   d.Save()
                    ResizeHandles.SelectObject(a)
                    ResizeHandles.SelectObject(b, True)
                    Click(edt.AdditionalMenu, "&Align", "Lefts")
-                   ' A new size or order marks the dialog unsaved, and the size is the one saved.
+                   ' Each command marks the dialog unsaved, and what it shows is what Save writes.
+                   Assert.False(edt.Saved)
                    d.Save()
                    ResizeHandles.SelectObject(a)
                    ResizeHandles.SelectObject(b, True)
@@ -185,7 +187,29 @@ Public Class PropertyJobTests
                    Assert.False(edt.Saved)
                    ResizeHandles.DeselectAll()
                    Assert.Equal(1, CType(dialog, Control).Controls.GetChildIndex(CType(a, Control)))
+                   d.Save()
+                   ResizeHandles.SelectObject(a)
+                   ResizeHandles.SelectObject(b, True)
+                   Click(edt.AdditionalMenu, "&Horizontal Spacing", "&Remove")
+                   Assert.False(edt.Saved)
+                   ' Align to Grid on a control already at a grid point changes its size alone.
+                   a.Properties.LocationTop = "16"
+                   a.Properties.SizeWidth = "43"
+                   d.Save()
+                   ResizeHandles.SelectObject(a)
+                   Click(edt.AdditionalMenu, "&Align", "Align to Grid")
+                   Assert.False(edt.Saved)
+                   ResizeHandles.DeselectAll()
+                   Dim shown As Rectangle() = {CType(a, Control).Bounds, CType(b, Control).Bounds}
+                   Dim names As String() = {a.Properties.Name, b.Properties.Name}
+                   d.Save()
                    d.Close()
+
+                   Dim again As New Dialogs(d.Folder)
+                   Dim loaded As Control = CType(again.Open(dialog.Properties.Name).Items(0), Control)
+                   Assert.Equal(shown, names.Select(Function(n) loaded.Controls(n).Bounds).ToArray())
+                   Assert.Equal(0, shown(0).Width Mod GlobalOptions.GridSize.Width)
+                   again.Close()
                End Sub)
     End Sub
 

@@ -268,6 +268,7 @@ Public Class Editor : Implements IContainer
                     (obj.Properties.Parent.Width - obj.Properties._ResizeHandles.Width) \ 2
             End If
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatC_CenterV(ByVal sender As Object, ByVal e As EventArgs)
         Dim obj As Base.Object
@@ -277,6 +278,7 @@ Public Class Editor : Implements IContainer
                     (obj.Properties.Parent.Height - obj.Properties._ResizeHandles.Height) \ 2
             End If
         Next
+        _Saved = False
     End Sub
 
     Protected Sub SetGapsV(ByVal Objs() As Base.Object, ByVal Gaps() As Integer)
@@ -288,6 +290,7 @@ Public Class Editor : Implements IContainer
             Objs(r + 1).Properties._ResizeHandles.Top = _
                 CType(Objs(r), Control).Top + CType(Objs(r), Control).Height + Gaps(r) - Evvono.Windows.Forms.ResizeHandles.Border
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatV_Equal(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -353,6 +356,7 @@ Public Class Editor : Implements IContainer
             Objs(r + 1).Properties._ResizeHandles.Left = _
             CType(Objs(r), Control).Left + CType(Objs(r), Control).Width + Gaps(r) - Evvono.Windows.Forms.ResizeHandles.Border
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatH_Equal(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -417,6 +421,7 @@ Public Class Editor : Implements IContainer
         For Each o In RealObj
             o.Properties._ResizeHandles.Left = Pos
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatA_Centers(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -429,6 +434,7 @@ Public Class Editor : Implements IContainer
             o.Properties._ResizeHandles.Left = _
             Pos - o.Properties._ResizeHandles.Width \ 2
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatA_Rights(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -438,6 +444,7 @@ Public Class Editor : Implements IContainer
             o.Properties._ResizeHandles.Left = _
             Pos - o.Properties._ResizeHandles.Width
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatA_Tops(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -446,6 +453,7 @@ Public Class Editor : Implements IContainer
         For Each o In RealObj
             o.Properties._ResizeHandles.Top = Pos
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatA_Middles(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -456,6 +464,7 @@ Public Class Editor : Implements IContainer
             o.Properties._ResizeHandles.Top = _
              Pos - o.Properties._ResizeHandles.Height \ 2
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatA_Bottoms(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -465,6 +474,7 @@ Public Class Editor : Implements IContainer
             o.Properties._ResizeHandles.Top = _
             Pos - o.Properties._ResizeHandles.Height
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatA_Grid(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
@@ -474,7 +484,9 @@ Public Class Editor : Implements IContainer
             ' second call working on the bounds returned by the first.
             o.Properties._ResizeHandles.Bounds = Evvono.Windows.Forms.ResizeHandles.AdjustRectWithGrid(o.Properties._ResizeHandles.Bounds, AnchorStyles.Top Or AnchorStyles.Left)
             o.Properties._ResizeHandles.Bounds = Evvono.Windows.Forms.ResizeHandles.AdjustRectWithGrid(o.Properties._ResizeHandles.Bounds, AnchorStyles.Bottom Or AnchorStyles.Right)
+            o.Properties.RecalcRelativeValues()
         Next
+        _Saved = False
     End Sub
     Protected Sub FormatM_Width(ByVal sender As Object, ByVal e As EventArgs)
         Dim RealObj() As Base.Object = FormattableObjects()
