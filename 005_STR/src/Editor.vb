@@ -593,10 +593,10 @@ Public Class Editor
                Case Evvono.Interfaces.Tool.Action.Copy
                    ' SendKeys sends the key to whichever control has focus, so the grid's own
                    ' clipboard handling does the work.
-                   System.Windows.Forms.SendKeys.Send("^C")
+                   System.Windows.Forms.SendKeys.SendWait("^C")
                    InvokeCapabilitiesChanged()
                Case Evvono.Interfaces.Tool.Action.Cut
-                   System.Windows.Forms.SendKeys.Send("^X")
+                   System.Windows.Forms.SendKeys.SendWait("^X")
                    InvokeCapabilitiesChanged()
                Case Evvono.Interfaces.Tool.Action.Paste
                    System.Windows.Forms.SendKeys.Send("^V")

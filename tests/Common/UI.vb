@@ -182,6 +182,17 @@ Partial Public Class UI
     End Sub
 
     ''' <summary>
+    ''' Gives f's window the X input focus, as a window manager does when the user clicks the window:
+    ''' Mono sends the keys of SendKeys to that window, and Xvfb runs no window manager.
+    ''' </summary>
+    Public Shared Sub FocusWindow(ByVal f As Form)
+        Dim x11 As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11")
+        Dim setFocus As Reflection.MethodInfo = x11.GetMethod("XSetInputFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim display As Object = x11.GetField("DisplayHandle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        setFocus.Invoke(Nothing, New Object() {display, f.Handle, [Enum].ToObject(setFocus.GetParameters()(2).ParameterType, 0), IntPtr.Zero})
+    End Sub
+
+    ''' <summary>
     ''' A new empty folder of the test's own, written as the program passes a MOD folder to the
     ''' tools: ending with "\".
     ''' </summary>

@@ -113,13 +113,25 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub PasteIsOfferedWhenTheClipboardHoldsText()
+    Public Sub PasteIsOfferedAsSoonAsCopyPutsTheTextOnTheClipboard()
         UI.Run(Sub()
-                   Dim edt As Editor = OpenEditor(StartTool(NewFolder()))
+                   Dim t As Tool = StartTool(NewFolder())
+                   Table().AddLanguage("english")
+                   Table()(1, "english") = "One"
+                   Dim edt As Editor = OpenEditor(t)
                    Clipboard.Clear()
                    Assert.False(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Paste))
-                   Clipboard.SetText("hello")
-                   Assert.True(edt.IsCapableOf(Evvono.Interfaces.Tool.Action.Paste))
+                   Dim grid As DataGrid = UI.Find(Of DataGrid)(edt, "_DataGridByID")
+                   Dim box As TextBox = CType(grid.TableStyles(0).GridColumnStyles(2), DataGridTextBoxColumn).TextBox
+                   UI.FocusWindow(edt.FindForm())
+                   box.Focus()
+                   box.SelectAll()
+                   ' The host asks at once, as its Edit menu and toolbar do.
+                   Dim pasteOffered As Boolean = False
+                   AddHandler edt.CapabilitiesChanged, Sub(e) pasteOffered = e.IsCapableOf(Evvono.Interfaces.Tool.Action.Paste)
+                   edt.DoAction(Evvono.Interfaces.Tool.Action.Copy)
+                   Assert.True(pasteOffered)
+                   Assert.Equal("One", Clipboard.GetText())
                    CloseEditor(edt)
                End Sub)
     End Sub

@@ -81,12 +81,12 @@ Namespace DB
                 Case Tool.Action.Copy
                     ' Copy, Cut and Paste are forwarded as keystrokes ("^" is Ctrl in SendKeys) to
                     ' whichever control has focus, such as a cell being edited.
-                    System.Windows.Forms.SendKeys.Send("^C")
+                    System.Windows.Forms.SendKeys.SendWait("^C")
                     ' Capabilities are re-queried so that Paste is enabled once the clipboard
                     ' holds text.
                     InvokeCapabilitiesChanged()
                 Case Tool.Action.Cut
-                    System.Windows.Forms.SendKeys.Send("^X")
+                    System.Windows.Forms.SendKeys.SendWait("^X")
                     InvokeCapabilitiesChanged()
                 Case Tool.Action.Paste
                     System.Windows.Forms.SendKeys.Send("^V")
