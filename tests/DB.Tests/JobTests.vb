@@ -135,11 +135,16 @@ Public Class JobTests
                    Assert.False(edt.DoAction(Action.Save))
                    Assert.Equal(New String() {"Error while saving database"}, titles.ToArray())
                    Assert.True(grid.IsSelected(1))
+                   ' Select All from the new-row line takes the rows, and Delete leaves that line be.
+                   grid.CurrentCell = New DataGridCell(table.Rows.Count, 0)
                    edt.DoAction(Action.SelectAll)
                    Assert.True(edt.IsCapableOf(Action.Delete))
                    Answers(titles, Press("Yes"))
                    edt.DoAction(Action.Delete)
                    Assert.Equal("Confirm Delete", titles(1))
+                   Assert.Equal(0, table.Rows.Count)
+                   ' Only the new-row line is left: there is nothing to empty.
+                   CtrlKey(edt, Keys.Back)
                    Assert.Equal(0, table.Rows.Count)
                End Sub)
     End Sub

@@ -296,12 +296,13 @@ Namespace DB
             ' text.
             If (keyData And Keys.Control) = Keys.Control Then
                 If (keyData And Keys.KeyCode) = Keys.Delete Then
-                    ' The grid shows the rows of the table's default view, in its sort order.
+                    ' The grid shows the rows of the table's default view, in its sort order; the
+                    ' new-row line past them has no cell to empty.
                     ' Returning True consumes the key so the grid does not also handle it.
-                    _DataTable.DefaultView(_DataGrid.CurrentRowIndex).Row.Item(_DataGrid.CurrentCell.ColumnNumber) = DBNull.Value
+                    If _DataGrid.CurrentRowIndex < _DataTable.DefaultView.Count Then _DataTable.DefaultView(_DataGrid.CurrentRowIndex).Row.Item(_DataGrid.CurrentCell.ColumnNumber) = DBNull.Value
                     Return True
                 ElseIf (keyData And Keys.KeyCode) = Keys.Back Then
-                    _DataTable.DefaultView(_DataGrid.CurrentRowIndex).Row.Item(_DataGrid.CurrentCell.ColumnNumber) = DBNull.Value
+                    If _DataGrid.CurrentRowIndex < _DataTable.DefaultView.Count Then _DataTable.DefaultView(_DataGrid.CurrentRowIndex).Row.Item(_DataGrid.CurrentCell.ColumnNumber) = DBNull.Value
                     Return True
                 End If
             End If

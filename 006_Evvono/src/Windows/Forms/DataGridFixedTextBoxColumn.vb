@@ -128,7 +128,8 @@ Public Class DataGrid
                 Return New DataRow() {}
             End If
             For I As Integer = 0 To ItemBrowser.Count - 1
-                If Me.IsSelected(I) Then
+                ' The row the user is adding is not yet in the table, and is no row to act on.
+                If Me.IsSelected(I) AndAlso Not ItemBrowser(I).IsNew Then
                     Try
                         TheSelectedList.Add(ItemBrowser(I).Row)
                     Catch
