@@ -220,6 +220,8 @@ Public Class Editor
        End Sub
        Private Sub OnSelectedIndexChanged_ListByID(ByVal sender As Object, ByVal e As System.EventArgs) Handles _ListByID.SelectedIndexChanged
            _BtnRemoveID.Enabled = (_ListByID.SelectedIndex >= 0)
+           ' Without languages there is no row to fill.
+           If _TableByID.Rows.Count = 0 Then Exit Sub
 
            'Fill the datatable with the new values
            Dim STRID As Integer

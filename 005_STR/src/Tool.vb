@@ -216,6 +216,7 @@ Public Class Tool
     Public Overrides Function UnInit() As Boolean
         ' The table is saved into the directory given to Init.
         TheEditor._StringTableData.Save(Basedir)
+        Return True
     End Function
 
     Public Overrides Sub WriteXML(ByVal Writer As System.Xml.XmlWriter)

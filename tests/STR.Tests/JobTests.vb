@@ -73,6 +73,13 @@ Public Class JobTests
                    Assert.Empty(Table().IDs)
                    ' The list is never left empty: a fresh ID is offered.
                    Assert.Equal(New String() {"000002"}, ids.Items.Cast(Of String)().ToArray())
+                   ' With every language removed an ID with text stays listed, and picking it shows no row.
+                   Table()(2, "english") = "Hello"
+                   Table().RemoveLanguage("english")
+                   Table().RemoveLanguage("french")
+                   ShowTab(edt, "_TabPageLanguages")
+                   ShowTab(edt, "_TabPageByID")
+                   Assert.Equal(0, ids.SelectedIndex)
                    CloseEditor(edt)
                End Sub)
     End Sub
@@ -143,7 +150,7 @@ Public Class JobTests
                    Table()(3, "english") = "Three <3> & more"
                    Table()(5, "french") = "Cinq"
                    Table().CurrentLanguage = "French"
-                   t.UnInit()
+                   Assert.True(t.UnInit())
                    Dim gmi As New StringWriter
                    Using w As New XmlTextWriter(gmi)
                        w.WriteStartElement("TOOL")
