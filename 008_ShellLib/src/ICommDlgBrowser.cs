@@ -1,4 +1,5 @@
 using System;
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace ShellLib
@@ -6,12 +7,18 @@ namespace ShellLib
 	/// <summary>
 	/// IncludeObject is asked once per item; S_OK keeps the item in the view, S_FALSE hides it.
 	/// </summary>
+	[ComImport]
+	[Guid("000214F1-0000-0000-C000-000000000046")]
+	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface ICommDlgBrowser
 	{
-		HRESULT IncludeObject([In] IShellView ppshv, [In] ref IntPtr pidl);
+		[MethodImpl(MethodImplOptions.PreserveSig)]
+		HRESULT IncludeObject([In] IShellView ppshv, [In] IntPtr pidl);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT OnDefaultCommand([In] IShellView ppshv);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT OnStateChange([In] IShellView ppshv, [In] CDBOSC uChange);
 	}
 }

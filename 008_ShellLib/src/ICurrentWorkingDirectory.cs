@@ -1,6 +1,7 @@
 using System;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
+using System.Text;
 
 namespace ShellLib
 {
@@ -14,7 +15,7 @@ namespace ShellLib
 	public interface ICurrentWorkingDirectory
 	{
 		[MethodImpl(MethodImplOptions.PreserveSig)]
-		int GetDirectory([MarshalAs(UnmanagedType.LPWStr)] string pwzPath, uint cchSize);
+		int GetDirectory([MarshalAs(UnmanagedType.LPWStr)] StringBuilder pwzPath, uint cchSize);
 
 		[MethodImpl(MethodImplOptions.PreserveSig)]
 		int SetDirectory([MarshalAs(UnmanagedType.LPWStr)] string pwzPath);

@@ -1,4 +1,5 @@
 using System;
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace ShellLib
@@ -8,8 +9,10 @@ namespace ShellLib
 	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface IOleWindow
 	{
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT GetWindow(out IntPtr phwnd);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT ContextSensitiveHelp([In] bool fEnterMode);
 	}
 }

@@ -1,45 +1,66 @@
 using System;
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 
 namespace ShellLib
 {
 	/// <summary>
-	/// Declarations mirror the native vtable order after the IOleWindow slots, so reordering or
-	/// removing a member shifts every later call.
+	/// Declarations mirror the native vtable order, the IOleWindow slots first: interop lays out no
+	/// slots of a base interface, so they are declared again here. Reordering or removing a member
+	/// shifts every later call. PreserveSig hands back the native HRESULT as it is.
 	/// </summary>
 	[ComImport]
 	[Guid("000214E2-0000-0000-C000-000000000046")]
 	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface IShellBrowser : IOleWindow
 	{
+		[MethodImpl(MethodImplOptions.PreserveSig)]
+		new HRESULT GetWindow(out IntPtr phwnd);
+
+		[MethodImpl(MethodImplOptions.PreserveSig)]
+		new HRESULT ContextSensitiveHelp([In] bool fEnterMode);
+
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT InsertMenusSB([In] IntPtr hmenuShared, [In] [Out] ref OleMenuGroupWidths lpMenuWidths);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT SetMenuSB([In] IntPtr hmenuShared, [In] IntPtr holemenuRes, [In] IntPtr hwndActiveObject);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT RemoveMenusSB([In] IntPtr hmenuShared);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT SetStatusTextSB([MarshalAs(UnmanagedType.BStr)] [In] string pszStatusText);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT EnableModelessSB([In] bool fEnable);
 
-		HRESULT TranslateAcceleratorSB([In] Message pmsg, [In] short wID);
+		[MethodImpl(MethodImplOptions.PreserveSig)]
+		HRESULT TranslateAcceleratorSB([In] ref Message pmsg, [In] short wID);
 
 		/// <summary>
 		/// wFlags carries browse flags that control how and where pidl is opened.
 		/// </summary>
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT BrowseObject([In] IntPtr pidl, [In] int wFlags);
 
-		HRESULT GetViewStateStream([In] int grfMode, [Out] IntPtr ppStrm);
+		[MethodImpl(MethodImplOptions.PreserveSig)]
+		HRESULT GetViewStateStream([In] int grfMode, out IntPtr ppStrm);
 
-		HRESULT GetControlWindow([In] int id, [Out] IntPtr phwnd);
+		[MethodImpl(MethodImplOptions.PreserveSig)]
+		HRESULT GetControlWindow([In] int id, out IntPtr phwnd);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT SendControlMsg([In] int id, [In] int uMsg, [In] int wParam, [In] IntPtr lParam, ref IntPtr pret);
 
+		[MethodImpl(MethodImplOptions.PreserveSig)]
 		HRESULT QueryActiveShellView(ref IShellView ppshv);
 
-		HRESULT OnViewWindowActive([In] ref IShellView pshv);
+		[MethodImpl(MethodImplOptions.PreserveSig)]
+		HRESULT OnViewWindowActive([In] IShellView pshv);
 
-		HRESULT SetToolbarItems([In] BBUTTON lpButtons, [In] int nButtons, [In] int uFlags);
+		[MethodImpl(MethodImplOptions.PreserveSig)]
+		HRESULT SetToolbarItems([In] ref BBUTTON lpButtons, [In] int nButtons, [In] int uFlags);
 	}
 }
