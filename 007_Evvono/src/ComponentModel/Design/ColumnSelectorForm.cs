@@ -133,9 +133,9 @@ namespace Evvono.ComponentModel.Design {
         }
         private void ColumnList_SelectedIndexChanged(object sender, System.EventArgs e)
         {
-            // Down is disabled on the last item and Up on the first, so MoveItem never goes out of
-            // range.
-            BtnReorderDown.Enabled = (ColumnList.SelectedIndex < ColumnList.Items.Count - 1);
+            // Down is disabled on the last item and Up on the first, and both without a selection,
+            // so MoveItem never goes out of range.
+            BtnReorderDown.Enabled = (ColumnList.SelectedIndex >= 0 && ColumnList.SelectedIndex < ColumnList.Items.Count - 1);
             BtnReorderUp.Enabled = (ColumnList.SelectedIndex > 0);
         }
 
