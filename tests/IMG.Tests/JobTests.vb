@@ -78,6 +78,9 @@ Public Class JobTests
                    UI.ContextMenu(folders, tv, Center(Node(tv, "icons")), "Add Images...")
                    Assert.Matches("^icons/logo\.RC#\d{6}\.png$", Files(d).Single())
                    Assert.True(IO.File.Exists(outside))
+                   ' The root is the images folder itself: no rename box opens on it, and notices go on.
+                   tv.Nodes(0).BeginEdit()
+                   Assert.False(tv.Nodes(0).IsEditing)
                    Directory.CreateDirectory(Path.Combine(images, "dialogs"))
                    WaitFor(Function() Labels(tv.Nodes).Contains("  dialogs"))
                    DragFolder(tv, Node(tv, "dialogs"), Node(tv, "icons"))

@@ -153,8 +153,10 @@ Public Class FolderTreeView
     End Sub
 
     Private Sub Folders_BeforeLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.NodeLabelEditEventArgs) Handles Folders.BeforeLabelEdit
+        ' The root node is never renamed: it is the base folder itself.
+        e.CancelEdit = e.Node Is Folders.Nodes(0)
         ' Renames also block shell-notice refreshes until AfterLabelEdit runs.
-        InCreation = True
+        If Not e.CancelEdit Then InCreation = True
     End Sub
 
     Private Function GetFolder(ByVal Node As System.Windows.Forms.TreeNode) As String
