@@ -89,21 +89,24 @@ Namespace IMG
 
             ' The prefix test ignores case and compares full paths, whatever their separators.
             ' Files under the images folder are renamed in place; files from elsewhere are copied
-            ' into DestDir.
-            If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower) = 0 Then
-                If CorrectImages.IsMatch(file) Then
-                    ' Drops the entry for the old number before the file is added again under its
-                    ' new one.
-                    Dim rmid As Integer = CInt(Val(FolderTreeView.GetLastPart(file)))
-                    ImgRes.Remove(rmid)
+            ' into DestDir. The lock is released also when the move or copy fails.
+            Try
+                If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower) = 0 Then
+                    If CorrectImages.IsMatch(file) Then
+                        ' Drops the entry for the old number before the file is added again under its
+                        ' new one.
+                        Dim rmid As Integer = CInt(Val(FolderTreeView.GetLastPart(file)))
+                        ImgRes.Remove(rmid)
+                    End If
+                    IO.File.Move(file, Path.Combine(Path.GetDirectoryName(file), imgname))
+                    ImgRes.Add(ID, Path.Combine(Path.GetDirectoryName(file), imgname))
+                Else
+                    IO.File.Copy(file, Path.Combine(Path.GetFullPath(DestDir), imgname))
+                    ImgRes.Add(ID, Path.Combine(Path.GetFullPath(DestDir), imgname))
                 End If
-                IO.File.Move(file, Path.Combine(Path.GetDirectoryName(file), imgname))
-                ImgRes.Add(ID, Path.Combine(Path.GetDirectoryName(file), imgname))
-            Else
-                IO.File.Copy(file, Path.Combine(Path.GetFullPath(DestDir), imgname))
-                ImgRes.Add(ID, Path.Combine(Path.GetFullPath(DestDir), imgname))
-            End If
-            If ImgRes Is ImagesResources Then Threading.Monitor.Exit(ImagesResources)
+            Finally
+                If ImgRes Is ImagesResources Then Threading.Monitor.Exit(ImagesResources)
+            End Try
         End Sub
 
         ' Search all the images in the  directory and subdir and convert them, 
