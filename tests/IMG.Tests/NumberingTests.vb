@@ -18,6 +18,24 @@ Public Class NumberingTests
                    Assert.True(Number(renamed) > 43)
                    Assert.Equal(New String() {renamed, "tree.RC#000042.png"}, Files(d))
                    Assert.EndsWith("/" & renamed, Tool.GetImagePath(Number(renamed)).Replace("\", "/"))
+                   Assert.Equal("", Tool.GetImagePath(43))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ARefreshGivesADuplicateANewNumberAndBothImagesKeepTheirEntries()
+        UI.Run(Sub()
+                   Dim d As String = NewFolder()
+                   Picture(d, "tree.RC#000042.png", 4, 4, Color.Red)
+                   StartTool(d)
+                   Picture(d, "icons/dup.RC#000042.bmp", 4, 4, Color.Green)
+                   Tool.GetEditor().NeedRefresh()
+                   WaitFor(Function() Files(d)(0) <> "icons/dup.RC#000042.bmp")
+                   ' The refresh swaps its new set in right after the renaming.
+                   Threading.Thread.Sleep(500)
+                   Dim n As Integer = Number(Files(d)(0))
+                   Assert.EndsWith("/icons/dup" & Tag(n) & ".bmp", Tool.GetImagePath(n).Replace("\", "/"))
+                   Assert.EndsWith("/tree.RC#000042.png", Tool.GetImagePath(42).Replace("\", "/"))
                End Sub)
     End Sub
 

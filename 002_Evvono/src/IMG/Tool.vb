@@ -94,9 +94,9 @@ Namespace IMG
                 If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower) = 0 Then
                     If CorrectImages.IsMatch(file) Then
                         ' Drops the entry for the old number before the file is added again under its
-                        ' new one.
-                        Dim rmid As Integer = CInt(Val(FolderTreeView.GetLastPart(file)))
-                        ImgRes.Remove(rmid)
+                        ' new one; a duplicate leaves the number to the file that holds it.
+                        Dim rmid As Integer = CInt(Val(Matchs.Groups(1).Value))
+                        If ImgRes.Contains(rmid) AndAlso Path.GetFullPath(ImgRes(rmid)).ToLower = Path.GetFullPath(file).ToLower Then ImgRes.Remove(rmid)
                     End If
                     IO.File.Move(file, Path.Combine(Path.GetDirectoryName(file), imgname))
                     ImgRes.Add(ID, Path.Combine(Path.GetDirectoryName(file), imgname))
@@ -152,9 +152,9 @@ Namespace IMG
             Return TheInlineEditor
         End Function
 
-        Private Shared Sub RenumImages()
+        Private Shared Sub RenumImages(Optional ByRef ImgRes As IntegerKeyedStringCollection = Nothing)
             For Each file As String In ToRenum
-                AddAndConvertImage(file)
+                AddAndConvertImage(file, , ImgRes)
             Next
             ' Emptying the queue stops the same files from being renumbered on the next scan.
             ToRenum.Clear()
@@ -187,7 +187,7 @@ Namespace IMG
             Threading.Monitor.Enter(ToRenum)
             Dim NewImgRes As New IntegerKeyedStringCollection
             FindImages(_BaseDir, NewImgRes)
-            RenumImages()
+            RenumImages(NewImgRes)
             ConvertImages(_BaseDir, NewImgRes)
             SyncLock ImagesResources
                 SyncLock NewImgRes
