@@ -44,7 +44,8 @@ Public Class NumberingTests
         UI.Run(Sub()
                    Dim d As String = NewFolder()
                    Picture(d, "tree.RC#000042.png", 4, 4, Color.Red)
-                   Dim outside As String = NewFolder().TrimEnd("\"c)
+                   ' Beside the images folder, with a name that starts as its own.
+                   Dim outside As String = Path.Combine(d.TrimEnd("\"c), "images old")
                    Dim dropped As String() = {Picture(d, Path.Combine(outside, "logo.png"), 4, 4, Color.Orange),
                                               Picture(d, Path.Combine(outside, "old.RC#000007.bmp"), 4, 4, Color.Gray),
                                               Path.Combine(outside, "notes.txt")}

@@ -87,11 +87,12 @@ Namespace IMG
                 Return
             End If
 
-            ' The prefix test ignores case and compares full paths, whatever their separators.
+            ' The prefix test ignores case and compares full paths, whatever their separators, up to
+            ' the separator after the images folder (so "images old" beside it is elsewhere).
             ' Files under the images folder are renamed in place; files from elsewhere are copied
             ' into DestDir. The lock is released also when the move or copy fails.
             Try
-                If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower) = 0 Then
+                If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower & Path.DirectorySeparatorChar) = 0 Then
                     If CorrectImages.IsMatch(file) Then
                         ' Drops the entry for the old number before the file is added again under its
                         ' new one; a duplicate leaves the number to the file that holds it.
