@@ -139,6 +139,25 @@ Public Class JobTests
                    Assert.Equal(New String() {"Delete"}, titles.ToArray())
                    Assert.Equal(New String() {"icons/icon.RC#000044.bmp", "tex.RC#000043.png"}, Files(d))
                    Assert.Equal(New String() {"tex.RC#000043.png"}, Listed(edt))
+                   ' A picture converted to its own format is written anew: the file ends at the JPEG's end marker.
+                   Dim photo As String = Path.Combine(Path.Combine(d.TrimEnd("\"c), "images"), "photo.RC#000045.jpg")
+                   Using b As New Bitmap(64, 64)
+                       For x As Integer = 0 To 63
+                           For y As Integer = 0 To 63
+                               b.SetPixel(x, y, Color.FromArgb(x * 4, y * 4, (x * y) Mod 256))
+                           Next
+                       Next
+                       Dim best As New Imaging.EncoderParameters(1)
+                       best.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Quality, 100L)
+                       b.Save(photo, Imaging.ImageCodecInfo.GetImageEncoders().First(Function(c) c.FormatID = Imaging.ImageFormat.Jpeg.Guid), best)
+                   End Using
+                   WaitFor(Function() Listed(edt).Contains("photo.RC#000045.jpg"))
+                   For Each i As ListViewItem In List(edt).Items
+                       i.Selected = i.SubItems(5).Text = "photo.RC#000045.jpg"
+                   Next
+                   UI.ContextMenu(view, List(edt), Item(edt, "photo.RC#000045.jpg").Position, "Convert To", "JPG")
+                   Dim bytes As Byte() = IO.File.ReadAllBytes(photo)
+                   Assert.Equal(bytes.Length - 2, Enumerable.Range(0, bytes.Length - 1).First(Function(i) bytes(i) = &HFF AndAlso bytes(i + 1) = &HD9))
                End Sub)
     End Sub
 

@@ -74,7 +74,7 @@ Namespace Evvono.Windows.Forms
                     Case 2 : Ext = ".png"
                 End Select
 
-                Dim f As Stream = File.OpenWrite(Name & Ext)
+                Dim f As Stream = File.Create(Name & Ext)
                 Try
                     Select Case CtxCnvMenu.MenuCommands.IndexOf(sender)
                         Case 0 : n.Save(f, Imaging.ImageFormat.Bmp)
