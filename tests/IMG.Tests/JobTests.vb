@@ -195,7 +195,7 @@ Public Class JobTests
                    Dim d As String = NewFolder()
                    Picture(d, "tree.RC#000042.png", 40, 30, Color.Red)
                    Picture(d, "icons/tex.RC#000043.tga", 30, 10, Color.Purple)
-                   StartTool(d)
+                   Dim main As Editor = OpenEditor(StartTool(d))
                    Dim host As New PickerHost
                    Dim seen As String = Nothing
                    host.Pick = Sub(picker)
@@ -217,6 +217,15 @@ Public Class JobTests
                                    UI.ContextMenu(All(Of Evvono.Windows.Forms.ImageView)(picker).Single(), List(picker), Item(picker, "tree.RC#000042.png").Position, "Select")
                                End Sub
                    Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 43))
+                   ' The picker opens as the main editor is set: flat, and resizing its preview.
+                   Button(main, "Flat mode").Pressed()
+                   Button(main, "Resize preview").Pressed()
+                   host.Pick = Sub(picker)
+                                   seen = String.Join(",", Listed(picker)) & " " & Button(picker, "Flat mode").Pushed & " " & All(Of Evvono.Windows.Forms.ImagePreview)(picker).Single().ResizeImage
+                                   SendKey(List(picker), Keys.Escape)
+                               End Sub
+                   Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 42))
+                   Assert.Equal("tex.RC#000043.tga,tree.RC#000042.png True True", seen)
                    Dim converter As New ImageResourceTypeConverter
                    Assert.Equal("RC#000042", converter.ConvertTo(Nothing, Nothing, 42, GetType(String)))
                    Assert.Equal("(none)", converter.ConvertTo(Nothing, Nothing, 0, GetType(String)))

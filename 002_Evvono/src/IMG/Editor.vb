@@ -74,10 +74,10 @@ Public Class Editor
     Friend Sub InitWithTheEditor()
         If Images.ThumbnailSize <> DirectCast(Tool.TheEditor, IMG.Editor).Images.ThumbnailSize Then Images.ThumbnailSize = DirectCast(Tool.TheEditor, IMG.Editor).Images.ThumbnailSize
         If Images.View <> DirectCast(Tool.TheEditor, IMG.Editor).Images.View Then Images.View = DirectCast(Tool.TheEditor, IMG.Editor).Images.View
-        ' This passes the toolbar button without changing its Pushed state, so the handler applies
-        ' whatever state the button already has.
-        If DirectCast(Tool.TheEditor, IMG.Editor).Images.Recursive <> Images.Recursive Then ToggleFlatMode(Toolbar.Commands(4), EventArgs.Empty)
-        If DirectCast(Tool.TheEditor, IMG.Editor).PreviewZone.ResizeImage <> PreviewZone.ResizeImage Then ResizePreview(Toolbar.Commands(3), EventArgs.Empty)
+        ' A toggle button whose setting differs is pressed as a click would, so its Pushed state
+        ' flips and its handler applies it.
+        If DirectCast(Tool.TheEditor, IMG.Editor).Images.Recursive <> Images.Recursive Then DirectCast(Toolbar.Commands(4), ButtonCommand).Pressed()
+        If DirectCast(Tool.TheEditor, IMG.Editor).PreviewZone.ResizeImage <> PreviewZone.ResizeImage Then DirectCast(Toolbar.Commands(3), ButtonCommand).Pressed()
     End Sub
 
 
