@@ -179,8 +179,9 @@ Public Class FolderTreeView
                 Directory.Move(e.Node.Tag.ToString, System.IO.Path.Combine(Directory.GetParent(e.Node.Tag.ToString).FullName, e.Label))
                 e.Node.EndEdit(False)
                 Refresh()
-            Catch ex As IO.IOException
-                ' On failure the edit is cancelled and reopened so the user can retry.
+            Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is NotSupportedException
+                ' On failure, a name with characters no path allows too, the edit is cancelled and
+                ' reopened so the user can retry.
                 e.CancelEdit = True
                 MessageBox.Show("Unable to modify folder name:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 e.Node.BeginEdit()
