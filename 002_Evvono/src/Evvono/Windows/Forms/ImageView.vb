@@ -216,6 +216,7 @@ Namespace Evvono.Windows.Forms
 
                             g.FillRectangle(Brushes.Transparent, 0, 0, 255, 255)
                             g.DrawImage(img, (255 - w) / 2, (255 - h) / 2, w, h)
+                            img.Dispose()
 
                             ' The same thumbnail is added to both image lists in the same order,
                             ' so the index returned here is also valid for SmallImages. Keep both
