@@ -78,6 +78,9 @@ Public Class JobTests
                    UI.ContextMenu(folders, tv, Center(Node(tv, "icons")), "Add Images...")
                    Assert.Matches("^icons/logo\.RC#\d{6}\.png$", Files(d).Single())
                    Assert.True(IO.File.Exists(outside))
+                   ' The root is the images folder itself: no rename box opens on it, and notices go on.
+                   tv.Nodes(0).BeginEdit()
+                   Assert.False(tv.Nodes(0).IsEditing)
                    Directory.CreateDirectory(Path.Combine(images, "dialogs"))
                    WaitFor(Function() Labels(tv.Nodes).Contains("  dialogs"))
                    DragFolder(tv, Node(tv, "dialogs"), Node(tv, "icons"))
@@ -136,6 +139,25 @@ Public Class JobTests
                    Assert.Equal(New String() {"Delete"}, titles.ToArray())
                    Assert.Equal(New String() {"icons/icon.RC#000044.bmp", "tex.RC#000043.png"}, Files(d))
                    Assert.Equal(New String() {"tex.RC#000043.png"}, Listed(edt))
+                   ' A picture converted to its own format is written anew: the file ends at the JPEG's end marker.
+                   Dim photo As String = Path.Combine(Path.Combine(d.TrimEnd("\"c), "images"), "photo.RC#000045.jpg")
+                   Using b As New Bitmap(64, 64)
+                       For x As Integer = 0 To 63
+                           For y As Integer = 0 To 63
+                               b.SetPixel(x, y, Color.FromArgb(x * 4, y * 4, (x * y) Mod 256))
+                           Next
+                       Next
+                       Dim best As New Imaging.EncoderParameters(1)
+                       best.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Quality, 100L)
+                       b.Save(photo, Imaging.ImageCodecInfo.GetImageEncoders().First(Function(c) c.FormatID = Imaging.ImageFormat.Jpeg.Guid), best)
+                   End Using
+                   WaitFor(Function() Listed(edt).Contains("photo.RC#000045.jpg"))
+                   For Each i As ListViewItem In List(edt).Items
+                       i.Selected = i.SubItems(5).Text = "photo.RC#000045.jpg"
+                   Next
+                   UI.ContextMenu(view, List(edt), Item(edt, "photo.RC#000045.jpg").Position, "Convert To", "JPG")
+                   Dim bytes As Byte() = IO.File.ReadAllBytes(photo)
+                   Assert.Equal(bytes.Length - 2, Enumerable.Range(0, bytes.Length - 1).First(Function(i) bytes(i) = &HFF AndAlso bytes(i + 1) = &HD9))
                End Sub)
     End Sub
 
@@ -173,7 +195,7 @@ Public Class JobTests
                    Dim d As String = NewFolder()
                    Picture(d, "tree.RC#000042.png", 40, 30, Color.Red)
                    Picture(d, "icons/tex.RC#000043.tga", 30, 10, Color.Purple)
-                   StartTool(d)
+                   Dim main As Editor = OpenEditor(StartTool(d))
                    Dim host As New PickerHost
                    Dim seen As String = Nothing
                    host.Pick = Sub(picker)
@@ -195,6 +217,15 @@ Public Class JobTests
                                    UI.ContextMenu(All(Of Evvono.Windows.Forms.ImageView)(picker).Single(), List(picker), Item(picker, "tree.RC#000042.png").Position, "Select")
                                End Sub
                    Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 43))
+                   ' The picker opens as the main editor is set: flat, and resizing its preview.
+                   Button(main, "Flat mode").Pressed()
+                   Button(main, "Resize preview").Pressed()
+                   host.Pick = Sub(picker)
+                                   seen = String.Join(",", Listed(picker)) & " " & Button(picker, "Flat mode").Pushed & " " & All(Of Evvono.Windows.Forms.ImagePreview)(picker).Single().ResizeImage
+                                   SendKey(List(picker), Keys.Escape)
+                               End Sub
+                   Assert.Equal(42, New ImageResourceEditor().EditValue(host, host, 42))
+                   Assert.Equal("tex.RC#000043.tga,tree.RC#000042.png True True", seen)
                    Dim converter As New ImageResourceTypeConverter
                    Assert.Equal("RC#000042", converter.ConvertTo(Nothing, Nothing, 42, GetType(String)))
                    Assert.Equal("(none)", converter.ConvertTo(Nothing, Nothing, 0, GetType(String)))

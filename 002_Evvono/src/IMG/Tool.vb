@@ -87,23 +87,27 @@ Namespace IMG
                 Return
             End If
 
-            ' The prefix test ignores case and compares full paths, whatever their separators.
+            ' The prefix test ignores case and compares full paths, whatever their separators, up to
+            ' the separator after the images folder (so "images old" beside it is elsewhere).
             ' Files under the images folder are renamed in place; files from elsewhere are copied
-            ' into DestDir.
-            If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower) = 0 Then
-                If CorrectImages.IsMatch(file) Then
-                    ' Drops the entry for the old number before the file is added again under its
-                    ' new one.
-                    Dim rmid As Integer = CInt(Val(FolderTreeView.GetLastPart(file)))
-                    ImgRes.Remove(rmid)
+            ' into DestDir. The lock is released also when the move or copy fails.
+            Try
+                If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower & Path.DirectorySeparatorChar) = 0 Then
+                    If CorrectImages.IsMatch(file) Then
+                        ' Drops the entry for the old number before the file is added again under its
+                        ' new one; a duplicate leaves the number to the file that holds it.
+                        Dim rmid As Integer = CInt(Val(Matchs.Groups(1).Value))
+                        If ImgRes.Contains(rmid) AndAlso Path.GetFullPath(ImgRes(rmid)).ToLower = Path.GetFullPath(file).ToLower Then ImgRes.Remove(rmid)
+                    End If
+                    IO.File.Move(file, Path.Combine(Path.GetDirectoryName(file), imgname))
+                    ImgRes.Add(ID, Path.Combine(Path.GetDirectoryName(file), imgname))
+                Else
+                    IO.File.Copy(file, Path.Combine(Path.GetFullPath(DestDir), imgname))
+                    ImgRes.Add(ID, Path.Combine(Path.GetFullPath(DestDir), imgname))
                 End If
-                IO.File.Move(file, Path.Combine(Path.GetDirectoryName(file), imgname))
-                ImgRes.Add(ID, Path.Combine(Path.GetDirectoryName(file), imgname))
-            Else
-                IO.File.Copy(file, Path.Combine(Path.GetFullPath(DestDir), imgname))
-                ImgRes.Add(ID, Path.Combine(Path.GetFullPath(DestDir), imgname))
-            End If
-            If ImgRes Is ImagesResources Then Threading.Monitor.Exit(ImagesResources)
+            Finally
+                If ImgRes Is ImagesResources Then Threading.Monitor.Exit(ImagesResources)
+            End Try
         End Sub
 
         ' Search all the images in the  directory and subdir and convert them, 
@@ -149,9 +153,9 @@ Namespace IMG
             Return TheInlineEditor
         End Function
 
-        Private Shared Sub RenumImages()
+        Private Shared Sub RenumImages(Optional ByRef ImgRes As IntegerKeyedStringCollection = Nothing)
             For Each file As String In ToRenum
-                AddAndConvertImage(file)
+                AddAndConvertImage(file, , ImgRes)
             Next
             ' Emptying the queue stops the same files from being renumbered on the next scan.
             ToRenum.Clear()
@@ -184,7 +188,7 @@ Namespace IMG
             Threading.Monitor.Enter(ToRenum)
             Dim NewImgRes As New IntegerKeyedStringCollection
             FindImages(_BaseDir, NewImgRes)
-            RenumImages()
+            RenumImages(NewImgRes)
             ConvertImages(_BaseDir, NewImgRes)
             SyncLock ImagesResources
                 SyncLock NewImgRes

@@ -153,8 +153,10 @@ Public Class FolderTreeView
     End Sub
 
     Private Sub Folders_BeforeLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.NodeLabelEditEventArgs) Handles Folders.BeforeLabelEdit
+        ' The root node is never renamed: it is the base folder itself.
+        e.CancelEdit = e.Node Is Folders.Nodes(0)
         ' Renames also block shell-notice refreshes until AfterLabelEdit runs.
-        InCreation = True
+        If Not e.CancelEdit Then InCreation = True
     End Sub
 
     Private Function GetFolder(ByVal Node As System.Windows.Forms.TreeNode) As String
@@ -177,8 +179,9 @@ Public Class FolderTreeView
                 Directory.Move(e.Node.Tag.ToString, System.IO.Path.Combine(Directory.GetParent(e.Node.Tag.ToString).FullName, e.Label))
                 e.Node.EndEdit(False)
                 Refresh()
-            Catch ex As IO.IOException
-                ' On failure the edit is cancelled and reopened so the user can retry.
+            Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is NotSupportedException
+                ' On failure, a name with characters no path allows too, the edit is cancelled and
+                ' reopened so the user can retry.
                 e.CancelEdit = True
                 MessageBox.Show("Unable to modify folder name:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 e.Node.BeginEdit()

@@ -74,7 +74,7 @@ Namespace Evvono.Windows.Forms
                     Case 2 : Ext = ".png"
                 End Select
 
-                Dim f As Stream = File.OpenWrite(Name & Ext)
+                Dim f As Stream = File.Create(Name & Ext)
                 Try
                     Select Case CtxCnvMenu.MenuCommands.IndexOf(sender)
                         Case 0 : n.Save(f, Imaging.ImageFormat.Bmp)
@@ -216,6 +216,7 @@ Namespace Evvono.Windows.Forms
 
                             g.FillRectangle(Brushes.Transparent, 0, 0, 255, 255)
                             g.DrawImage(img, (255 - w) / 2, (255 - h) / 2, w, h)
+                            img.Dispose()
 
                             ' The same thumbnail is added to both image lists in the same order,
                             ' so the index returned here is also valid for SmallImages. Keep both
