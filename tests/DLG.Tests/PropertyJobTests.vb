@@ -120,6 +120,34 @@ Public Class PropertyJobTests
     End Sub
 
     <Fact>
+    Public Sub ATabbedShowsAPageLeftWhenItsTabsAreLoweredAndTakesControlsOnIt()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   CType(d.Add(eBaseTypes.Container), Control).Size = New Size(600, 400)
+                   Dim tabbed As Control = CType(d.Add(eBaseTypes.Tabbed), Control)
+                   d.Type("Tabs", "3")
+                   d.Type("Active Tab", "3")
+                   d.Type("Tabs", "2")
+                   Dim shown As Base.TabPage = All(Of Base.TabPage)(tabbed).Single(Function(p) p.Visible)
+                   Assert.Equal(2, CType(shown.Properties, Base.TabPage.ClassProperties).Index)
+                   Assert.Same(shown, CType(d.Add(eBaseTypes.Button), Control).Parent)
+                   ' A negative count leaves no pages; the page with the button goes while shown.
+                   ResizeHandles.SelectObject(CType(tabbed, Base.Object))
+                   d.Type("Tabs", "-1")
+                   Assert.Empty(All(Of Base.TabPage)(tabbed))
+                   ' The bare pages panel draws its frame within itself, the bottom edge too.
+                   Dim drawFrame As Boolean = GlobalOptions.DrawDottedFrame
+                   GlobalOptions.DrawDottedFrame = True
+                   Dim pages As Control = tabbed.Controls("TabPagesPanel"), bmp As New Bitmap(pages.Width, pages.Height)
+                   pages.DrawToBitmap(bmp, New Rectangle(Point.Empty, pages.Size))
+                   GlobalOptions.DrawDottedFrame = drawFrame
+                   Assert.Contains(Enumerable.Range(1, bmp.Width - 2), Function(x) bmp.GetPixel(x, bmp.Height - 1).ToArgb() = Color.DarkGray.ToArgb())
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub CutCopyPasteAndDeleteSelectedControlsThroughTheEditMenu()
         UI.Run(Sub()
                    Dim d As New Dialogs

@@ -56,16 +56,19 @@ Implements [Object]
 
 	''' <summary>
 	''' Removes the page and the button whose index equals the current count, so the highest index
-	''' is always the one dropped.
+	''' is always the one dropped. The page is hidden first: off the Tabbed it has nothing to paint
+	''' with. An active tab past the pages left moves to the last of them.
 	''' </summary>
 	Public Sub RemovePage()
 		Dim TM As TabPage
 		For Each TM In TabPages.Controls
 			If CType(TM.Properties, TabPage.ClassProperties).Index = TabPages.Controls.Count Then
+				TM.Visible = False
 				TabPages.Controls.Remove(TM)
 				Exit For
 			End If
 		Next
+		If _Properties.ActiveTab > TabPages.Controls.Count Then _Properties.ActiveTab = TabPages.Controls.Count
 		Dim T As TabButton
 		For Each T In TabButtons.Controls
 			If T.Index = TabButtons.Controls.Count Then
@@ -166,7 +169,7 @@ Implements [Object]
 	End Sub
 
 	Private Sub TabPages_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles TabPages.Paint
-		ImageLib.PaintBorderResizedImage(e.Graphics, _Properties.Borders, _Properties.Picture_Normal_Img, Me.ClientSize, _Properties.Color_Normal)
+		ImageLib.PaintBorderResizedImage(e.Graphics, _Properties.Borders, _Properties.Picture_Normal_Img, TabPages.ClientSize, _Properties.Color_Normal)
 	End Sub
 
 #Region " TabButtons "
@@ -385,7 +388,7 @@ Implements [Object]
 				Do Until Value <= obj.TabPages.Controls.Count
 					obj.AddPage()
 				Loop
-				Do Until Value >= obj.TabPages.Controls.Count
+				Do Until Value >= obj.TabPages.Controls.Count OrElse obj.TabPages.Controls.Count = 0
 					obj.RemovePage()
 				Loop
 			End Set
@@ -555,8 +558,8 @@ Implements [Object]
 		End Property
 
 		Private Sub OnColorChanged(ByVal sender As Evvono.Drawing.UIColor) Handles ColorNormal.ColorChanged
-			For Each T As TabPage In obj.TabPages.Controls
-				CType(T.Properties, PicturedControl.IClassProperties).Color_Normal = sender
+			For Each T As Control In obj.TabPages.Controls
+				If TypeOf T Is TabPage Then CType(DirectCast(T, TabPage).Properties, PicturedControl.IClassProperties).Color_Normal = sender
 			Next
 		End Sub
 
