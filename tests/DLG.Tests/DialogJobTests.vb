@@ -92,6 +92,36 @@ Public Class DialogJobTests
     End Sub
 
     <Fact>
+    Public Sub ABoxDraggedOnTheDialogSelectsTheControlsItTouches()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   CType(dialog, Control).Size = New Size(400, 300)
+                   Dim button As Base.Object = d.Add(eBaseTypes.Button)
+                   button.Properties.LocationLeft = "100"
+                   button.Properties.LocationTop = "100"
+                   ' Pressed at (20, 20), moved and released at corner, as the frame's mouse events come.
+                   Dim drag As Action(Of Point) = Sub(corner)
+                                                      ResizeHandles.SelectObject(dialog)
+                                                      Dim frame As ResizeHandles = dialog.Properties._ResizeHandles
+                                                      Cursor.Position = CType(dialog, Control).PointToScreen(New Point(20, 20))
+                                                      frame.StartMoving()
+                                                      Cursor.Position = CType(dialog, Control).PointToScreen(corner)
+                                                      For Each handler As String In {"OnMouseMove", "OnMouseUp"}
+                                                          GetType(Control).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frame, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+                                                      Next
+                                                  End Sub
+                   ' A box up to (95, 95) stops short of the button at (100, 100).
+                   drag(New Point(95, 95))
+                   Assert.Same(dialog, Assert.Single(ResizeHandles.All()).CurrentAnchoredObject)
+                   drag(New Point(101, 101))
+                   Assert.Same(button, Assert.Single(ResizeHandles.All()).CurrentAnchoredObject)
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SavedDialogComesBackAsSavedWhenTheModIsOpenedAgain()
         UI.Run(Sub()
                    Dim d As New Dialogs

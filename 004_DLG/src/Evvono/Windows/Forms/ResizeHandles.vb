@@ -445,7 +445,6 @@ Public Class ResizeHandles
 
 		If _InBoxSelection Then
 			ControlPaint.DrawReversibleFrame(_OriginalRectangle, CType(_SelectedObject, Control).BackColor, FrameStyle.Dashed)
-			_OriginalRectangle = RectangleToClient(_OriginalRectangle)
 			Dim col As New Collection
 			Dim scan_col As Control.ControlCollection
 			If TypeOf _SelectedObject Is Base.Tabbed Then
@@ -456,6 +455,8 @@ Public Class ResizeHandles
 			Else
 				scan_col = CType(_SelectedObject, Control).Controls
 			End If
+			' The box is taken into the coordinates of the children it is tested against.
+			_OriginalRectangle = scan_col.Owner.RectangleToClient(_OriginalRectangle)
 			For Each ctrl As Control In scan_col
 				If TypeOf ctrl Is Base.Object AndAlso Not CType(ctrl, Base.Object).Properties.ReadOnly Then
 					' This flips a negative width or height into a positive rectangle with the
