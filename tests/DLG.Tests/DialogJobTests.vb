@@ -187,6 +187,32 @@ Public Class DialogJobTests
     End Sub
 
     <Fact>
+    Public Sub ADerivedDialogKeepsWhatItsOwnFrameHoldsWhenItsBaseGetsAFrameOfTheSameName()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   d.Add(eBaseTypes.Container)
+                   d.Add(eBaseTypes.Frame)
+                   d.Save()
+                   d.NewDialog()
+                   Dim derived As Base.Object = d.Add(eBaseTypes.Container, "Container1")
+                   ResizeHandles.SelectObject(derived)
+                   Dim frame As Base.Object = d.Add(eBaseTypes.Frame)
+                   Assert.Same(frame, CType(d.Add(eBaseTypes.Button), Control).Parent)
+                   d.Save()
+                   d.Close()
+
+                   Dim again As New Dialogs(d.Folder)
+                   ResizeHandles.SelectObject(again.Open("Container1").Items(0))
+                   Assert.Equal(frame.Properties.Name, again.Add(eBaseTypes.Frame).Properties.Name)
+                   again.Save()
+                   Dim loaded As Control = CType(again.Open(derived.Properties.Name).Items(0), Control)
+                   Assert.Equal("Button1", loaded.Controls(frame.Properties.Name).Controls.OfType(Of Base.Object)().Single().Properties.Name)
+                   again.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub DelOnADialogNodeAsksClosesItsEditorAndTheNextSaveLeavesItOut()
         UI.Run(Sub()
                    Dim d As New Dialogs

@@ -149,14 +149,21 @@ Public Class Instancer
     End Sub
 
     ''' <summary>
-    ''' Reapplies values down an existing child tree without creating controls. Each nested child is
-    ''' looked up by name in its parent's container.
+    ''' Reapplies values down an existing child tree. Each nested child is looked up by name in its
+    ''' parent's container; one the tree lacks (added by the derived definition) is created there.
     ''' </summary>
     Private Shared Sub InitPropertiesRecursive(ByVal CurrentDefinition As Definition, ByVal ObjectToInit As Base.Object)
         InitProperties(CurrentDefinition, ObjectToInit, False)
         If CurrentDefinition.Children IsNot Nothing Then
             For Each child As String In CurrentDefinition.Children.DefinitionNames
-                InitPropertiesRecursive(CurrentDefinition.Children(child), ControlByName(child, ObjectToInit.Properties.ControlContainer))
+                Dim ctl As Base.Object = ControlByName(child, ObjectToInit.Properties.ControlContainer)
+                If ctl Is Nothing Then
+                    ctl = GetNew(CurrentDefinition.Children(child).Type)
+                    ObjectToInit.Properties.ControlContainer.Add(ctl)
+                    InitObject(ctl, CurrentDefinition.Children(child), False, True)
+                Else
+                    InitPropertiesRecursive(CurrentDefinition.Children(child), ctl)
+                End If
             Next child
         End If
     End Sub
