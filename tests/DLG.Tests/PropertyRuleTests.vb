@@ -27,7 +27,7 @@ Public Class PropertyRuleTests
     End Sub
 
     <Fact>
-    Public Sub AListBoxScrollBarKeepsTheMaximumTyped()
+    Public Sub AListBoxScrollBarKeepsTheMaximumTypedAndABarAttachedLaterTakesTheRangeAndPosition()
         UI.Run(Sub()
                    Dim d As New Dialogs
                    d.NewDialog()
@@ -36,6 +36,16 @@ Public Class PropertyRuleTests
                    list.VScrollBar.Maximum = 40
                    Assert.Equal(40, list.VScrollBar.Maximum)
                    Assert.Equal(40, CType(list.ScrollBarV.Properties, DLG.Base.ScrollBar.IClassProperties).Maximum)
+                   ' A range and position past a new bar's own 0..100 come onto the bar attached next.
+                   list.VScrollBar.Maximum = 200
+                   list.VScrollBar.Value = 150
+                   list.HScrollBar.Maximum = 300
+                   list.HScrollBar.Value = 250
+                   list.VScrollBar = list.VScrollBar
+                   list.HScrollBar = list.HScrollBar
+                   Dim v As DLG.Base.ScrollBar.IClassProperties = CType(list.ScrollBarV.Properties, DLG.Base.ScrollBar.IClassProperties)
+                   Dim h As DLG.Base.ScrollBar.IClassProperties = CType(list.ScrollBarH.Properties, DLG.Base.ScrollBar.IClassProperties)
+                   Assert.Equal(New Integer() {200, 150, 300, 250}, New Integer() {v.Maximum, v.Value, h.Maximum, h.Value})
                    d.Close()
                End Sub)
     End Sub

@@ -31,13 +31,13 @@ Public Class Helper
 
             ' Each value is assigned to itself so that the provider's setter runs again. With
             ' setters like those in IClassProperties, this is what copies the stored settings onto
-            ' the new bar.
-            prov.HLargeChange = prov.HLargeChange
-            prov.HSmallChange = prov.HSmallChange
-            prov.HValue = prov.HValue
-
+            ' the new bar, the range first.
             prov.HMaximum = prov.HMaximum
             prov.HMinimum = prov.HMinimum
+
+            prov.HValue = prov.HValue
+            prov.HLargeChange = prov.HLargeChange
+            prov.HSmallChange = prov.HSmallChange
         ElseIf _ScrollBarV IsNot Nothing Then
             _ScrollBarV.Height = obj.BaseControl.Height
         End If
@@ -65,12 +65,12 @@ Public Class Helper
                 _ScrollBarV.Height = obj.BaseControl.Height
             End If
 
-            prov.VLargeChange = prov.VLargeChange
-            prov.VSmallChange = prov.VSmallChange
-            prov.VValue = prov.VValue
-
             prov.VMaximum = prov.VMaximum
             prov.VMinimum = prov.VMinimum
+
+            prov.VValue = prov.VValue
+            prov.VLargeChange = prov.VLargeChange
+            prov.VSmallChange = prov.VSmallChange
         ElseIf _ScrollBarH IsNot Nothing Then
             _ScrollBarH.Width = obj.BaseControl.Width
         End If

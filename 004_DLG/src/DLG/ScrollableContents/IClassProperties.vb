@@ -43,13 +43,13 @@ Public MustInherit Class IClassProperties
                 End If
 
                 ' These setters forward the stored values to the new bar. Maximum and Minimum are
-                ' applied after Value.
-                VLargeChange = _VLargeChange
-                VSmallChange = _VSmallChange
-                VValue = _VValue
-
+                ' applied first, so Value and the changes are checked against the stored range.
                 VMaximum = _VMaximum
                 VMinimum = _VMinimum
+
+                VValue = _VValue
+                VLargeChange = _VLargeChange
+                VSmallChange = _VSmallChange
             ElseIf _ScrollBarH IsNot Nothing Then
                 ' Removing the vertical bar lets the horizontal bar take back the full width.
                 _ScrollBarH.Width = Me.BaseControl.Width
@@ -97,12 +97,12 @@ Public MustInherit Class IClassProperties
                     _ScrollBarH.Width = Me.BaseControl.Width
                 End If
 
-                HLargeChange = _HLargeChange
-                HSmallChange = _HSmallChange
-                HValue = _HValue
-
                 HMaximum = _HMaximum
                 HMinimum = _HMinimum
+
+                HValue = _HValue
+                HLargeChange = _HLargeChange
+                HSmallChange = _HSmallChange
             ElseIf _ScrollBarV IsNot Nothing Then
                 ' Removing the horizontal bar lets the vertical bar take back the full height.
                 _ScrollBarV.Height = Me.BaseControl.Height
