@@ -23,6 +23,9 @@ Public Class PropertyJobTests
                        .OrderBy(Function(s) s).ToArray()
                    Dim shown As String() = d.Rows().SelectMany(Function(c) c.GridItems.Cast(Of GridItem)().Select(Function(r) c.Label & ": " & r.Label)).OrderBy(Function(s) s).ToArray()
                    Assert.Equal(expected, shown)
+                   ' A new label's text colours are the defaults, which the window shows as unchanged.
+                   Dim descriptors As ComponentModel.PropertyDescriptorCollection = CType(label.Properties, ComponentModel.ICustomTypeDescriptor).GetProperties()
+                   Assert.All({"Text_Color_Normal", "Text_Color_Disabled"}, Sub(n) Assert.False(descriptors(n).ShouldSerializeValue(label.Properties), n))
                    ' The object list offers the editor's objects and selects the one picked.
                    Dim list As System.Windows.Forms.ComboBox = Assert.Single(UI.All(Of System.Windows.Forms.ComboBox)(CType(d.Tool.Toolbars(1), Control)))
                    GetType(System.Windows.Forms.ComboBox).GetMethod("OnDropDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, New Object() {EventArgs.Empty})

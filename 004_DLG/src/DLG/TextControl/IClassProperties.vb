@@ -14,8 +14,8 @@ Namespace DLG.TextControl
     Public MustInherit Class IClassProperties
         Inherits PicturedControl.IClassProperties
 
-        Private WithEvents _Text_Color_Normal As UIColor = GreyColor()
-        Private WithEvents _Text_Color_Disabled As UIColor = BlackColor()
+        Private WithEvents _Text_Color_Normal As UIColor = BlackColor()
+        Private WithEvents _Text_Color_Disabled As UIColor = GreyColor()
         Private _TextOffset As Point
         Private _TextAlpha As Byte = 255
         Private _TextAlign As System.Drawing.ContentAlignment = System.Drawing.ContentAlignment.MiddleCenter
