@@ -116,6 +116,7 @@ Public Class PropertyJobTests
                    Assert.Equal(textID, label.Text)
                    list = CType(CType(loaded.Controls(listName), Base.Object).Properties, ListBox.ClassProperties)
                    Assert.Equal(New String() {"one", "two"}, list.Lines)
+                   Assert.Equal(New String() {"one", "two"}, loaded.Controls(listName).Controls.OfType(Of Label)().Select(Function(r) r.Text).ToArray())
                    tabs = CType(CType(loaded.Controls(tabsName), Base.Object).Properties, Tabbed.ClassProperties)
                    Assert.Equal(tabIDs, tabs.TabNamesArray.Select(Function(e) e.ID).ToArray())
                    again.Close()

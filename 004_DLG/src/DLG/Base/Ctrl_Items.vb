@@ -460,8 +460,9 @@ Namespace DLG.Base
                     ' Splitting on line feeds reverses the join in the getter. The round trip
                     ' gives the same array only while no item contains a line feed. An empty
                     ' string gives one empty item, and Nothing throws a NullReferenceException.
-                    ' Unlike Lines, this setter does not call RefreshItems.
+                    ' As with Lines, the rows are rebuilt.
                     _Items = Value.Split(vbLf)
+                    RefreshItems()
                 End Set
             End Property
 
