@@ -34,6 +34,30 @@ Public Class DialogRuleTests
     End Sub
 
     <Fact>
+    Public Sub ADefinitionUsedInsideAChildOrByAChildsPropertyHasItsUserFound()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   d.Add(eBaseTypes.Frame)
+                   d.Save()
+                   d.NewDialog()
+                   d.Add(eBaseTypes.Label)
+                   d.Save()
+                   d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   Dim frame As Base.Object = d.Add(eBaseTypes.Frame)
+                   Dim inner As Base.Object = d.Add(eBaseTypes.Frame, "Frame1")
+                   Evvono.Windows.Forms.ResizeHandles.SelectObject(dialog)
+                   Dim list As Base.Object = d.Add(eBaseTypes.ListBox)
+                   d.Type("Item Type", "Label1")
+                   d.Save()
+                   Assert.Equal("container1." & frame.Properties.Name.ToLower & "." & inner.Properties.Name, DefinitionDependenciesSorter.FindFirstDependentOf(Instancer.Defs, "Frame1"))
+                   Assert.Equal("container1." & list.Properties.Name.ToLower & ".Item_Type", DefinitionDependenciesSorter.FindFirstDependentOf(Instancer.Defs, "Label1"))
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub NamesAreMadeUniqueIgnoringCaseByTheirTrailingNumber()
         Dim name As String = "Button1"
         Instancer.UniqueName(name, New String() {"button1", "BUTTON2"})

@@ -53,12 +53,12 @@ Public Module DefinitionDependenciesSorter
 
     ''' <summary>
     ''' Finds the first other definition that uses defname through its type, a child's type or an
-    ''' embedded property. It returns a dotted path such as "def.child", or Nothing if there is
-    ''' none.
+    ''' embedded property, at any depth of children. It returns a dotted path such as "def.child",
+    ''' or Nothing if there is none.
     ''' </summary>
     Public Function FindFirstDependentOf(ByVal def As Evvono.Collections.DefinitionDictionary, ByVal defname As String) As String
         If def Is Nothing Then Return Nothing
-        If Not def.Contains(defname) Then Return Nothing
+        If Not Instancer.Defs.Contains(defname) Then Return Nothing
         Dim s As String
         For Each s In def.DefinitionNames
             If defname.ToLower = s.ToLower Then Continue For
@@ -71,7 +71,7 @@ Public Module DefinitionDependenciesSorter
                     If IsSomewhatAncestorOf(defname, DirectCast(ch.Value, Definition).Type) Then
                         Return s & "." & DirectCast(ch.Value, Definition).Name
                     Else
-                        Dim rs As String = FindFirstDependentOf(DirectCast(ch.Value, Definition).Children, DirectCast(ch.Value, Definition).Type)
+                        Dim rs As String = FindFirstDependentOf(New Evvono.Collections.DefinitionDictionary(New Definition() {DirectCast(ch.Value, Definition)}), defname)
                         If Not rs Is Nothing Then Return s & "." & rs
                     End If
                 Next ch
@@ -80,7 +80,7 @@ Public Module DefinitionDependenciesSorter
                 Dim p As DictionaryEntry
                 For Each p In def(s).Properties
                     Dim v As Evvono.ComponentModel.PropertyValue = DirectCast(p.Value, Evvono.ComponentModel.PropertyValue)
-                    If v.Type.IsSubclassOf(GetType(DLG.Embedded.IEmbedded)) AndAlso IsSomewhatAncestorOf(defname, v.Value) Then Return s & "." & v.Name
+                    If GetType(DLG.Embedded.IEmbedded).IsAssignableFrom(v.Type) AndAlso v.Value IsNot Nothing AndAlso IsSomewhatAncestorOf(defname, v.Value.ToString) Then Return s & "." & v.Name
                 Next
             End If
         Next
@@ -118,7 +118,7 @@ Public Module DefinitionDependenciesSorter
             Dim p As Evvono.ComponentModel.PropertyValue
             For Each pr In d.Properties
                 p = DirectCast(pr.Value, Evvono.ComponentModel.PropertyValue)
-                If p.Type.IsSubclassOf(GetType(DLG.Embedded.IEmbedded)) AndAlso Not p.Value Is Nothing Then
+                If GetType(DLG.Embedded.IEmbedded).IsAssignableFrom(p.Type) AndAlso Not p.Value Is Nothing Then
                     If Not resolved.Contains(p.Value.ToString) Then ResolveDependencies(p.Value.ToString)
                 End If
             Next
