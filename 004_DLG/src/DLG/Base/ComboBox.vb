@@ -129,7 +129,8 @@ Public Class ComboBox : Inherits Windows.Forms.Panel : Implements DLG.Base.Objec
             Set(ByVal Value As Embedded.EditBox)
                 ' Nothing selects the plain EditBox base type; otherwise the chosen wrapper's
                 ' ToString names the type. The new box is set up from Defs and then assigned
-                ' through the EditBox setter, which positions it.
+                ' through the EditBox setter, which positions it; a type GetNew can't make leaves
+                ' the current box.
                 Dim NewType As String
                 If Value Is Nothing Then
                     NewType = BaseType2String(eBaseTypes.EditBox)
@@ -139,9 +140,9 @@ Public Class ComboBox : Inherits Windows.Forms.Panel : Implements DLG.Base.Objec
                 Dim NewEditBox As EditBox = GetNew(NewType)
                 If NewEditBox IsNot Nothing Then
                     InitObject(NewEditBox, Defs(NewType), False, False)
+                    NewEditBox.Visible = True
+                    EditBox = NewEditBox
                 End If
-                NewEditBox.Visible = True
-                EditBox = NewEditBox
             End Set
         End Property
 
@@ -160,7 +161,7 @@ Public Class ComboBox : Inherits Windows.Forms.Panel : Implements DLG.Base.Objec
             End Get
             Set(ByVal Value As Embedded.Button)
                 ' Same as Edit_Type: Nothing selects the plain Button base type. The new button is
-                ' set up from Defs and placed by the DropButton setter.
+                ' set up from Defs and placed by the DropButton setter, or the current one stays.
                 Dim NewType As String
                 If Value Is Nothing Then
                     NewType = BaseType2String(eBaseTypes.Button)
@@ -170,9 +171,9 @@ Public Class ComboBox : Inherits Windows.Forms.Panel : Implements DLG.Base.Objec
                 Dim NewDropButton As Button = GetNew(NewType)
                 If NewDropButton IsNot Nothing Then
                     InitObject(NewDropButton, Defs(NewType), False, False)
+                    NewDropButton.Visible = True
+                    DropButton = NewDropButton
                 End If
-                NewDropButton.Visible = True
-                DropButton = NewDropButton
             End Set
         End Property
 
