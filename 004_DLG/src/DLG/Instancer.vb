@@ -318,7 +318,7 @@ Public Class Instancer
                     XMLWriter.WriteStartElement(PropName)
                     Dim customProperites As Evvono.Collections.CustomPropertyCollection = DirectCast(PropValue, Evvono.Collections.CustomPropertyCollection)
                     For Each prop As Evvono.ComponentModel.CustomProperty In customProperites
-                        XMLWriter.WriteElementString(prop.Name, prop.Value.ToString)
+                        XMLWriter.WriteElementString(prop.Name, prop.Value)
                     Next prop
                     XMLWriter.WriteEndElement()
                 Else
