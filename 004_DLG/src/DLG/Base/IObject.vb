@@ -957,17 +957,17 @@ Namespace DLG.Base
           r = _BaseControl.Bounds
         End If
 
-        ' A width below MinBounds.Width is not applied; the previous width is kept. If X also
-        ' changed, X is taken from the old right edge minus MinBounds.Width. The height follows
-        ' the same rule.
+        ' A width below MinBounds.Width is not applied, and the old right edge stays: with X
+        ' unchanged the previous width is kept; otherwise X is taken from the old right edge minus
+        ' MinBounds.Width, which leaves the minimum width. The height follows the same rule.
         If Value.Width < MinBounds.Width Then
           If Not Value.X = r.X Then Value.X = r.Right - MinBounds.Width
-          Value.Width = r.Width
+          Value.Width = r.Right - Value.X
         End If
 
         If Value.Height < MinBounds.Height Then
           If Not Value.Y = r.Y Then Value.Y = r.Bottom - MinBounds.Height
-          Value.Height = r.Height
+          Value.Height = r.Bottom - Value.Y
         End If
 
         ' The dialog itself is never larger than the workspace.

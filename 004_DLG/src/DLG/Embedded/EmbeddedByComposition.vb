@@ -24,7 +24,7 @@ Namespace DLG.Embedded
             Dim pi As PropertyInfo = objType.GetProperty(context.PropertyDescriptor.Name)
             Dim attr() As Object = pi.GetCustomAttributes(GetType(BaseObjectWantedAttribute), CType(False, Boolean))
             Dim BaseObjectWanted() As BaseObjectWantedAttribute = CType(attr, BaseObjectWantedAttribute())
-            If BaseObjectWanted Is Nothing Then
+            If BaseObjectWanted.Length = 0 Then
                 ' A single Invalid_Type entry is the marker GetStandardValuesSupported tests for.
                 Return New BaseTypes.eBaseTypes() {BaseTypes.eBaseTypes.Invalid_Type}
             End If

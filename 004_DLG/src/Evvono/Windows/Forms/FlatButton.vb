@@ -89,9 +89,9 @@ Namespace Evvono.Windows.Forms
             Dim img As Image
             Dim h As Integer = 4
 
-            If ImageList Is Nothing Then
-                ' Without an image list a 1x1 bitmap stands in, so the drawing calls below never
-                ' receive Nothing.
+            If ImageList Is Nothing OrElse ImageList.Images.Count = 0 OrElse ImageIndex < 0 Then
+                ' Without an image list, or an image to show, a 1x1 bitmap stands in, so the drawing
+                ' calls below never receive Nothing.
                 img = New Bitmap(1, 1, System.Drawing.Imaging.PixelFormat.Format32bppPArgb)
             Else
                 Dim idx As Integer = ImageIndex
