@@ -68,7 +68,7 @@ Namespace DLG
                 End If
                 Me.SelObject.SelectedItem = Me._Grid.SelectedObject
             Else
-                Me.SelObject.SelectedItem = -1
+                Me.SelObject.SelectedIndex = -1
                 Me.SelObject.Text = ""
             End If
         End Sub
