@@ -92,6 +92,36 @@ Public Class DialogJobTests
     End Sub
 
     <Fact>
+    Public Sub ABoxDraggedOnTheDialogSelectsTheControlsItTouches()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   Dim dialog As Base.Object = d.Add(eBaseTypes.Container)
+                   CType(dialog, Control).Size = New Size(400, 300)
+                   Dim button As Base.Object = d.Add(eBaseTypes.Button)
+                   button.Properties.LocationLeft = "100"
+                   button.Properties.LocationTop = "100"
+                   ' Pressed at (20, 20), moved and released at corner, as the frame's mouse events come.
+                   Dim drag As Action(Of Point) = Sub(corner)
+                                                      ResizeHandles.SelectObject(dialog)
+                                                      Dim frame As ResizeHandles = dialog.Properties._ResizeHandles
+                                                      Cursor.Position = CType(dialog, Control).PointToScreen(New Point(20, 20))
+                                                      frame.StartMoving()
+                                                      Cursor.Position = CType(dialog, Control).PointToScreen(corner)
+                                                      For Each handler As String In {"OnMouseMove", "OnMouseUp"}
+                                                          GetType(Control).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frame, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+                                                      Next
+                                                  End Sub
+                   ' A box up to (95, 95) stops short of the button at (100, 100).
+                   drag(New Point(95, 95))
+                   Assert.Same(dialog, Assert.Single(ResizeHandles.All()).CurrentAnchoredObject)
+                   drag(New Point(101, 101))
+                   Assert.Same(button, Assert.Single(ResizeHandles.All()).CurrentAnchoredObject)
+                   d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SavedDialogComesBackAsSavedWhenTheModIsOpenedAgain()
         UI.Run(Sub()
                    Dim d As New Dialogs
@@ -153,6 +183,32 @@ Public Class DialogJobTests
                    Assert.True(DLG.Instancer.Defs.Contains("Container1"))
                    Assert.NotNull(d.Node("Container1"))
                    d.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ADerivedDialogKeepsWhatItsOwnFrameHoldsWhenItsBaseGetsAFrameOfTheSameName()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   d.Add(eBaseTypes.Container)
+                   d.Add(eBaseTypes.Frame)
+                   d.Save()
+                   d.NewDialog()
+                   Dim derived As Base.Object = d.Add(eBaseTypes.Container, "Container1")
+                   ResizeHandles.SelectObject(derived)
+                   Dim frame As Base.Object = d.Add(eBaseTypes.Frame)
+                   Assert.Same(frame, CType(d.Add(eBaseTypes.Button), Control).Parent)
+                   d.Save()
+                   d.Close()
+
+                   Dim again As New Dialogs(d.Folder)
+                   ResizeHandles.SelectObject(again.Open("Container1").Items(0))
+                   Assert.Equal(frame.Properties.Name, again.Add(eBaseTypes.Frame).Properties.Name)
+                   again.Save()
+                   Dim loaded As Control = CType(again.Open(derived.Properties.Name).Items(0), Control)
+                   Assert.Equal("Button1", loaded.Controls(frame.Properties.Name).Controls.OfType(Of Base.Object)().Single().Properties.Name)
+                   again.Close()
                End Sub)
     End Sub
 

@@ -23,6 +23,9 @@ Public Class PropertyJobTests
                        .OrderBy(Function(s) s).ToArray()
                    Dim shown As String() = d.Rows().SelectMany(Function(c) c.GridItems.Cast(Of GridItem)().Select(Function(r) c.Label & ": " & r.Label)).OrderBy(Function(s) s).ToArray()
                    Assert.Equal(expected, shown)
+                   ' A new label's text colours are the defaults, which the window shows as unchanged.
+                   Dim descriptors As ComponentModel.PropertyDescriptorCollection = CType(label.Properties, ComponentModel.ICustomTypeDescriptor).GetProperties()
+                   Assert.All({"Text_Color_Normal", "Text_Color_Disabled"}, Sub(n) Assert.False(descriptors(n).ShouldSerializeValue(label.Properties), n))
                    ' The object list offers the editor's objects and selects the one picked.
                    Dim list As System.Windows.Forms.ComboBox = Assert.Single(UI.All(Of System.Windows.Forms.ComboBox)(CType(d.Tool.Toolbars(1), Control)))
                    GetType(System.Windows.Forms.ComboBox).GetMethod("OnDropDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, New Object() {EventArgs.Empty})
@@ -113,9 +116,38 @@ Public Class PropertyJobTests
                    Assert.Equal(textID, label.Text)
                    list = CType(CType(loaded.Controls(listName), Base.Object).Properties, ListBox.ClassProperties)
                    Assert.Equal(New String() {"one", "two"}, list.Lines)
+                   Assert.Equal(New String() {"one", "two"}, loaded.Controls(listName).Controls.OfType(Of Label)().Select(Function(r) r.Text).ToArray())
                    tabs = CType(CType(loaded.Controls(tabsName), Base.Object).Properties, Tabbed.ClassProperties)
                    Assert.Equal(tabIDs, tabs.TabNamesArray.Select(Function(e) e.ID).ToArray())
                    again.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ATabbedShowsAPageLeftWhenItsTabsAreLoweredAndTakesControlsOnIt()
+        UI.Run(Sub()
+                   Dim d As New Dialogs
+                   d.NewDialog()
+                   CType(d.Add(eBaseTypes.Container), Control).Size = New Size(600, 400)
+                   Dim tabbed As Control = CType(d.Add(eBaseTypes.Tabbed), Control)
+                   d.Type("Tabs", "3")
+                   d.Type("Active Tab", "3")
+                   d.Type("Tabs", "2")
+                   Dim shown As Base.TabPage = All(Of Base.TabPage)(tabbed).Single(Function(p) p.Visible)
+                   Assert.Equal(2, CType(shown.Properties, Base.TabPage.ClassProperties).Index)
+                   Assert.Same(shown, CType(d.Add(eBaseTypes.Button), Control).Parent)
+                   ' A negative count leaves no pages; the page with the button goes while shown.
+                   ResizeHandles.SelectObject(CType(tabbed, Base.Object))
+                   d.Type("Tabs", "-1")
+                   Assert.Empty(All(Of Base.TabPage)(tabbed))
+                   ' The bare pages panel draws its frame within itself, the bottom edge too.
+                   Dim drawFrame As Boolean = GlobalOptions.DrawDottedFrame
+                   GlobalOptions.DrawDottedFrame = True
+                   Dim pages As Control = tabbed.Controls("TabPagesPanel"), bmp As New Bitmap(pages.Width, pages.Height)
+                   pages.DrawToBitmap(bmp, New Rectangle(Point.Empty, pages.Size))
+                   GlobalOptions.DrawDottedFrame = drawFrame
+                   Assert.Contains(Enumerable.Range(1, bmp.Width - 2), Function(x) bmp.GetPixel(x, bmp.Height - 1).ToArgb() = Color.DarkGray.ToArgb())
+                   d.Close()
                End Sub)
     End Sub
 
