@@ -218,6 +218,9 @@ Public Class JobTests
         UI.Run(Sub()
                    Dim edt As DB.Editor = OpenTable(StartTools(ItemsMod()), "ITEMS")
                    Dim table As DataTable = TableOf(edt)
+                   ' A text holding quotes and an empty text come back as they were.
+                   table.Rows(0)("NAME") = "The ""Sword"""
+                   table.Rows.Add("BOW ".ToCharArray(), 3, "", DBNull.Value, DBNull.Value)
                    Dim file As String = NewFolder() & "items.csv"
                    Dim titles As New List(Of String)
                    Dim pick As System.Action(Of Form) = Sub(f)

@@ -34,12 +34,12 @@ Public Class CSVConverter
           End If
           FirstColumn = False
 
-          ' Types are compared by name. Strings and char arrays are quoted as they are. DBNull
-          ' cells write an empty field.
+          ' Types are compared by name. Strings and char arrays are quoted, each quote in them
+          ' doubled. DBNull cells write an empty field.
           Dim TypeName As String = o.GetType().Name
           If TypeName = GetType(String).Name OrElse TypeName = GetType(Char()).Name Then
             Line.Append("""")
-            Line.Append(If(TypeOf o Is Char(), New String(CType(o, Char())), o.ToString()))
+            Line.Append(If(TypeOf o Is Char(), New String(CType(o, Char())), o.ToString()).Replace("""", """"""))
             Line.Append("""")
           ElseIf TypeName = GetType(Date).Name Then
             Line.Append(CType(o, Date).ToString("yyyy-MM-dd HH:mm:ss"))
@@ -56,6 +56,7 @@ Public Class CSVConverter
       Next Row
 
       writer.Close()
+      Return True
     Catch ex As System.IO.IOException
       MessageBox.Show("An I/O Exception occured while writing this file. Please verify that the specified path exists and is accessible.", "CSV Import", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Try
@@ -87,8 +88,8 @@ Public Class CSVConverter
     Else
       Select Case Row.Table.Columns(Position).DataType.Name
         Case GetType(String).Name
-          ' Fails when the text is longer than MaxLength.
-          If Row.Table.Columns(Position).MaxLength < Value.Length Then Throw New ArgumentException()
+          ' Fails when the text is longer than MaxLength, unless MaxLength is -1 (no limit).
+          If Row.Table.Columns(Position).MaxLength >= 0 And Row.Table.Columns(Position).MaxLength < Value.Length Then Throw New ArgumentException()
           Row(Position) = Value.ToString()
 
         Case GetType(Char()).Name
@@ -202,9 +203,9 @@ Public Class CSVConverter
           Dim c As Char = Line(k)
           Select Case c
             Case """"c
-              ' Outside quotes, a doubled quote adds one literal quote. Any other quote toggles
-              ' quoting and marks the field as text.
-              If Not (QuoteOpen) AndAlso (Line(k + 1) = """"c) Then
+              ' Inside quotes, a doubled quote adds one literal quote. Any other quote toggles
+              ' quoting and marks the field as text, so "" is an empty text.
+              If QuoteOpen AndAlso k + 1 < Line.Length AndAlso (Line(k + 1) = """"c) Then
                 k += 1
                 Column.Append(c, 1)
               Else
