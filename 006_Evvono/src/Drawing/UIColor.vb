@@ -228,7 +228,7 @@ Namespace Drawing
         ''' Throws unless the colour's type matches restric; a None colour always throws. So a grid
         ''' getter for the other colour family throws.
         ''' </summary>
-        Private Function ReturnCol(ByVal value As Byte, ByVal restric As eColorType) As Byte
+        Private Function ReturnCol(ByVal value As Short, ByVal restric As eColorType) As Short
             Select Case Me.ColorType
                 Case eColorType.HSB
                     If restric <> eColorType.HSB Then Throw New ArgumentException(value.ToString)
@@ -273,7 +273,7 @@ Namespace Drawing
         <System.ComponentModel.RefreshProperties(System.ComponentModel.RefreshProperties.All)> _
        Public Property HSBHue() As Short
             Get
-                Return ReturnCol(Me._HSB.H * 255, eColorType.HSB)
+                Return ReturnCol(Me._HSB.H * 360, eColorType.HSB)
             End Get
             Set(ByVal Value As Short)
                 Me.Hue = Value / 360

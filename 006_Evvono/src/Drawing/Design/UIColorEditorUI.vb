@@ -163,13 +163,14 @@ Namespace Drawing.Design
 
         ''' <summary>
         ''' Runs when the box loses focus, not per keystroke. The clamp must come before the Byte
-        ''' conversion, which cannot hold more than 255.
+        ''' conversion, which cannot hold less than 0 or more than 255.
         ''' </summary>
         Private Sub TxRGB_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles BlueValue.Leave, RedValue.Leave, GreenValue.Leave
             Dim obj As TextBox = sender
             If Val(obj.Text) > 255 Then
                 obj.Text() = "255"
             End If
+            If Val(obj.Text) < 0 Then obj.Text() = "0"
 
             Dim value As Byte = Val(obj.Text)
 
@@ -189,9 +190,9 @@ Namespace Drawing.Design
                     Exit Sub
             End Select
 
-            ' Compared in whole steps, so typing the truncated value leaves the track alone. A
-            ' track at 0.5 gives Int(127.5) = 127.
-            If Int(ColorObj.Value * 255) <> value Then
+            ' Compared as the box shows the track, so leaving the box as shown leaves the track
+            ' alone. A track at 0.5 shows CInt(127.5) = 128.
+            If CInt(ColorObj.Value * 255) <> value Then
                 ColorObj.Value = value / 255
             End If
 
@@ -221,10 +222,11 @@ Namespace Drawing.Design
                 Case Else
                     Exit Sub
             End Select
+            If Val(obj.Text) < 0 Then obj.Text() = "0"
 
             value = Val(obj.Text())
 
-            If Int(ColorObj.Value * Range) <> value Then
+            If CInt(ColorObj.Value * Range) <> value Then
                 ColorObj.Value = value / Range
             End If
 

@@ -407,9 +407,12 @@ Public Class HexTextBox
         'Only accept hexadecimal input or backspace
         If (KeyCode >= 0 And KeyCode <= 46) Or _
            (KeyCode >= 48 And KeyCode <= 57) Or _
-           (KeyCode >= 65 And KeyCode <= 70) Then
+           (KeyCode >= 65 And KeyCode <= 70) Or _
+           (KeyCode >= 97 And KeyCode <= 102) Then
             Return MyBase.ProcessKeyMessage(m)
         End If
+        ' Any other typed character is dropped; the key-down goes on, so Ctrl+V and the like work.
+        Return m.Msg <> Win32.Msg.WM_KEYDOWN
     End Function
 
 End Class
