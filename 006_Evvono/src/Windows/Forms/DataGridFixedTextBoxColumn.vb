@@ -155,7 +155,8 @@ Public Class DataGrid
         TestSelection()
         Select Case m.WParam.ToInt32
             Case Keys.Down, Keys.Up, Keys.Enter
-                If Me._RaiseNavigationEvents Then
+                ' Only a key-down is a key: a typed ( or & has the code of Down or Up.
+                If Me._RaiseNavigationEvents AndAlso m.Msg = Win32.Msg.WM_KEYDOWN Then
                     If m.LParam.ToInt32 > 0 Then
                         'the reason we test lparam is because it's 0 when this function is called in the scenario of the user holding down
                         'the arrow, and it's a repeat navigation
@@ -179,8 +180,8 @@ Public Class DataGrid
                         Return RetVal
                     End If
                 End If
-                ' When navigation events are off, or on repeats, the key reaches the base
-                ' unchanged.
+                ' When navigation events are off, on repeats, and for typed characters, the
+                ' message reaches the base unchanged.
                 Return MyBase.ProcessKeyPreview(m)
             Case Else
                 Return MyBase.ProcessKeyPreview(m)
