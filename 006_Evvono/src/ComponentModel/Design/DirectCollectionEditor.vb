@@ -114,9 +114,14 @@ Namespace ComponentModel.Design
         Private Sub MembersList_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) _
                                                                             Handles MembersList.KeyPress
             ' Typing in the list is forwarded to the property grid, so keystrokes edit the
-            ' selected property.
+            ' selected property. A character SendKeys reads as a command goes in braces, where it
+            ' stands for itself; Mono's SendKeys refuses braces, brackets and parentheses in any
+            ' form, and then the key is not forwarded.
             Properties.Select()
-            SendKeys.Send(New String(e.KeyChar, 1))
+            Try
+                SendKeys.Send(System.Text.RegularExpressions.Regex.Replace(New String(e.KeyChar, 1), "[+^%~(){}[\]]", "{$0}"))
+            Catch ex As ArgumentException
+            End Try
         End Sub
 
         Private Sub MembersList_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) _
@@ -172,6 +177,7 @@ Namespace ComponentModel.Design
             ' A collection that does not implement IList is treated as read-only. The dialog is
             ' then never shown, and the original is returned.
             MyForm._Readonly = value.GetType.GetInterface("IList") Is Nothing
+            MyForm.MembersList.Items.Clear()
             MyForm.MembersList.Items.AddRange(New ArrayList(value).ToArray)
             If MyForm.MembersList.Items.Count > 0 Then
                 MyForm.MembersList.SelectedIndex = 0
