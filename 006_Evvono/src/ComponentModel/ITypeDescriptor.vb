@@ -74,7 +74,7 @@ Namespace ComponentModel
         End Function
 
         Public Overridable Function GetEditor(ByVal editorBaseType As System.Type) As Object Implements ICustomTypeDescriptor.GetEditor
-            TypeDescriptor.GetEditor(MyClass.GetType, editorBaseType)
+            Return TypeDescriptor.GetEditor(MyClass.GetType, editorBaseType)
         End Function
 
         Public Overridable Function GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties

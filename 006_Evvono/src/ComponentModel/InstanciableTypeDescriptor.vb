@@ -48,6 +48,7 @@ Namespace ComponentModel
 
         Public Function OnComponentChanging() As Boolean Implements System.ComponentModel.ITypeDescriptorContext.OnComponentChanging
             If Not _ComponentChangingHandler Is Nothing Then _ComponentChangingHandler(Me, EventArgs.Empty)
+            Return True
         End Function
 
         Public ReadOnly Property PropertyDescriptor() As System.ComponentModel.PropertyDescriptor Implements System.ComponentModel.ITypeDescriptorContext.PropertyDescriptor

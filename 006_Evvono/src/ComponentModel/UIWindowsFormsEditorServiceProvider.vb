@@ -18,8 +18,7 @@ Public Class WindowsFormsEditorServiceProvider
   Public Sub DropDownControl(ByVal control As System.Windows.Forms.Control) Implements System.Windows.Forms.Design.IWindowsFormsEditorService.DropDownControl
   End Sub
   Public Function ShowDialog(ByVal Dialog As System.Windows.Forms.Form) As System.Windows.Forms.DialogResult Implements System.Windows.Forms.Design.IWindowsFormsEditorService.ShowDialog
-    ' The dialog's result is not passed on; callers always get DialogResult.None.
-    Dialog.ShowDialog()
+    Return Dialog.ShowDialog()
   End Function
   Public Function GetService(ByVal serviceType As System.Type) As Object Implements System.IServiceProvider.GetService
     ' Answers every service request with itself, whatever type is asked for.
