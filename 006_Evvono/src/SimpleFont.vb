@@ -35,6 +35,8 @@ Public Class SimpleFont
         L = gr.MeasureString("A", f).Height
         gr.PageUnit = System.Drawing.GraphicsUnit.Pixel
         size1 = gr.MeasureString("A", f).Height
+        gr.Dispose()
+        ctrl.Dispose()
 
         Me._Name = f.Name
         Me._Size = CInt(f.Size * size1 / L)
@@ -100,6 +102,9 @@ Public Class SimpleFont
         L = gr.MeasureString("A", rf).Height
         gr.PageUnit = System.Drawing.GraphicsUnit.Point
         size1 = gr.MeasureString("A", rf).Height
+        gr.Dispose()
+        ctrl.Dispose()
+        rf.Dispose()
 
         Return New System.Drawing.Font(Me.Name, CInt(Me._Size * size1 / L), Me.Style, System.Drawing.GraphicsUnit.Point)
     End Function

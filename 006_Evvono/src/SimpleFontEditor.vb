@@ -16,10 +16,12 @@ Friend Class SimpleFontEditor
 
   Public Overloads Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As System.IServiceProvider, ByVal value As Object) As Object
     Dim vFont As Font
-    ' With no value the base editor receives Nothing; its result is always wrapped in a new
-    ' SimpleFont.
+    ' With no value the base editor receives Nothing; a font it gives back is wrapped in a new
+    ' SimpleFont, and none (no value, cancelled) leaves the value as it was.
     If Not value Is Nothing Then vFont = DirectCast(value, SimpleFont).ToFont
-    Return New SimpleFont(DirectCast(MyBase.EditValue(context, provider, vFont), Font))
+    vFont = DirectCast(MyBase.EditValue(context, provider, vFont), Font)
+    If vFont Is Nothing Then Return value
+    Return New SimpleFont(vFont)
   End Function
 
 End Class
