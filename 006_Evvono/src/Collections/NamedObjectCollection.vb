@@ -36,7 +36,7 @@ Public Class NamedObjectCollection
         ' Removes the first entry equal to obj, together with its name.
         i = List.IndexOf(obj)
         If i >= 0 Then
-            List.RemoveAt(i)
+            InnerList.RemoveAt(i)
             _names.RemoveAt(i)
         End If
     End Sub
@@ -47,9 +47,20 @@ Public Class NamedObjectCollection
         ' With duplicate names, only the first match is removed.
         i = _names.IndexOf(Name)
         If i >= 0 Then
-            List.RemoveAt(i)
+            InnerList.RemoveAt(i)
             _names.RemoveAt(i)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' The inherited RemoveAt and Clear change the objects only; the names follow them here.
+    ''' </summary>
+    Protected Overrides Sub OnRemoveComplete(ByVal index As Integer, ByVal value As Object)
+        _names.RemoveAt(index)
+    End Sub
+
+    Protected Overrides Sub OnClearComplete()
+        _names.Clear()
     End Sub
 
     Public Function Contains(ByVal Name As String) As Boolean

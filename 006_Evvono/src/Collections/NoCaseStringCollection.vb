@@ -19,6 +19,15 @@ Public Class NoCaseStringCollection
         MyBase.Add(s.ToUpper)
     End Sub
 
+    Default Public Overrides Property Item(ByVal i As Integer) As String
+        Get
+            Return MyBase.Item(i)
+        End Get
+        Set(ByVal Value As String)
+            MyBase.Item(i) = Value.ToUpper
+        End Set
+    End Property
+
     Public Overrides Function Contains(ByVal s As String) As Boolean
         Return MyBase.Contains(s.ToUpper)
     End Function

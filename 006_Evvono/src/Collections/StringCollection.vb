@@ -33,7 +33,7 @@ Public Class StringCollection
         List.Remove(s)
     End Sub
 
-    Default Public Property Item(ByVal i As Integer) As String
+    Default Public Overridable Property Item(ByVal i As Integer) As String
         Get
             Return CType(List.Item(i), String)
         End Get
