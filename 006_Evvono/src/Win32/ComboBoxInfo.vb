@@ -10,7 +10,7 @@ Namespace Win32
         Public cbSize As Integer
         Public rcItem As Evvono.Win32.API.User.Rect
         Public rcButton As Evvono.Win32.API.User.Rect
-        Public stateButton As IntPtr
+        Public stateButton As Integer
         Public hwndCombo As IntPtr
         Public hwndEdit As IntPtr
         Public hwndList As IntPtr
@@ -21,6 +21,7 @@ Namespace Win32
 
         Public Shared Function GetComboBoxInfo(ByVal hwndCombo As IntPtr) As ComboBoxInfo
             Dim info As New Evvono.Win32.ComboBoxInfo()
+            info.cbSize = System.Runtime.InteropServices.Marshal.SizeOf(info)
             If GetComboBoxInfo(hwndCombo, info) Then
                 Return info
             Else

@@ -143,10 +143,10 @@ Namespace Win32.API
             ''' The two halves of one 64-bit count of 100-nanosecond intervals, low half first.
             ''' </summary>
             <FieldOffsetAttribute(0)> _
-            Dim LowDateTime As IntPtr
+            Dim LowDateTime As Integer
             ' Low DateTime
             <FieldOffsetAttribute(4)> _
-            Dim HighDateTime As IntPtr
+            Dim HighDateTime As Integer
             ' High DateTime
 
         End Structure
