@@ -167,6 +167,7 @@ Namespace Windows.Forms
 		End Sub
 
 		Protected Overrides Sub OnSizeChanged(e As EventArgs)
+			MyBase.OnSizeChanged(e)
 			' Each column's value depends on the width, so a resize changes the whole strip.
 			Refresh()
 		End Sub

@@ -125,7 +125,7 @@ Public Class ColorTrack
             If Me.Value <> Value Then
                 _DefProp.SetValue(Gradient, Value, Nothing)
                 Tracker.Value = Value * Tracker.Maximum
-                RaiseEvent ValueChanged(Me, Value)
+                RaiseEvent ValueChanged(Me, Me.Value)
             End If
         End Set
     End Property
