@@ -3,23 +3,9 @@ Imports Evvono.Drawing
 
 ''' <summary>
 ''' The rules of the shared library's colour pieces (006) that the Properties window of the Dialog
-''' Resource tool goes through: the colour's rows and its drop-down editor.
+''' Resource tool goes through: the colour's drop-down editor.
 ''' </summary>
 Public Class EvvonoRuleTests
-
-    <Fact>
-    Public Sub AnHsbColourShowsItsHueInDegrees()
-        UI.Run(Sub()
-                   Dim d As New Dialogs
-                   d.NewDialog()
-                   d.Add(eBaseTypes.Container)
-                   d.Add(eBaseTypes.Label)
-                   d.Type("Normal Color", "HSB: 300, 50%, 50%")
-                   ' The colour's rows, which the Properties window shows under it.
-                   Assert.Equal(CShort(300), d.Row("Normal Color").GridItems.Cast(Of GridItem)().Single(Function(r) r.Label = "HSBHue").Value)
-                   d.Close()
-               End Sub)
-    End Sub
 
     <Fact>
     Public Sub TheColourEditorBoxesTakeOnlyTheirRange()

@@ -21,6 +21,8 @@ Public Class PropertyRuleTests
             Assert.True(c.Equals(back), text)
         Next
         Assert.Equal("RGB: 255, 128, 0", conv.ConvertToString(colours(0)))
+        ' The hue row the Properties window shows is in degrees, as typed.
+        Assert.Equal(CShort(300), colours(1).HSBHue)
         Assert.Equal("(auto)", conv.ConvertToString(colours(3)))
         Assert.Equal(UIColor.eColorType.None, CType(conv.ConvertFromString(""), UIColor).ColorType)
         Assert.Throws(Of ArgumentException)(Sub() conv.ConvertFromString("RGB: 300, 0, 0"))

@@ -72,9 +72,10 @@ Public Class RuleTests
                    Dim ids As ListBox = UI.Find(Of ListBox)(edt, "_ListByID")
                    Dim grid As DataGrid = UI.Find(Of DataGrid)(edt, "_DataGridByID")
                    Dim box As TextBox = CType(grid.TableStyles(0).GridColumnStyles(2), DataGridTextBoxColumn).TextBox
-                   UI.SendText(box, "Uno")
+                   ' The characters ( and & have the codes of the Down and Up keys: they stay in the text.
+                   UI.SendText(box, "(1) Uno & 2")
                    UI.SendKey(box, Keys.Enter)
-                   Assert.Equal("Uno", Table()(1, "english"))
+                   Assert.Equal("(1) Uno & 2", Table()(1, "english"))
                    Assert.Equal(New String() {"000001", "000002"}, ids.Items.Cast(Of String)().ToArray())
                    Assert.Equal("000002", ids.SelectedItem)
                    CloseEditor(edt)
