@@ -93,7 +93,7 @@ Namespace IMG
             ' into DestDir. The lock is released also when the move or copy fails.
             Try
                 If Path.GetFullPath(file).ToLower.IndexOf(Path.GetFullPath(Basedir).ToLower & Path.DirectorySeparatorChar) = 0 Then
-                    If CorrectImages.IsMatch(file) Then
+                    If Matchs.Success Then
                         ' Drops the entry for the old number before the file is added again under its
                         ' new one; a duplicate leaves the number to the file that holds it.
                         Dim rmid As Integer = CInt(Val(Matchs.Groups(1).Value))
