@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace ShellLib
@@ -12,13 +11,13 @@ namespace ShellLib
 	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface ICommDlgBrowser
 	{
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT IncludeObject([In] IShellView ppshv, [In] IntPtr pidl);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT OnDefaultCommand([In] IShellView ppshv);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT OnStateChange([In] IShellView ppshv, [In] CDBOSC uChange);
 	}
 }

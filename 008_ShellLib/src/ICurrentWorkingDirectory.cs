@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Text;
 
@@ -14,10 +13,10 @@ namespace ShellLib
 	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface ICurrentWorkingDirectory
 	{
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		int GetDirectory([MarshalAs(UnmanagedType.LPWStr)] StringBuilder pwzPath, uint cchSize);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		int SetDirectory([MarshalAs(UnmanagedType.LPWStr)] string pwzPath);
 	}
 }

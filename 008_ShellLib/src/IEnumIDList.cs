@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace ShellLib
@@ -13,7 +12,7 @@ namespace ShellLib
 		/// rgelt holds a single pointer, so celt should be 1; S_FALSE (1) means fewer items were
 		/// fetched than asked for.
 		/// </summary>
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		int Next(int celt, ref IntPtr rgelt, out int pceltFetched);
 
 		/// <summary>

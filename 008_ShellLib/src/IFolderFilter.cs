@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace ShellLib
@@ -15,13 +14,13 @@ namespace ShellLib
 		/// <summary>
 		/// S_OK shows the item and S_FALSE hides it.
 		/// </summary>
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		int ShouldShow([MarshalAs(UnmanagedType.Interface)] object psf, IntPtr pidlFolder, IntPtr pidlItem);
 
 		/// <summary>
 		/// pgrfFlags receives the enumeration flags the folder should use.
 		/// </summary>
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		int GetEnumFlags([MarshalAs(UnmanagedType.Interface)] object psf, IntPtr pidlFolder, IntPtr phwnd, out uint pgrfFlags);
 	}
 }

@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace ShellLib
@@ -12,7 +11,7 @@ namespace ShellLib
 	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface IFolderFilterSite
 	{
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		int SetFilter([MarshalAs(UnmanagedType.Interface)] object punk);
 	}
 }

@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace ShellLib
@@ -15,22 +14,22 @@ namespace ShellLib
 		/// <summary>
 		/// Returns zero when the allocation fails.
 		/// </summary>
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		IntPtr Alloc(uint cb);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		IntPtr Realloc(IntPtr pv, uint cb);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		void Free(IntPtr pv);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		uint GetSize(IntPtr pv);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		short DidAlloc(IntPtr pv);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		void HeapMinimize();
 	}
 }

@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace ShellLib
@@ -9,10 +8,10 @@ namespace ShellLib
 	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface IOleWindow
 	{
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT GetWindow(out IntPtr phwnd);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT ContextSensitiveHelp([In] bool fEnterMode);
 	}
 }

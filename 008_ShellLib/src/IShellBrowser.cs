@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 
@@ -15,52 +14,52 @@ namespace ShellLib
 	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface IShellBrowser : IOleWindow
 	{
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		new HRESULT GetWindow(out IntPtr phwnd);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		new HRESULT ContextSensitiveHelp([In] bool fEnterMode);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT InsertMenusSB([In] IntPtr hmenuShared, [In] [Out] ref OleMenuGroupWidths lpMenuWidths);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT SetMenuSB([In] IntPtr hmenuShared, [In] IntPtr holemenuRes, [In] IntPtr hwndActiveObject);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT RemoveMenusSB([In] IntPtr hmenuShared);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT SetStatusTextSB([MarshalAs(UnmanagedType.BStr)] [In] string pszStatusText);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT EnableModelessSB([In] bool fEnable);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT TranslateAcceleratorSB([In] ref Message pmsg, [In] short wID);
 
 		/// <summary>
 		/// wFlags carries browse flags that control how and where pidl is opened.
 		/// </summary>
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT BrowseObject([In] IntPtr pidl, [In] int wFlags);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT GetViewStateStream([In] int grfMode, out IntPtr ppStrm);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT GetControlWindow([In] int id, out IntPtr phwnd);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT SendControlMsg([In] int id, [In] int uMsg, [In] int wParam, [In] IntPtr lParam, ref IntPtr pret);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT QueryActiveShellView(ref IShellView ppshv);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT OnViewWindowActive([In] IShellView pshv);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT SetToolbarItems([In] ref BBUTTON lpButtons, [In] int nButtons, [In] int uFlags);
 	}
 }

@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 
@@ -14,43 +13,43 @@ namespace ShellLib
 	[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface IShellView : IOleWindow
 	{
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		new HRESULT GetWindow(out IntPtr phwnd);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		new HRESULT ContextSensitiveHelp([In] bool fEnterMode);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT TranslateAccelerator([In] ref Message pmsg);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT EnableModeless([In] bool fEnable);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT UIActivate([In] int uState);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT Refresh();
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT CreateViewWindow([In] IShellView psvPrevious, [In] ref FOLDERSETTINGS pfs, [In] IShellBrowser psb, [In] IntPtr prcView, out IntPtr phWnd);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT DestroyViewWindow();
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT GetCurrentInfo(out FOLDERSETTINGS pfs);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT AddPropertySheetPages([In] int dwReserved, [In] AddPropsheetPage pfn, [In] IntPtr lparam);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT SaveViewState();
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT SelectItem([In] IntPtr pidlItem, [In] int uFlags);
 
-		[MethodImpl(MethodImplOptions.PreserveSig)]
+		[PreserveSig]
 		HRESULT GetItemObject([In] int uItem, [In] ref Guid riid, out IntPtr ppv);
 	}
 }
