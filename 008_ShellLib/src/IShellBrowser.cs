@@ -60,6 +60,6 @@ namespace ShellLib
 		HRESULT OnViewWindowActive([In] IShellView pshv);
 
 		[PreserveSig]
-		HRESULT SetToolbarItems([In] ref BBUTTON lpButtons, [In] int nButtons, [In] int uFlags);
+		HRESULT SetToolbarItems([In] ref TBBUTTON lpButtons, [In] int nButtons, [In] int uFlags);
 	}
 }

@@ -4,10 +4,10 @@ using System.Runtime.InteropServices;
 namespace ShellLib
 {
 	/// <summary>
-	/// The native TBBUTTON: one toolbar button.
+	/// One toolbar button.
 	/// </summary>
 	[StructLayout(LayoutKind.Sequential)]
-	public struct BBUTTON
+	public struct TBBUTTON
 	{
 		public int iBitmap;
 		public int idCommand;
