@@ -205,12 +205,12 @@ Public Class Editor
 #Region "Implementation of Evvono.Interfaces.Editor virtual functionalities"
 
     Protected Overrides Function ProcessKeyPreview(ByRef m As System.Windows.Forms.Message) As Boolean
-        If m.WParam.ToInt32 = 116 And m.Msg = 256 Then
+        If m.WParam.ToInt32 = Keys.F5 And m.Msg = Evvono.Win32.Msg.WM_KEYDOWN Then
             FolderView.Refresh()
             NeedRefresh()
         End If
         ' Escape only closes the drop-down when this instance is not the main editor.
-        If m.WParam.ToInt32 = 27 AndAlso Not Me Is Tool.TheEditor Then
+        If m.WParam.ToInt32 = Keys.Escape AndAlso Not Me Is Tool.TheEditor Then
             '-- Case it was called from an interface --
             _WinService.CloseDropDown()
         End If
