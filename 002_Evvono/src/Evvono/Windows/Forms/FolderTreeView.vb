@@ -75,11 +75,11 @@ Public Class FolderTreeView
         RecursiveCheck = True
         With CtxMenu.MenuCommands
             .AddRange(New MenuCommand(){ _
-                new MenuCommand("View","View selected folder",0,new EventHandler(AddressOf FolderView),Nothing,0,Nothing), _
-                new MenuCommand("Delete","Delete selected folder",0,new EventHandler(AddressOf FolderDelete),Nothing,0,Nothing), _
+                new MenuCommand("View","View selected folder",Shortcut.None,new EventHandler(AddressOf FolderView),Nothing,0,Nothing), _
+                new MenuCommand("Delete","Delete selected folder",Shortcut.None,new EventHandler(AddressOf FolderDelete),Nothing,0,Nothing), _
                 new MenuCommand("-",Nothing), _
-                new MenuCommand("Create Subfolder","Create subfolder",0,new EventHandler(AddressOf FolderCreateSub),Nothing,0,Nothing), _
-                new MenuCommand("Add Images...","Add images into selected folder",0,new EventHandler(AddressOf FolderAddImgs),Nothing,0,Nothing) _
+                new MenuCommand("Create Subfolder","Create subfolder",Shortcut.None,new EventHandler(AddressOf FolderCreateSub),Nothing,0,Nothing), _
+                new MenuCommand("Add Images...","Add images into selected folder",Shortcut.None,new EventHandler(AddressOf FolderAddImgs),Nothing,0,Nothing) _
             } _
             )
         End With
