@@ -41,9 +41,9 @@ Namespace IMG
         Private Shared Sub FindImages(ByVal Folder As String, Optional ByRef ImgRes As IntegerKeyedStringCollection = Nothing)
             If ImgRes Is Nothing Then ImgRes = ImagesResources
             For Each file As String In Directory.GetFiles(Folder)
-                Dim i As Match = CorrectImages.Match(file)
-                If i.Success Then
-                    Dim imgid As Integer = CInt(Val(i.Groups(1).Value))
+                Dim m As Match = CorrectImages.Match(file)
+                If m.Success Then
+                    Dim imgid As Integer = CInt(Val(m.Groups(1).Value))
                     ' The lock is taken only for the shared collection; a private collection built
                     ' by the refresh thread is not visible to other threads.
                     If ImgRes Is ImagesResources Then Threading.Monitor.Enter(ImagesResources)
@@ -114,10 +114,10 @@ Namespace IMG
         ' or add them to the resources
         Private Shared Sub ConvertImages(ByVal Folder As String, Optional ByRef ImgRes As IntegerKeyedStringCollection = Nothing)
             For Each file As String In Directory.GetFiles(Folder)
-                Dim i As Match = CorrectImages.Match(file)
+                Dim m As Match = CorrectImages.Match(file)
                 ' Only image files without a correct name are converted; correctly named ones were
                 ' already picked up by FindImages.
-                If AllImages.IsMatch(file) And Not i.Success Then
+                If AllImages.IsMatch(file) And Not m.Success Then
                     'Adds it
                     AddAndConvertImage(file, , ImgRes)
                 End If
