@@ -270,12 +270,12 @@ Public Class FolderTreeView
                     Refresh()
                 End If
             ElseIf e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Then
-                Dim sa As ListView.SelectedListViewItemCollection = e.Data.GetData(GetType(ListView.SelectedListViewItemCollection))
-                For Each n1 As ListViewItem In sa
+                Dim DraggedItems As ListView.SelectedListViewItemCollection = e.Data.GetData(GetType(ListView.SelectedListViewItemCollection))
+                For Each ImageItem As ListViewItem In DraggedItems
                     Try
                         ' Each item's Tag path is moved into the target under its last path
                         ' segment. Answering No skips the remaining items.
-                        Directory.Move(n1.Tag.ToString, System.IO.Path.Combine(n.Tag.ToString, GetLastPart(n1.Tag.ToString)))
+                        Directory.Move(ImageItem.Tag.ToString, System.IO.Path.Combine(n.Tag.ToString, GetLastPart(ImageItem.Tag.ToString)))
                     Catch ex As IO.IOException
                         If MessageBox.Show("A problem occured while moving this image: " & ex.Message & vbCrLf & vbCrLf & "Continue operation?", "Error", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.No Then Exit For
                     End Try
@@ -351,18 +351,18 @@ Public Class FolderTreeView
         Dim s As String() = path.ToLower.Split((Folders.PathSeparator & "/").ToCharArray())
         NodeByPath = Folders.Nodes(0)
         For i As Integer = 1 To s.Length - 1
-            Dim b As Boolean = False
+            Dim Found As Boolean = False
             For Each tn As System.Windows.Forms.TreeNode In n
                 If tn.Text.ToLower = s(i) Then
                     NodeByPath = tn
-                    b = True
+                    Found = True
                     n = tn.Nodes
                     If Not Expand Then Exit For
                     tn.Expand()
                     Exit For
                 End If
             Next
-            If Not b Then Exit Function
+            If Not Found Then Exit Function
         Next
     End Function
 
@@ -388,16 +388,16 @@ Public Class FolderTreeView
     ''' </summary>
     Public Overrides Sub Refresh()
         MyBase.Refresh()
-        Dim b As Boolean
+        Dim WasExpanded As Boolean
         Dim path As String
         If Not Folders.SelectedNode Is Nothing Then
             path = Folders.SelectedNode.FullPath
-            b = Folders.SelectedNode.IsExpanded
+            WasExpanded = Folders.SelectedNode.IsExpanded
         End If
         RefreshTree()
         If Not path Is Nothing Then
             Folders.SelectedNode = NodeByPath(path, True)
-            If b And Not Folders.SelectedNode Is Nothing Then Folders.SelectedNode.Expand()
+            If WasExpanded And Not Folders.SelectedNode Is Nothing Then Folders.SelectedNode.Expand()
         End If
     End Sub
 End Class
