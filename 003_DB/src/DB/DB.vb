@@ -258,10 +258,10 @@ Namespace DB
                 .RestoreDirectory = True
                 .Title = "Export to CSV File"
             End With
-            With CType(FD, CommonDialog)
-                CType(FD, SaveFileDialog).CreatePrompt = False
-                CType(FD, SaveFileDialog).OverwritePrompt = True
-                CType(FD, SaveFileDialog).ValidateNames = True
+            With FD
+                .CreatePrompt = False
+                .OverwritePrompt = True
+                .ValidateNames = True
                 If .ShowDialog() = DialogResult.Cancel Then Exit Sub
             End With
             CSVConverter.TableToCSV(_DataTable, FD.FileName)
@@ -276,7 +276,7 @@ Namespace DB
                 .RestoreDirectory = True
                 .Title = "Import from CSV File"
             End With
-            With CType(FD, CommonDialog)
+            With FD
                 If .ShowDialog() = DialogResult.Cancel Then Exit Sub
             End With
             CSVConverter.CSVToTable(_DataTable, FD.FileName)
@@ -425,7 +425,7 @@ Namespace DB
             Get
                 ' The image list is taken from the root node's TreeView, so this needs _RootNode
                 ' to be attached to a tree first.
-                Return New Evvono.Windows.Forms.MenuCommand() {New Evvono.Windows.Forms.MenuCommand(ToolName, "Create a new empty database table", 0, AddressOf Click_NewTable, CType(_RootNode, TreeNode).TreeView.ImageList, _ImageOffset)}
+                Return New Evvono.Windows.Forms.MenuCommand() {New Evvono.Windows.Forms.MenuCommand(ToolName, "Create a new empty database table", 0, AddressOf Click_NewTable, _RootNode.TreeView.ImageList, _ImageOffset)}
             End Get
         End Property
 
