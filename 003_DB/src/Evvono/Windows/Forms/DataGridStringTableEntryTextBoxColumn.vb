@@ -21,8 +21,7 @@ Public Class DataGridStringTableEntryTextBoxColumn
         Return Me.GetMinimumHeight + 4
     End Function 'GetPreferredHeight
     Protected Overrides Function GetPreferredSize(ByVal g As Graphics, ByVal value As Object) As System.Drawing.Size
-        Dim s As System.Drawing.Size = New System.Drawing.Size(100, GetMinimumHeight())
-        Return s
+        Return New System.Drawing.Size(100, GetMinimumHeight())
     End Function 'GetPreferredSize
 #End Region
 
