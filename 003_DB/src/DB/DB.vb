@@ -370,12 +370,12 @@ Namespace DB
             _DBFile = "database.gdb"
 
             If Not XMLNode Is Nothing Then
-                Dim n2 As XmlNode
-                For Each n2 In XMLNode.ChildNodes
+                Dim Child As XmlNode
+                For Each Child In XMLNode.ChildNodes
                     ' The element name is matched case-insensitively, and empty text keeps the
                     ' default "database.gdb".
-                    If n2.Name.ToUpper = "DBFILE" And n2.InnerText.Length > 0 Then
-                        _DBFile = n2.InnerText : Exit For
+                    If Child.Name.ToUpper = "DBFILE" And Child.InnerText.Length > 0 Then
+                        _DBFile = Child.InnerText : Exit For
                     End If
                 Next
             End If
@@ -438,14 +438,14 @@ Namespace DB
         End Sub
 
         Private Sub Click_NewTable(ByVal sender As Object, ByVal e As System.EventArgs)
-            Dim v As Boolean
+            Dim Valid As Boolean
             Dim tName As String
             Dim ExistingTables As ArrayList = New ArrayList(_database.TableNames)
 
 ' Every check below runs, so one bad name can raise several messages before the prompt is shown
 ' again. Cancelling the prompt leaves without creating anything.
 Tryagain:
-            v = True
+            Valid = True
             With New Evvono.Windows.Forms.InputBox(Evvono.Windows.Forms.InputBox.AcceptedCharsFlag.AZaz)
                 If .ShowDialog("Give a name to this new table. This name can't be modified afterwards.", _
                 "New table", "NewTable", Nothing) <> DialogResult.OK Then Exit Sub
@@ -454,20 +454,20 @@ Tryagain:
             ' For example, "2Items" is rejected here, while "Items2" passes this check.
             If tName.Length > 0 AndAlso Char.IsDigit(tName.Chars(0)) Then
                 Evvono.Windows.Forms.MessageBox.Show("The name can't begin with a digit", "Error in table name", Evvono.Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Exclamation, Nothing, 0)
-                v = False
+                Valid = False
             End If
             ' Editors covers tables opened for creation but not yet saved. ExistingTables is a
             ' snapshot taken once, before the first prompt, of names the database keeps in upper case.
             If Editors.Contains(tName) Or ExistingTables.Contains(tName.ToUpper) Then
                 MessageBox.Show("A table already have this name. Please chose another name", "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                v = False
+                Valid = False
             End If
             ' A 32-character name is rejected, and 31 characters is the largest accepted.
             If tName.Length > 31 Then
                 MessageBox.Show("The table name is too long. Maximum length is 31 characters", "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                v = False
+                Valid = False
             End If
-            If Not v Then GoTo Tryagain
+            If Not Valid Then GoTo Tryagain
             ' An empty name passes every check but creates no editor.
             If tName.Length > 0 Then CreateEditor(tName).EditSchema()
         End Sub
