@@ -168,10 +168,9 @@ Namespace DB
         End Sub
 
         ''' <summary>
-        ''' Despite its name, this also handles RowChanged, so any row edit or deletion marks the
-        ''' table unsaved.
+        ''' Any row edit or deletion marks the table unsaved.
         ''' </summary>
-        Private Sub _DataTable_RowDeleted(ByVal sender As Object, ByVal e As System.Data.DataRowChangeEventArgs) Handles _DataTable.RowChanged, _DataTable.RowDeleted
+        Private Sub _DataTable_RowChangedOrDeleted(ByVal sender As Object, ByVal e As System.Data.DataRowChangeEventArgs) Handles _DataTable.RowChanged, _DataTable.RowDeleted
             _Saved = False
         End Sub
 
