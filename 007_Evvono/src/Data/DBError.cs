@@ -13,7 +13,7 @@ namespace Evvono.Data {
         err_unknown = 2,
         err_database_error = 1,
         err_no_error = 0,
-        // The names 003's DB editor reads.
+        // The names the DB editor reads.
         DBInvalidField = err_invalid_data_in_record,
         DBDupplicateEntry = err_invalid_data_in_index,
         UpdateFailure = err_unknown_table
