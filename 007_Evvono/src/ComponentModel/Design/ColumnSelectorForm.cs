@@ -120,13 +120,13 @@ namespace Evvono.ComponentModel.Design {
         private void MoveItem(int dir)
         {
             int index = ColumnList.SelectedIndex;
-            object tmpItem = ColumnList.SelectedItem;
+            object item = ColumnList.SelectedItem;
             // Read the check state before removing, because removing the item loses it.
-            bool bChk = ColumnList.GetItemChecked(index);
-            ColumnList.Items.Remove(tmpItem);
+            bool wasChecked = ColumnList.GetItemChecked(index);
+            ColumnList.Items.Remove(item);
             index = dir + index;
-            ColumnList.Items.Insert(index, tmpItem);
-            ColumnList.SetItemChecked(index, bChk);
+            ColumnList.Items.Insert(index, item);
+            ColumnList.SetItemChecked(index, wasChecked);
             // Reselecting the moved item raises SelectedIndexChanged, which recomputes which
             // buttons are enabled.
             ColumnList.SelectedIndex = index;
