@@ -125,8 +125,7 @@ namespace Evvono.Data {
                 } while(i < Idx.Columns.Length);
             }
             sb.Append(")");
-            var sqlerr = Exec(false, sb.ToString());
-            if (sqlerr != 0) {
+            if (Exec(false, sb.ToString()) != 0) {
                 // On failure the whole save is abandoned, not just this index.
                 CancelSave();
                 return DBError.err_invalid_data_in_index;

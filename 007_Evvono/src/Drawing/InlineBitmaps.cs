@@ -17,8 +17,7 @@ namespace Evvono.Drawing
         /// </summary>
         private static unsafe Bitmap BitmapFromArray(byte* arrayData, int width, int height, int stride)
         {
-            System.IntPtr imagePtr = new System.IntPtr();
-            imagePtr = new IntPtr(arrayData);
+            System.IntPtr imagePtr = new IntPtr(arrayData);
             Bitmap newBitmap =
             new Bitmap(width, height, stride, PixelFormat.Format8bppIndexed, imagePtr);
             // The top-left pixel sets the transparent colour, so every pixel with that colour
