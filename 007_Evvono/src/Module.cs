@@ -313,11 +313,11 @@ class Module
     /// </summary>
     public static unsafe void TidyVector(std.bn* vector)
     {
-        uint num = *(uint*)((nint)vector + 4);
+        uint start = *(uint*)((nint)vector + 4);
         // A zero start means no storage was ever allocated, so there is nothing to free.
-        if (num != 0u)
+        if (start != 0u)
         {
-            delete((void*)num);
+            delete((void*)start);
         }
 
         *(int*)((nint)vector + 4) = 0;
@@ -331,12 +331,12 @@ class Module
     /// </summary>
     public static unsafe void TidyColumnVector(std.bp* vector)
     {
-        uint num = *(uint*)((nint)vector + 4);
-        if (num != 0u)
+        uint start = *(uint*)((nint)vector + 4);
+        if (start != 0u)
         {
-            std._Nonscalar_ptr_iterator_tag _Nonscalar_ptr_iterator_tag = default;
-            DestroyColumnRange((DB.GCol*)num, (DB.GCol*)(*(uint*)((nint)vector + 8)), (std.bo*)vector, _Nonscalar_ptr_iterator_tag);
-            // The start is read again from +4 rather than reusing num. Both hold the same value,
+            std._Nonscalar_ptr_iterator_tag tag = default;
+            DestroyColumnRange((DB.GCol*)start, (DB.GCol*)(*(uint*)((nint)vector + 8)), (std.bo*)vector, tag);
+            // The start is read again from +4 rather than taken from start. Both hold the same value,
             // because DestroyColumnRange does not write to the vector.
             delete((void*)(*(uint*)((nint)vector + 4)));
         }
@@ -352,11 +352,11 @@ class Module
     /// </summary>
     public static unsafe void ReleaseColumnVector(std.bp* vector)
     {
-        uint num = *(uint*)((nint)vector + 4);
-        if (num != 0u)
+        uint start = *(uint*)((nint)vector + 4);
+        if (start != 0u)
         {
-            std._Nonscalar_ptr_iterator_tag _Nonscalar_ptr_iterator_tag = default;
-            DestroyColumnRange((DB.GCol*)num, (DB.GCol*)(*(uint*)((nint)vector + 8)), (std.bo*)vector, _Nonscalar_ptr_iterator_tag);
+            std._Nonscalar_ptr_iterator_tag tag = default;
+            DestroyColumnRange((DB.GCol*)start, (DB.GCol*)(*(uint*)((nint)vector + 8)), (std.bo*)vector, tag);
             delete((void*)(*(uint*)((nint)vector + 4)));
         }
 
@@ -371,8 +371,8 @@ class Module
     /// </summary>
     public static unsafe void DestroyColumns(std.bp* vector, DB.GCol* _First, DB.GCol* _Last)
     {
-        std._Nonscalar_ptr_iterator_tag _Nonscalar_ptr_iterator_tag = default;
-        DestroyColumnRange(_First, _Last, (std.bo*)(vector), _Nonscalar_ptr_iterator_tag);
+        std._Nonscalar_ptr_iterator_tag tag = default;
+        DestroyColumnRange(_First, _Last, (std.bo*)(vector), tag);
     }
 
     /// <summary>
