@@ -8,7 +8,7 @@ namespace Evvono.Drawing {
 
     public partial class BitmapImporter {
         /// <summary>
-        /// Passes fixed arguments to LoadInternal.
+        /// Loads a TGA file as a 32bpp ARGB bitmap; null when it cannot be read.
         /// </summary>
         public static Bitmap LoadTGA(string Filename) {
             return LoadInternal(Filename, 17, true);
