@@ -210,19 +210,19 @@ Public Class MainFrame
 
         ' The first tool toolbar creates a window docked on the left. Every later toolbar is added
         ' to that same window.
-        Dim Content As WindowContent
+        Dim ToolbarWindow As WindowContent
         _manager.AddContentWithState(_WorkspaceBar, State.DockRight)
         For Each kvp As DictionaryEntry In Tools.Tools
-            For Each Tool As ToolbarDlg In CType(kvp.Value, Tool).Toolbars
-                _Toolbars.Add(Tool.TitlebarName, _manager.Contents.Add(CType(Tool, Control), Tool.TitlebarName, Tool.ToolbarIconImageList, Tool.ToolbarIconImageIndex))
-                If Content Is Nothing Then
-                    Content = _manager.AddContentWithState(_Toolbars.Item(Tool.TitlebarName), State.DockLeft)
+            For Each ToolDlg As ToolbarDlg In CType(kvp.Value, Tool).Toolbars
+                _Toolbars.Add(ToolDlg.TitlebarName, _manager.Contents.Add(CType(ToolDlg, Control), ToolDlg.TitlebarName, ToolDlg.ToolbarIconImageList, ToolDlg.ToolbarIconImageIndex))
+                If ToolbarWindow Is Nothing Then
+                    ToolbarWindow = _manager.AddContentWithState(_Toolbars.Item(ToolDlg.TitlebarName), State.DockLeft)
                 Else
-                    _manager.AddContentToWindowContent(_Toolbars.Item(Tool.TitlebarName), Content)
+                    _manager.AddContentToWindowContent(_Toolbars.Item(ToolDlg.TitlebarName), ToolbarWindow)
                 End If
                 ' The item text is the toolbar title, which OnViewToolbar uses as the key into
                 ' _Toolbars.
-                mView.MenuCommands.Add(New MenuCommand(Tool.TitlebarName, "Show Toolbar", Shortcut.None, AddressOf Me.OnViewToolbar, Tool.ToolbarIconImageList, Tool.ToolbarIconImageIndex, Nothing))
+                mView.MenuCommands.Add(New MenuCommand(ToolDlg.TitlebarName, "Show Toolbar", Shortcut.None, AddressOf Me.OnViewToolbar, ToolDlg.ToolbarIconImageList, ToolDlg.ToolbarIconImageIndex, Nothing))
             Next
         Next
 
@@ -284,8 +284,8 @@ Public Class MainFrame
     ''' The enum member is stored as the command's EnumValue, which Click_Edit reads back. An
     ''' omitted ImageIndex becomes 0.
     ''' </summary>
-    Private Shared Function ResMenuCommand(ByVal ResString As MS, Optional ByVal Shortcut As System.Windows.Forms.Shortcut = Nothing, Optional ByVal Clickhandler As EventHandler = Nothing, Optional ByVal ImageList As ImageList = Nothing, Optional ByVal ImageIndex As Integer = Nothing) As MenuCommand
-        Return New MenuCommand(MenuStr(ResString), MenuStr(ResString, True), Shortcut, Clickhandler, ImageList, ImageIndex, ResString)
+    Private Shared Function ResMenuCommand(ByVal menu As MS, Optional ByVal Shortcut As System.Windows.Forms.Shortcut = Nothing, Optional ByVal Clickhandler As EventHandler = Nothing, Optional ByVal ImageList As ImageList = Nothing, Optional ByVal ImageIndex As Integer = Nothing) As MenuCommand
+        Return New MenuCommand(MenuStr(menu), MenuStr(menu, True), Shortcut, Clickhandler, ImageList, ImageIndex, menu)
     End Function
 
     Private Function CreateMenus() As MenuControl
@@ -408,9 +408,9 @@ Public Class MainFrame
             End With
             ' Every toolbar command starts disabled. The capability handler enables them once the
             ' state is known.
-            Dim menu As CommandBase
-            For Each menu In .Commands
-                menu.Enabled = False
+            Dim command As CommandBase
+            For Each command In .Commands
+                command.Enabled = False
             Next
 
             .Dock = DockStyle.Top
@@ -489,17 +489,17 @@ Public Class MainFrame
             If CType(_ActiveEditor, Control).ContainsFocus Then
                 _ActiveEditor.DoAction(CInt(sender.EnumValue))
             ElseIf TypeOf e Is Crownwood.DotNetMagic.Menus.MenuClickEventArgs AndAlso CType(e, Crownwood.DotNetMagic.Menus.MenuClickEventArgs).Source = Crownwood.DotNetMagic.Menus.MenuClickEventArgs.ClickSource.Accelerator Then
-                Dim v As String = ""
+                Dim modifiers As String = ""
                 ' Shortcut values are Keys combinations. &H10000 is the Shift bit and &H20000 the
                 ' Control bit, which SendKeys writes as "+" and "^". The low byte is the key code.
                 ' For example, Shortcut.CtrlC is &H20043, so this sends "^" followed by Chr(&H43),
                 ' "C".
-                If (CInt(CType(sender, MenuCommand).Shortcut) And &H10000) <> 0 Then v &= "+"
-                If (CInt(CType(sender, MenuCommand).Shortcut) And &H20000) <> 0 Then v &= "^"
+                If (CInt(CType(sender, MenuCommand).Shortcut) And &H10000) <> 0 Then modifiers &= "+"
+                If (CInt(CType(sender, MenuCommand).Shortcut) And &H20000) <> 0 Then modifiers &= "^"
                 If CType(sender, MenuCommand).Shortcut = Shortcut.Del Then
-                    SendKeys.Send(v & "{DELETE}")
+                    SendKeys.Send(modifiers & "{DELETE}")
                 Else
-                    SendKeys.Send(v & Chr(CInt(CType(sender, MenuCommand).Shortcut) And &HFF))
+                    SendKeys.Send(modifiers & Chr(CInt(CType(sender, MenuCommand).Shortcut) And &HFF))
                 End If
             End If
         End If
@@ -606,15 +606,15 @@ Public Class MainFrame
     'Create a MOD
     Private Sub Click_FileNewMOD(ByVal sender As System.Object, ByVal e As System.EventArgs)
         'Ask the user for path and name
-        Dim FileDlg As New FolderBrowserDialog
-        FileDlg.Description = "Select a folder where to put the new MOD. A subfolder with the MOD name will be created in it."
-        FileDlg.SelectedPath = Environment.CurrentDirectory
-        FileDlg.ShowNewFolderButton = True
+        Dim FolderDlg As New FolderBrowserDialog
+        FolderDlg.Description = "Select a folder where to put the new MOD. A subfolder with the MOD name will be created in it."
+        FolderDlg.SelectedPath = Environment.CurrentDirectory
+        FolderDlg.ShowNewFolderButton = True
 
-        If FileDlg.ShowDialog = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
+        If FolderDlg.ShowDialog = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
 
-        Dim ModName As New InputBox(InputBox.AcceptedCharsFlag.All And Not InputBox.AcceptedCharsFlag.Path)
-        If ModName.ShowDialog("Enter a name for the new MOD.", "New MOD", "New MOD", Nothing) = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
+        Dim NameBox As New InputBox(InputBox.AcceptedCharsFlag.All And Not InputBox.AcceptedCharsFlag.Path)
+        If NameBox.ShowDialog("Enter a name for the new MOD.", "New MOD", "New MOD", Nothing) = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
         If ModOpen Then
             Call Click_FileCloseMod(sender, e)
         End If
@@ -623,9 +623,9 @@ Public Class MainFrame
 
         'Start doing things
         'Create the directory structure
-        Directory.CreateDirectory(FileDlg.SelectedPath & "\" & ModName.Value)
+        Directory.CreateDirectory(FolderDlg.SelectedPath & "\" & NameBox.Value)
 
-        ModFile = FileDlg.SelectedPath & "\" & ModName.Value & "\" & ModName.Value & ".gmi"
+        ModFile = FolderDlg.SelectedPath & "\" & NameBox.Value & "\" & NameBox.Value & ".gmi"
 
         'Update view and so
         InitWorkspace()
@@ -801,17 +801,17 @@ Public Class MainFrame
         _MainToolbar.Commands(0).Enabled = True
         CType(_MainToolbar.Commands(0), ToolCommand).MenuCommands.Clear()
 
-        Dim ModInfo As New XmlDocument, CmdInfo As New Hashtable, res As XmlNode, chld As XmlNode
-        ' If the file is missing or malformed, CmdInfo stays empty or partly filled, and each tool
+        Dim ModInfo As New XmlDocument, ToolInfo As New Hashtable, topNode As XmlNode, chld As XmlNode
+        ' If the file is missing or malformed, ToolInfo stays empty or partly filled, and each tool
         ' not found gets Nothing as its node. Element names are compared without regard to case. A
         ' duplicate ToolName makes Hashtable.Add throw, which stops reading the remaining tools.
         Try
             ModInfo.Load(ModFile)
-            For Each res In ModInfo
-                If res.Name.ToUpper = "MOD" Then
-                    For Each chld In res
+            For Each topNode In ModInfo
+                If topNode.Name.ToUpper = "MOD" Then
+                    For Each chld In topNode
                         If chld.Name.ToUpper = "TOOL" Then
-                            CmdInfo.Add(chld.Attributes("ToolName").InnerText, chld)
+                            ToolInfo.Add(chld.Attributes("ToolName").InnerText, chld)
                         End If
                     Next
                 End If
@@ -830,7 +830,7 @@ Public Class MainFrame
                 Dim tool As Tool = CType(kvp.Value, Tool)
                 ' If any tool fails, the editor returns to the no-MOD state and the rest of the
                 ' tools are skipped.
-                If Not tool.Init(ModPath, CType(CmdInfo.Item(tool.ToolName), XmlNode), GetImageOffset(tool.GetType())) Then
+                If Not tool.Init(ModPath, CType(ToolInfo.Item(tool.ToolName), XmlNode), GetImageOffset(tool.GetType())) Then
                     Evvono.Windows.Forms.MessageBox.Show("One tool failed to initialize. MOD cannot be loaded", "Error loading MOD", MessageBoxButtons.OK, MessageBoxIcon.Error, Nothing, 0)
                     ModFile = ""
                     _ActiveEditor = Nothing
@@ -876,14 +876,14 @@ Public Class MainFrame
     ''' example, 0.25 sets the bar to 25.
     ''' </summary>
     Private Sub OnToolLoadProgress(ByVal Processtext As String, ByVal progress As Single)
-        Dim p As Integer
+        Dim percent As Integer
         Dim refresh As Boolean
         If progress < 0 Or progress > 1 Then
             _ProgressPanel.Visible = False
         Else
-            p = CInt(100 * progress)
-            If _ProgressBar.Value <> p Then
-                _ProgressBar.Value = p
+            percent = CInt(100 * progress)
+            If _ProgressBar.Value <> percent Then
+                _ProgressBar.Value = percent
                 refresh = True
             End If
             If Not _ProgressPanel.Visible Then
@@ -908,8 +908,8 @@ Public Class MainFrame
     End Sub
 
     Private Sub OnEditorActivate(ByVal Tool As Tool, ByVal edt As IEditor)
-        Dim l As TabGroupLeaf = _TabControl.LeafForPage(edt.TabPage)
-        If Not l Is Nothing Then
+        Dim leaf As TabGroupLeaf = _TabControl.LeafForPage(edt.TabPage)
+        If Not leaf Is Nothing Then
             _TabControl.ActiveLeaf = _TabControl.LeafForPage(edt.TabPage)
             _TabControl.ActiveLeaf.TabControl.SelectedTab = edt.TabPage
         Else
