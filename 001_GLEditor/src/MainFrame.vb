@@ -494,8 +494,8 @@ Public Class MainFrame
                 ' Control bit, which SendKeys writes as "+" and "^". The low byte is the key code.
                 ' For example, Shortcut.CtrlC is &H20043, so this sends "^" followed by Chr(&H43),
                 ' "C".
-                If (CInt(CType(sender, MenuCommand).Shortcut) And &H10000) <> 0 Then modifiers &= "+"
-                If (CInt(CType(sender, MenuCommand).Shortcut) And &H20000) <> 0 Then modifiers &= "^"
+                If (CInt(CType(sender, MenuCommand).Shortcut) And Keys.Shift) <> 0 Then modifiers &= "+"
+                If (CInt(CType(sender, MenuCommand).Shortcut) And Keys.Control) <> 0 Then modifiers &= "^"
                 If CType(sender, MenuCommand).Shortcut = Shortcut.Del Then
                     SendKeys.Send(modifiers & "{DELETE}")
                 Else
