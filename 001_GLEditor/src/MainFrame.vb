@@ -826,7 +826,6 @@ Public Class MainFrame
 
             Dim kvp As DictionaryEntry
             For Each kvp In Tools.Tools
-                Dim Key As String = CStr(kvp.Key)
                 Dim tool As Tool = CType(kvp.Value, Tool)
                 ' If any tool fails, the editor returns to the no-MOD state and the rest of the
                 ' tools are skipped.
