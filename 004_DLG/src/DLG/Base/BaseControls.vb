@@ -4,13 +4,11 @@ Option Strict On
 
 Imports Evvono.Drawing.UIColor
 Imports Evvono.Windows.Forms
-Imports Evvono.Windows.Forms.PaintingTools
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms
 Imports Evvono
 Imports Evvono.ComponentModel
-Imports Evvono.Framework.BaseControl
 
 Namespace DLG.Base
     Public Class VScrollbar

@@ -1,5 +1,4 @@
 Imports Microsoft.VisualBasic
-Imports Evvono.Html.Tags
 Namespace DLG.Base
 ''' <summary>
 ''' Pushed follows the mouse: it is set on press and cleared on release, whatever Checked holds.

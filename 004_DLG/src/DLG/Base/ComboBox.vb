@@ -5,10 +5,8 @@ Imports System.Windows.Forms.Design
 Imports Evvono.Drawing
 Imports DLG.Instancer
 Imports Evvono.ComponentModel.DisplayNameAttribute
-Imports Evvono.ComponentModel.EnumDisplayNameAttribute
 Imports Evvono.ComponentModel.BaseObjectWantedAttribute
 Imports Evvono.ComponentModel.BaseTypes
-Imports DLG.Serialize
 
 Namespace DLG.Base
 
