@@ -269,8 +269,8 @@ Public MustInherit Class ButtonBase
         ''' are set.
         ''' </summary>
         Private Sub ColorChanged(ByVal sender As Evvono.Drawing.UIColor) Handles _Color_High_Down.ColorChanged, _Text_Color_High_Down.ColorChanged
-            If Not CType(Me, DLG.Base.Object.IClassProperties).BaseObject Is Nothing AndAlso Not CType(Me, DLG.Base.Object.IClassProperties).BaseControl Is Nothing Then
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+            If Not BaseObject Is Nothing AndAlso Not BaseControl Is Nothing Then
+                BaseControl.Refresh()
             End If
         End Sub
 
@@ -286,7 +286,7 @@ Public MustInherit Class ButtonBase
                 _Color_High = Value
                 ' Requires BaseControl to be set; unlike ColorChanged, there is no Nothing check
                 ' here.
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+                BaseControl.Refresh()
             End Set
         End Property
 
@@ -299,7 +299,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Color_High_Down = Value
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+                BaseControl.Refresh()
             End Set
         End Property
 
@@ -312,7 +312,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Color_Down = Value
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+                BaseControl.Refresh()
             End Set
         End Property
 
@@ -325,7 +325,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Color_Disabled_Down = Value
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+                BaseControl.Refresh()
             End Set
         End Property
 
@@ -338,7 +338,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Text_Color_High = Value
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+                BaseControl.Refresh()
             End Set
         End Property
 
@@ -351,7 +351,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Text_Color_High_Down = Value
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+                BaseControl.Refresh()
             End Set
         End Property
 
@@ -364,7 +364,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Text_Color_Down = Value
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+                BaseControl.Refresh()
             End Set
         End Property
 
@@ -377,7 +377,7 @@ Public MustInherit Class ButtonBase
             End Get
             Set(ByVal Value As Evvono.Drawing.UIColor)
                 _Text_Color_Disabled_Down = Value
-                CType(Me, DLG.Base.Object.IClassProperties).BaseControl.Refresh()
+                BaseControl.Refresh()
             End Set
         End Property
 

@@ -124,7 +124,7 @@ Namespace DLG.Base
             Friend Sub RefreshItems()
                 If Not ListItems Is Nothing Then
                     For Each ctrl As Base.Label In ListItems
-                        CType(Me, Base.Object.IClassProperties).BaseControl.Controls.Remove(ctrl)
+                        BaseControl.Controls.Remove(ctrl)
                     Next
                 End If
 
@@ -143,7 +143,7 @@ Namespace DLG.Base
                     ' visible last row still gets a label. For example, a height of 50 with the
                     ' default 16 gives 3.125, which rounds up to 4 rows. A height of 0 gives 0
                     ' rows, and ReDim then makes an empty array.
-                    count = CInt(Math.Ceiling(CType(Me, Base.Object.IClassProperties).BaseControl.Height / Item_Height))
+                    count = CInt(Math.Ceiling(BaseControl.Height / Item_Height))
                     ' Never builds more rows than there are items. With a height of 50 and only 2
                     ' items, 2 rows are built.
                     If count > _Items.Length Then count = _Items.Length
@@ -163,7 +163,7 @@ Namespace DLG.Base
                         lblprop._ReadOnly = True
                     Next
                     ' Rows are added in one AddRange after all of them are sized and filled in.
-                    CType(Me, Base.Object.IClassProperties).BaseControl.Controls.AddRange(ListItems)
+                    BaseControl.Controls.AddRange(ListItems)
                     ' Called after AddRange so both scrollbars stay above the rows, wherever the
                     ' new labels landed in the z-order.
                     If Not ScrollBarH Is Nothing Then ScrollBarH.BringToFront()
@@ -429,7 +429,7 @@ Namespace DLG.Base
                                 ' items show the bar and 3 do not. This is worked out only when
                                 ' this setter runs, including when a new ScrollBarV is assigned.
                                 ' Resizing or setting Lines does not recompute it.
-                                ScrollBarV.Visible = Not _Items Is Nothing AndAlso _Items.Length > (CType(Me, Base.Object.IClassProperties).BaseControl.Height / Item_Height)
+                                ScrollBarV.Visible = Not _Items Is Nothing AndAlso _Items.Length > (BaseControl.Height / Item_Height)
                             Case SizeGripStyle.Hide 'Never
                                 ScrollBarV.Visible = False
                             Case SizeGripStyle.Show

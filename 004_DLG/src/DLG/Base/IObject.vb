@@ -240,21 +240,21 @@ Namespace DLG.Base
       ' plain click selects only this object and starts a move.
       If System.Windows.Forms.Control.MouseButtons = MouseButtons.Left Then
         If (System.Windows.Forms.Control.ModifierKeys And Keys.Shift) = Keys.Shift Then
-          ResizeHandles.SelectObject((_BaseObject), True)
+          ResizeHandles.SelectObject(_BaseObject, True)
         ElseIf (System.Windows.Forms.Control.ModifierKeys And Keys.Control) = Keys.Control Then
           If (_BaseObject.Properties.Anchored) Then
-            ResizeHandles.DeselectObject((_BaseObject))
+            ResizeHandles.DeselectObject(_BaseObject)
           Else
-            ResizeHandles.SelectObject((_BaseObject), True)
+            ResizeHandles.SelectObject(_BaseObject, True)
           End If
         Else
-          ResizeHandles.SelectObject((_BaseObject), False)
+          ResizeHandles.SelectObject(_BaseObject, False)
           _BaseObject.Properties._ResizeHandles.StartMoving()
         End If
       ElseIf (System.Windows.Forms.Control.MouseButtons = MouseButtons.Right) Then
 
         If Not _BaseObject.Properties.Anchored Then
-          ResizeHandles.SelectObject((_BaseObject), False)
+          ResizeHandles.SelectObject(_BaseObject, False)
           ' Lets the new selection be processed before the context menu opens.
           System.Windows.Forms.Application.DoEvents()
         End If
@@ -587,7 +587,7 @@ Namespace DLG.Base
             Dim OldName As String = _BaseControl.Name
             _BaseControl.Name = Value
 
-            Instancer.UniqueName((_BaseObject), False)
+            Instancer.UniqueName(_BaseObject, False)
 
             If Not _BaseControl.Name = Value Then
               _BaseControl.Name = OldName

@@ -22,7 +22,7 @@ Namespace DLG.Embedded
             Dim objType As Type = obj.GetType()
 
             Dim pi As PropertyInfo = objType.GetProperty(context.PropertyDescriptor.Name)
-            Dim attr() As Object = pi.GetCustomAttributes(GetType(BaseObjectWantedAttribute), CType(False, Boolean))
+            Dim attr() As Object = pi.GetCustomAttributes(GetType(BaseObjectWantedAttribute), False)
             Dim BaseObjectWanted() As BaseObjectWantedAttribute = CType(attr, BaseObjectWantedAttribute())
             If BaseObjectWanted.Length = 0 Then
                 ' A single Invalid_Type entry is the marker GetStandardValuesSupported tests for.

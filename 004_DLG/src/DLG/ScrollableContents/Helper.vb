@@ -18,7 +18,7 @@ Public Class Helper
             _ScrollBarH.Parent = obj.BaseControl
 
             _ScrollBarH.Properties._ReadOnly = True
-            _ScrollBarH.Anchor = CType(AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Bottom, AnchorStyles)
+            _ScrollBarH.Anchor = AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Bottom
             _ScrollBarH.Top = obj.BaseControl.Height - _ScrollBarH.Height
             _ScrollBarH.Left = 0
 
@@ -54,7 +54,7 @@ Public Class Helper
             _ScrollBarV.Parent = obj.BaseControl
 
             _ScrollBarV.Properties._ReadOnly = True
-            _ScrollBarV.Anchor = CType(AnchorStyles.Right Or AnchorStyles.Top Or AnchorStyles.Bottom, AnchorStyles)
+            _ScrollBarV.Anchor = AnchorStyles.Right Or AnchorStyles.Top Or AnchorStyles.Bottom
             _ScrollBarV.Left = obj.BaseControl.Width - _ScrollBarV.Width
             _ScrollBarV.Top = 0
 

@@ -26,7 +26,7 @@ Public MustInherit Class IClassProperties
                 _ScrollBarV.Parent = Me.BaseControl
 
                 _ScrollBarV.Properties._ReadOnly = True
-                _ScrollBarV.Anchor = CType(AnchorStyles.Right Or AnchorStyles.Top Or AnchorStyles.Bottom, AnchorStyles)
+                _ScrollBarV.Anchor = AnchorStyles.Right Or AnchorStyles.Top Or AnchorStyles.Bottom
                 ' Docks the bar to the right edge. For example, a panel 200 wide with a bar 17
                 ' wide gives Left = 183.
                 _ScrollBarV.Left = Me.BaseControl.Width - _ScrollBarV.Width
@@ -84,7 +84,7 @@ Public MustInherit Class IClassProperties
                 _ScrollBarH.Parent = Me.BaseControl
 
                 _ScrollBarH.Properties._ReadOnly = True
-                _ScrollBarH.Anchor = CType(AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Bottom, AnchorStyles)
+                _ScrollBarH.Anchor = AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Bottom
                 ' Docks to the bottom edge. For example, a panel 150 high with a bar 17 high gives
                 ' Top = 133.
                 _ScrollBarH.Top = Me.BaseControl.Height - _ScrollBarH.Height
