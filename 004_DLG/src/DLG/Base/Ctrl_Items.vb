@@ -554,9 +554,8 @@ Namespace DLG.Base
                                              CType(IIf(_Properties.Enabled, _Properties.Color_Normal, _Properties.Color_Disabled), Evvono.Drawing.UIColor))
             ' Moves the text rectangle without shrinking it. A TextOffset of (2, 1) shifts it 2
             ' pixels right and 1 pixel down, and the far edges move with it.
-            Dim cli As Point = _Properties.TextOffset
             Dim cliRec As Rectangle = ClientRectangle
-            cliRec.Offset(cli)
+            cliRec.Offset(_Properties.TextOffset)
             ImageLib.PaintBorderPositionedText(e.Graphics, Me.Text, Me.Font, _
                                              CType(IIf(_Properties.Enabled, _Properties.Text_Color_Normal, _Properties.Text_Color_Disabled), Evvono.Drawing.UIColor), _
                                              _Properties.TextAlign, _Properties.Borders, cliRec, _Properties.Multiline, True)

@@ -1003,7 +1003,6 @@ Namespace DLG.Base
     Public ReadOnly Property ParentSize() As Size
 
       Get
-        Dim s As Size = Parent.ClientSize
         ' The dialog measures percentages against the workspace dimensions, not the panel it sits
         ' in.
         If Parent.GetType.Name = "ContainerPanel" Then Return GlobalOptions.WorkspaceDimensions

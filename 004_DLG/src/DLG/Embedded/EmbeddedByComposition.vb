@@ -17,9 +17,7 @@ Namespace DLG.Embedded
         ''' returned per attribute, in attribute order.
         ''' </summary>
         Private Shared Function GetBaseTypeWanted(ByVal context As System.ComponentModel.ITypeDescriptorContext) As BaseTypes.eBaseTypes()
-            Dim obj As Object = context.Instance
-
-            Dim objType As Type = obj.GetType()
+            Dim objType As Type = context.Instance.GetType()
 
             Dim pi As PropertyInfo = objType.GetProperty(context.PropertyDescriptor.Name)
             Dim attr() As Object = pi.GetCustomAttributes(GetType(BaseObjectWantedAttribute), False)
