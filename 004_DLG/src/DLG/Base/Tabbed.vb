@@ -407,14 +407,14 @@ Implements [Object]
 			Set(ByVal Value As String)
 				' A line-feed means the value holds captions, one per line. Otherwise it is a
 				' comma list of IDs, where unparsable parts become 0: "3,x,7" gives IDs 3, 0, 7.
-				If Value.ToLower.IndexOf(Chr(10)) >= 0 Then
-					Dim Part() As String = Value.Split(Chr(10))
+				If Value.ToLower.IndexOf(ControlChars.Lf) >= 0 Then
+					Dim Part() As String = Value.Split(ControlChars.Lf)
 					ReDim _TabNamesArray(Part.Length - 1)
 					For I As Integer = 0 To Part.Length - 1
 						_TabNamesArray(I).Text = Part(I)
 					Next
 				Else
-					Dim Part() As String = Value.Split(Chr(44))
+					Dim Part() As String = Value.Split(","c)
 					ReDim _TabNamesArray(Part.Length - 1)
 					For I As Integer = 0 To Part.Length - 1
 						Try : _TabNamesArray(I).ID = CInt(Part(I))
