@@ -284,7 +284,7 @@ Implements [Object]
 		''' <summary>
 		''' The design click is forwarded first, then this button's page is activated.
 		''' </summary>
-		Private Sub Button_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Button.DesignMouseDown
+		Private Sub Button_DesignMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Button.DesignMouseDown
 			Tab.Properties.OnDesignMouseDown(sender, e)
 			Tab._Properties.ActiveTab = _Index
 		End Sub
@@ -312,13 +312,13 @@ Implements [Object]
 			ColorNormal = MyBase.Color_Normal
 		End Sub
 
-		Private Function obj() As Tabbed
+		Private Function TabbedControl() As Tabbed
 			Return BaseObject
 		End Function
 
 		Public Overrides ReadOnly Property ControlContainer() As System.Windows.Forms.Control.ControlCollection
 			Get
-				Return obj.TabPages.Controls
+				Return TabbedControl.TabPages.Controls
 			End Get
 		End Property
 
@@ -340,17 +340,17 @@ Implements [Object]
 					If Value <= 0 Then Value = 1
 					If Value > ControlContainer.Count Then Value = ControlContainer.Count
 
-					For Each T As TabButton In obj.TabButtons.Controls
+					For Each T As TabButton In TabbedControl.TabButtons.Controls
 						T.Down = T.Index = Value
 					Next
 
-					For Each M As TabPage In obj.TabPages.Controls()
+					For Each M As TabPage In TabbedControl.TabPages.Controls()
 						M.Visible = CType(M.Properties, TabPage.ClassProperties).Index = Value
 					Next
 
 					' először úgy lett beállítva, hogy ha a megjelenítendő üres volt és nem a szülője volt a jelenleg aktív akkor kijelölte. De már csain a seletedet ürítjük.
 					' jelöljük ki a tabot.
-					If Not obj.Parent Is Nothing Then Evvono.Windows.Forms.ResizeHandles.SelectObject(obj, False)
+					If Not TabbedControl.Parent Is Nothing Then Evvono.Windows.Forms.ResizeHandles.SelectObject(TabbedControl, False)
 				End If
 
 				' ez bent marad mert a másik objek propertijei életbevágóan szükségesek
@@ -362,16 +362,16 @@ Implements [Object]
 		<DisplayName("Contents Padding")> _
 		Public Property ContentsPadding() As ScrollableControl.DockPaddingEdges
 			Get
-				Return obj.TabPages.DockPadding
+				Return TabbedControl.TabPages.DockPadding
 			End Get
 			Set(ByVal Value As ScrollableControl.DockPaddingEdges)
 				' All is set first because assigning it overwrites every side; the single sides
 				' then restore any sides that differ.
-				obj.TabPages.DockPadding.All = value.All
-				obj.TabPages.DockPadding.Left = value.Left
-				obj.TabPages.DockPadding.Top = value.Top
-				obj.TabPages.DockPadding.Right = value.Right
-				obj.TabPages.DockPadding.Bottom = value.Bottom
+				TabbedControl.TabPages.DockPadding.All = value.All
+				TabbedControl.TabPages.DockPadding.Left = value.Left
+				TabbedControl.TabPages.DockPadding.Top = value.Top
+				TabbedControl.TabPages.DockPadding.Right = value.Right
+				TabbedControl.TabPages.DockPadding.Bottom = value.Bottom
 			End Set
 		End Property
 
@@ -382,14 +382,14 @@ Implements [Object]
 		<EnumCategoryAttribute(eCategories.Data), System.ComponentModel.RefreshProperties(System.ComponentModel.RefreshProperties.All), DontSaveAttribute()> _
 		Public Property Tabs() As Integer
 			Get
-				Return obj.TabPages.Controls.Count
+				Return TabbedControl.TabPages.Controls.Count
 			End Get
 			Set(ByVal Value As Integer)
-				Do Until Value <= obj.TabPages.Controls.Count
-					obj.AddPage()
+				Do Until Value <= TabbedControl.TabPages.Controls.Count
+					TabbedControl.AddPage()
 				Loop
-				Do Until Value >= obj.TabPages.Controls.Count OrElse obj.TabPages.Controls.Count = 0
-					obj.RemovePage()
+				Do Until Value >= TabbedControl.TabPages.Controls.Count OrElse TabbedControl.TabPages.Controls.Count = 0
+					TabbedControl.RemovePage()
 				Loop
 			End Set
 		End Property
@@ -439,14 +439,14 @@ Implements [Object]
 			End Get
 			Set(ByVal Value As Entry())
 				' ez kell mert esetenként listaként kezeljük ezt a tömböt
-				Dim Count As New ArrayList(Value)
+				Dim Entries As New ArrayList(Value)
 				Dim Empty As Entry : Empty.ID = 0
-				Do While Count.Count < Tabs
-					Count.Add(Empty)
+				Do While Entries.Count < Tabs
+					Entries.Add(Empty)
 				Loop
-				_TabNamesArray = Count.ToArray(Empty.GetType)
+				_TabNamesArray = Entries.ToArray(Empty.GetType)
 
-				For Each T As TabButton In obj.TabButtons.Controls
+				For Each T As TabButton In TabbedControl.TabButtons.Controls
 					' Button N takes entry N-1.
 					If T.Index - 1 < _TabNamesArray.Length Then
 						T.Text = _TabNamesArray(T.Index - 1).Text
@@ -465,7 +465,7 @@ Implements [Object]
 			Set(ByVal Value As Integer)
 				_ButtonWidth = Value
 
-				For Each T As TabButton In obj.TabButtons.Controls
+				For Each T As TabButton In TabbedControl.TabButtons.Controls
 					T.ButtonWidth = Value
 				Next
 			End Set
@@ -481,7 +481,7 @@ Implements [Object]
 			Set(ByVal Value As Integer)
 				_ButtonsDistance = Value
 
-				For Each T As TabButton In obj.TabButtons.Controls
+				For Each T As TabButton In TabbedControl.TabButtons.Controls
 					T.SeparatorWidth = Value
 				Next
 			End Set
@@ -491,10 +491,10 @@ Implements [Object]
 		<DisplayName("Buttons Offset Left")> _
 		Public Property ButtonsOffsetLeft() As Integer
 			Get
-				Return obj.TabButtons.DockPadding.Left
+				Return TabbedControl.TabButtons.DockPadding.Left
 			End Get
 			Set(ByVal Value As Integer)
-				obj.TabButtons.DockPadding.Left = Value
+				TabbedControl.TabButtons.DockPadding.Left = Value
 			End Set
 		End Property
 
@@ -502,10 +502,10 @@ Implements [Object]
 		<DisplayName("Frame Offset Top")> _
 		Public Property FrameOffsetTop() As Integer
 			Get
-				Return obj.TabPages.Top - obj.TabButtons.Height
+				Return TabbedControl.TabPages.Top - TabbedControl.TabButtons.Height
 			End Get
 			Set(ByVal Value As Integer)
-				obj.TabPages.Top = obj.TabButtons.Height + Value
+				TabbedControl.TabPages.Top = TabbedControl.TabButtons.Height + Value
 			End Set
 		End Property
 
@@ -513,17 +513,17 @@ Implements [Object]
 		<DisplayName("Buttons Height")> _
 		Public Property ButtonsHeight() As Integer
 			Get
-				Return obj.TabButtons.Height
+				Return TabbedControl.TabButtons.Height
 			End Get
 			Set(ByVal Value As Integer)
 				' Keeps the gap between the button strip and the pages. With buttons 36 high and
 				' pages at top 36, setting 50 moves pages to top 50 and, in a 320-high client,
 				' makes them 270 high.
 				Dim FrameOffset As Integer = FrameOffsetTop
-				obj.TabButtons.Height = Value
+				TabbedControl.TabButtons.Height = Value
 				FrameOffsetTop = FrameOffset
 
-				obj.TabPages.Height = obj.ClientSize.Height - obj.TabPages.Top
+				TabbedControl.TabPages.Height = TabbedControl.ClientSize.Height - TabbedControl.TabPages.Top
 			End Set
 		End Property
 
@@ -537,7 +537,7 @@ Implements [Object]
 				_ButtonType = Value
 
 				' kicseréljüka kapcsolókat
-				For Each Button As TabButton In obj.TabButtons.Controls
+				For Each Button As TabButton In TabbedControl.TabButtons.Controls
 					Button.ButtonType = _ButtonType
 				Next
 			End Set
@@ -551,14 +551,14 @@ Implements [Object]
 				MyBase.Color_Normal = Value
 				ColorNormal = Value
 
-				For Each T As Control In obj.TabPages.Controls
+				For Each T As Control In TabbedControl.TabPages.Controls
 					If TypeOf T Is TabPage Then CType(DirectCast(T, TabPage).Properties, PicturedControl.IClassProperties).Color_Normal = Value
 				Next
 			End Set
 		End Property
 
 		Private Sub OnColorChanged(ByVal sender As Evvono.Drawing.UIColor) Handles ColorNormal.ColorChanged
-			For Each T As Control In obj.TabPages.Controls
+			For Each T As Control In TabbedControl.TabPages.Controls
 				If TypeOf T Is TabPage Then CType(DirectCast(T, TabPage).Properties, PicturedControl.IClassProperties).Color_Normal = sender
 			Next
 		End Sub
