@@ -48,16 +48,16 @@ Namespace DLG.Embedded
 
         Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As System.ComponentModel.TypeConverter.StandardValuesCollection
             Dim TypesWanted() As BaseTypes.eBaseTypes = GetBaseTypeWanted(context)
-            Dim dictionary As ArrayList = New ArrayList()
+            Dim names As ArrayList = New ArrayList()
             ' "(none)" is the entry ConvertFrom turns back into Nothing and ConvertTo shows for
             ' Nothing. It is sorted along with the names rather than kept first.
-            dictionary.Add("(none)")
+            names.Add("(none)")
             Dim i As Integer
             For i = 0 To TypesWanted.Length - 1
-                dictionary.AddRange(GetStandardValues(TypesWanted(i)))
+                names.AddRange(GetStandardValues(TypesWanted(i)))
             Next
-            dictionary.Sort()
-            Return New StandardValuesCollection(dictionary)
+            names.Sort()
+            Return New StandardValuesCollection(names)
         End Function
 
         ''' <summary>
@@ -138,27 +138,27 @@ Namespace DLG.Embedded
         End Sub
         Public ReadOnly Property PictureNormal() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Normal")
+                Return MyBase.GetPropVal(Definition, "Picture_Normal")
             End Get
         End Property
         Public ReadOnly Property PictureDown() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Down")
+                Return MyBase.GetPropVal(Definition, "Picture_Down")
             End Get
         End Property
         Public ReadOnly Property AlphaMap() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_AlphaMap")
+                Return MyBase.GetPropVal(Definition, "Picture_AlphaMap")
             End Get
         End Property
         Public ReadOnly Property PictureDisabled() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Disabled")
+                Return MyBase.GetPropVal(Definition, "Picture_Disabled")
             End Get
         End Property
         Public ReadOnly Property PictureHighlight() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_High")
+                Return MyBase.GetPropVal(Definition, "Picture_High")
             End Get
         End Property
 
@@ -166,23 +166,23 @@ Namespace DLG.Embedded
     <System.ComponentModel.TypeConverter(GetType(TypeConverter))> _
    Public Class ScrollBar
         Inherits IEmbedded
-        Private pObj As ScrollableContents.Provider
+        Private _Provider As ScrollableContents.Provider
         Private ReadOnly _Orientation As ScrollbarOrientation
         Private ReadOnly _FirstLetter As String
         ''' <summary>
-        ''' The range properties below read and write through parentObj. The single-argument
+        ''' The range properties below read and write through provider. The single-argument
         ''' constructor leaves it unset.
         ''' </summary>
-        Public Sub New(ByVal ScrollbarName As String, ByVal parentObj As ScrollableContents.Provider)
+        Public Sub New(ByVal ScrollbarName As String, ByVal provider As ScrollableContents.Provider)
             Me.New(ScrollbarName)
-            pObj = parentObj
+            _Provider = provider
         End Sub
         Public Sub New(ByVal ScrollbarName As String)
             MyBase.New(ScrollbarName)
 
             ' Orientation is fixed once, from the definition's Base. VScrollbar gives vertical and
             ' every other base gives horizontal.
-            If Me.Obj().Base = BaseTypes.eBaseTypes.VScrollbar Then
+            If Me.Definition().Base = BaseTypes.eBaseTypes.VScrollbar Then
                 _Orientation = ScrollbarOrientation.Vertical
                 _FirstLetter = "V"
             Else
@@ -209,42 +209,42 @@ Namespace DLG.Embedded
                 ' Nothing is stored in the wrapper; every get and set goes to the provider by
                 ' reflection. Setters pass a boxed Integer, so the provider property must be
                 ' Integer-typed for SetValue to accept it.
-                Return CType(GetProp("SmallChange").GetValue(pObj, Nothing), Integer)
+                Return CType(GetProp("SmallChange").GetValue(_Provider, Nothing), Integer)
             End Get
             Set(ByVal Value As Integer)
-                GetProp("SmallChange").SetValue(pObj, Value, Nothing)
+                GetProp("SmallChange").SetValue(_Provider, Value, Nothing)
             End Set
         End Property
         Public Property LargeChange() As Integer
             Get
-                Return CType(GetProp("LargeChange").GetValue(pObj, Nothing), Integer)
+                Return CType(GetProp("LargeChange").GetValue(_Provider, Nothing), Integer)
             End Get
             Set(ByVal Value As Integer)
-                GetProp("LargeChange").SetValue(pObj, Value, Nothing)
+                GetProp("LargeChange").SetValue(_Provider, Value, Nothing)
             End Set
         End Property
         Public Property Maximum() As Integer
             Get
-                Return CType(GetProp("Maximum").GetValue(pObj, Nothing), Integer)
+                Return CType(GetProp("Maximum").GetValue(_Provider, Nothing), Integer)
             End Get
             Set(ByVal Value As Integer)
-                GetProp("Maximum").SetValue(pObj, Value, Nothing)
+                GetProp("Maximum").SetValue(_Provider, Value, Nothing)
             End Set
         End Property
         Public Property Minimum() As Integer
             Get
-                Return CType(GetProp("Minimum").GetValue(pObj, Nothing), Integer)
+                Return CType(GetProp("Minimum").GetValue(_Provider, Nothing), Integer)
             End Get
             Set(ByVal Value As Integer)
-                GetProp("Minimum").SetValue(pObj, Value, Nothing)
+                GetProp("Minimum").SetValue(_Provider, Value, Nothing)
             End Set
         End Property
         Public Property Value() As Integer
             Get
-                Return CType(GetProp("Value").GetValue(pObj, Nothing), Integer)
+                Return CType(GetProp("Value").GetValue(_Provider, Nothing), Integer)
             End Get
             Set(ByVal Value As Integer)
-                GetProp("Value").SetValue(pObj, Value, Nothing)
+                GetProp("Value").SetValue(_Provider, Value, Nothing)
             End Set
         End Property
     End Class
@@ -254,8 +254,8 @@ Namespace DLG.Embedded
     ''' </summary>
     Public Class VScrollbar
         Inherits ScrollBar
-        Public Sub New(ByVal ScrollbarName As String, ByVal parentObj As ScrollableContents.Provider)
-            MyBase.New(ScrollbarName, parentObj)
+        Public Sub New(ByVal ScrollbarName As String, ByVal provider As ScrollableContents.Provider)
+            MyBase.New(ScrollbarName, provider)
         End Sub
         Public Sub New(ByVal ScrollbarName As String)
             MyBase.New(ScrollbarName)
@@ -267,8 +267,8 @@ Namespace DLG.Embedded
     ''' </summary>
     Public Class HScrollbar
         Inherits ScrollBar
-        Public Sub New(ByVal ScrollbarName As String, ByVal parentObj As ScrollableContents.Provider)
-            MyBase.New(ScrollbarName, parentObj)
+        Public Sub New(ByVal ScrollbarName As String, ByVal provider As ScrollableContents.Provider)
+            MyBase.New(ScrollbarName, provider)
         End Sub
         Public Sub New(ByVal ScrollbarName As String)
             MyBase.New(ScrollbarName)
@@ -312,9 +312,9 @@ Namespace DLG.Embedded
         ''' Returns "" for a Nothing property name and for an unset value. Any other value is
         ''' converted with CStr.
         ''' </summary>
-        Protected Shared Function GetPropVal(ByVal bb As Definition, ByVal prop As String) As String
+        Protected Shared Function GetPropVal(ByVal def As Definition, ByVal prop As String) As String
             If prop Is Nothing Then Return ""
-            Dim val As PropertyValue = bb.Properties(prop)
+            Dim val As PropertyValue = def.Properties(prop)
             If val Is Nothing OrElse val.Value Is Nothing Then Return ""
             Return CStr(val.Value)
         End Function
@@ -338,7 +338,7 @@ Namespace DLG.Embedded
         ''' <summary>
         ''' The definition is looked up by name on every call, so getters reflect its current state.
         ''' </summary>
-        Protected Function Obj() As Definition
+        Protected Function Definition() As Definition
             Return Instancer.Defs(_Name)
         End Function
         Public Function IsValid() As Boolean
@@ -362,27 +362,27 @@ Namespace DLG.Embedded
         End Sub
         Public ReadOnly Property PictureNormal() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Normal")
+                Return MyBase.GetPropVal(Definition, "Picture_Normal")
             End Get
         End Property
         Public ReadOnly Property PictureDown() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Down")
+                Return MyBase.GetPropVal(Definition, "Picture_Down")
             End Get
         End Property
         Public ReadOnly Property AlphaMap() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_AlphaMap")
+                Return MyBase.GetPropVal(Definition, "Picture_AlphaMap")
             End Get
         End Property
         Public ReadOnly Property PictureDisabled() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_Disabled")
+                Return MyBase.GetPropVal(Definition, "Picture_Disabled")
             End Get
         End Property
         Public ReadOnly Property PictureHighlight() As String
             Get
-                Return MyBase.GetPropVal(Obj, "Picture_High")
+                Return MyBase.GetPropVal(Definition, "Picture_High")
             End Get
         End Property
 
