@@ -540,8 +540,8 @@ Public MustInherit Class ButtonBase
     ''' <summary>
     ''' A missing state picture keeps the normal picture.
     ''' </summary>
-    Private Sub AssignPicture(ByRef var As Bitmap, ByVal ni As Bitmap)
-        If Not ni Is Nothing Then var = ni
+    Private Sub AssignPicture(ByRef var As Bitmap, ByVal picture As Bitmap)
+        If Not picture Is Nothing Then var = picture
     End Sub
 
     ''' <summary>

@@ -100,10 +100,10 @@ Namespace DLG.Base
             ''' Returns a definition only when the button's base type is set and registered in
             ''' Instancer.Defs. Otherwise it returns Nothing, so the grid shows the slot as empty.
             ''' </summary>
-            Protected Shared Function GetDef(ByVal obj As [Object]) As Embedded.Button
-                If Not obj.Properties.BaseType Is Nothing AndAlso _
-                        Instancer.Defs.Contains(obj.Properties.BaseType) Then
-                    Return New Embedded.Button(obj.Properties.BaseType)
+            Protected Shared Function GetDef(ByVal btn As [Object]) As Embedded.Button
+                If Not btn.Properties.BaseType Is Nothing AndAlso _
+                        Instancer.Defs.Contains(btn.Properties.BaseType) Then
+                    Return New Embedded.Button(btn.Properties.BaseType)
                 Else
                     Return Nothing
                 End If
