@@ -124,7 +124,7 @@ Namespace DLG.Base
             Friend Sub RefreshItems()
                 If Not ListItems Is Nothing Then
                     For Each ctrl As Base.Label In ListItems
-                        CType(Me, Base.Object.IClassProperties).BaseControl.Controls.Remove(ctrl)
+                        BaseControl.Controls.Remove(ctrl)
                     Next
                 End If
 
@@ -143,7 +143,7 @@ Namespace DLG.Base
                     ' visible last row still gets a label. For example, a height of 50 with the
                     ' default 16 gives 3.125, which rounds up to 4 rows. A height of 0 gives 0
                     ' rows, and ReDim then makes an empty array.
-                    count = CInt(Math.Ceiling(CType(Me, Base.Object.IClassProperties).BaseControl.Height / Item_Height))
+                    count = CInt(Math.Ceiling(BaseControl.Height / Item_Height))
                     ' Never builds more rows than there are items. With a height of 50 and only 2
                     ' items, 2 rows are built.
                     If count > _Items.Length Then count = _Items.Length
@@ -163,7 +163,7 @@ Namespace DLG.Base
                         lblprop._ReadOnly = True
                     Next
                     ' Rows are added in one AddRange after all of them are sized and filled in.
-                    CType(Me, Base.Object.IClassProperties).BaseControl.Controls.AddRange(ListItems)
+                    BaseControl.Controls.AddRange(ListItems)
                     ' Called after AddRange so both scrollbars stay above the rows, wherever the
                     ' new labels landed in the z-order.
                     If Not ScrollBarH Is Nothing Then ScrollBarH.BringToFront()
@@ -429,7 +429,7 @@ Namespace DLG.Base
                                 ' items show the bar and 3 do not. This is worked out only when
                                 ' this setter runs, including when a new ScrollBarV is assigned.
                                 ' Resizing or setting Lines does not recompute it.
-                                ScrollBarV.Visible = Not _Items Is Nothing AndAlso _Items.Length > (CType(Me, Base.Object.IClassProperties).BaseControl.Height / Item_Height)
+                                ScrollBarV.Visible = Not _Items Is Nothing AndAlso _Items.Length > (BaseControl.Height / Item_Height)
                             Case SizeGripStyle.Hide 'Never
                                 ScrollBarV.Visible = False
                             Case SizeGripStyle.Show
@@ -554,9 +554,8 @@ Namespace DLG.Base
                                              CType(IIf(_Properties.Enabled, _Properties.Color_Normal, _Properties.Color_Disabled), Evvono.Drawing.UIColor))
             ' Moves the text rectangle without shrinking it. A TextOffset of (2, 1) shifts it 2
             ' pixels right and 1 pixel down, and the far edges move with it.
-            Dim cli As Point = _Properties.TextOffset
             Dim cliRec As Rectangle = ClientRectangle
-            cliRec.Offset(cli)
+            cliRec.Offset(_Properties.TextOffset)
             ImageLib.PaintBorderPositionedText(e.Graphics, Me.Text, Me.Font, _
                                              CType(IIf(_Properties.Enabled, _Properties.Text_Color_Normal, _Properties.Text_Color_Disabled), Evvono.Drawing.UIColor), _
                                              _Properties.TextAlign, _Properties.Borders, cliRec, _Properties.Multiline, True)
