@@ -8,11 +8,6 @@ Public Class Tool
         IDOnly
         BeginOfString
         EndOfString
-        ' The forms the other tools ask for: each is the one GetID reads back.
-        Prefix = BeginOfString
-        HexPrefixed = BeginOfString
-        [Short] = BeginOfString
-        WithType = BeginOfString
     End Enum
 
     'This method defines the standard formats in XML for strings and IDs.

@@ -454,7 +454,7 @@ Namespace DLG.Base
         ' ID 0 means "no tooltip". The getter shows the formatted ID prefix followed by the
         ' string, and an empty input maps back to 0.
         If ToolTipText = 0 Then Return ""
-        Return STR.Tool.FormatID(ToolTipText, STR.Tool.IDFormat.Prefix) & STR.Tool.[String](ToolTipText)
+        Return STR.Tool.FormatID(ToolTipText, STR.Tool.IDFormat.BeginOfString) & STR.Tool.[String](ToolTipText)
       End Get
       Set(ByVal Value As String)
         If Value = "" Then

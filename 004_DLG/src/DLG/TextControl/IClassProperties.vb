@@ -75,7 +75,7 @@ Namespace DLG.TextControl
                     Return ""
                 End If
                 ' The ID comes first in hex form, followed by the resolved string.
-                Return STR.Tool.FormatID(Text, STR.Tool.IDFormat.HexPrefixed) & STR.Tool.String(Text)
+                Return STR.Tool.FormatID(Text, STR.Tool.IDFormat.BeginOfString) & STR.Tool.String(Text)
             End Get
             Set(ByVal Value As String)
                 ' Clearing the entry sets the ID back to 0; any other text goes through GetID.

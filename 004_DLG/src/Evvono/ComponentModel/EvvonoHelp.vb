@@ -27,7 +27,7 @@ Namespace Evvono.ComponentModel
                 End If
                 ' The displayed text is the short-form ID followed by the table string. ToString
                 ' builds the same text.
-                Return STR.Tool.FormatID(ID, STR.Tool.IDFormat.Short) & STR.Tool.[String](ID)
+                Return STR.Tool.FormatID(ID, STR.Tool.IDFormat.BeginOfString) & STR.Tool.[String](ID)
             End Get
             Set(ByVal Value As String)
                 ' Empty text clears the ID and also resets the shared guard.
@@ -51,7 +51,7 @@ Namespace Evvono.ComponentModel
 
         Public Overrides Function ToString() As String
             If ID = 0 Then Return ""
-            Return STR.Tool.FormatID(ID, STR.Tool.IDFormat.Short) & STR.Tool.[String](ID)
+            Return STR.Tool.FormatID(ID, STR.Tool.IDFormat.BeginOfString) & STR.Tool.[String](ID)
         End Function
     End Structure
 

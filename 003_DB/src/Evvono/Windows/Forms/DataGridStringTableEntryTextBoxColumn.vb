@@ -90,7 +90,7 @@ Public Class DataGridStringTableEntryTextBoxColumn
         If id = 0 Then
             Textbox.Text = ""
         Else
-            Textbox.Text = STR.Tool.FormatID(id, STR.Tool.IDFormat.WithType) & STR.Tool.String(id)
+            Textbox.Text = STR.Tool.FormatID(id, STR.Tool.IDFormat.BeginOfString) & STR.Tool.String(id)
         End If
 
         If cellIsVisible Then
@@ -102,7 +102,7 @@ Public Class DataGridStringTableEntryTextBoxColumn
             Textbox.Focus()
             Textbox.SelectAll()
         Else
-            Textbox.Text = STR.Tool.FormatID(id, STR.Tool.IDFormat.WithType) & STR.Tool.String(id)
+            Textbox.Text = STR.Tool.FormatID(id, STR.Tool.IDFormat.BeginOfString) & STR.Tool.String(id)
             Textbox.Visible = False
         End If
 
@@ -145,7 +145,7 @@ Public Class DataGridStringTableEntryTextBoxColumn
             Dim text As String = ""
             Try
                 id = CInt(Val(v.ToString))
-                If id <> 0 Then text = STR.Tool.FormatID(id, STR.Tool.IDFormat.WithType) & STR.Tool.String(id)
+                If id <> 0 Then text = STR.Tool.FormatID(id, STR.Tool.IDFormat.BeginOfString) & STR.Tool.String(id)
             Catch
                 id = 0
                 text = ""
