@@ -313,8 +313,8 @@ Public Class Editor
 
        Private Sub OnSelectedIndexChanged_MainTab(ByVal sender As Object, ByVal e As EventArgs) Handles _MainTab.SelectedIndexChanged
            Dim r As DataRow
-           Dim _Lang As String
-           Dim _DefaultLanguage As String
+           Dim Lang As String
+           Dim Language As String
            Dim LanguageItem As String
 
            If _MainTab.SelectedTab Is _TabPageByID Then
@@ -328,11 +328,11 @@ Public Class Editor
                _DataGridByID.DataSource = Nothing
                _TableByID.Clear()
 
-               For Each _Lang In _StringTableData.Languages
+               For Each Lang In _StringTableData.Languages
 
                    r = _TableByID.NewRow
                    r(0) = 0
-                   r(1) = _Lang
+                   r(1) = Lang
                    r(2) = ""
 
                    Try
@@ -356,8 +356,8 @@ Public Class Editor
 
            ElseIf _MainTab.SelectedTab Is _TabPageByLanguage Then
                _ListByLanguage.Items.Clear()
-               For Each _DefaultLanguage In _StringTableData.Languages
-                   _ListByLanguage.Items.Add(_DefaultLanguage)
+               For Each Language In _StringTableData.Languages
+                   _ListByLanguage.Items.Add(Language)
                Next
                If _ListByLanguage.Items.Count > 0 Then _ListByLanguage.SelectedIndex = 0
                _TabPageByLanguage.Enabled = _StringTableData.Languages.Count > 0
@@ -455,9 +455,9 @@ Public Class Editor
            _TableByLanguage.Rows.Clear()
            If _ListByLanguage.SelectedIndex >= 0 Then
                _InTransition = True
-               Dim l As String
+               Dim Lang As String
                Dim r As DataRow
-               l = _ListByLanguage.SelectedItem.ToString
+               Lang = _ListByLanguage.SelectedItem.ToString
 
 
                _DataGridByLanguage.BeginInit()
@@ -469,12 +469,12 @@ Public Class Editor
 
                _TableByLanguage.BeginInit()
 
-               For Each tmpID As Integer In _StringTableData.IDs
+               For Each ID As Integer In _StringTableData.IDs
 
                    r = _TableByLanguage.NewRow
-                   r(0) = tmpID
-                   r(1) = l
-                   r(2) = _StringTableData(tmpID, l)
+                   r(0) = ID
+                   r(1) = Lang
+                   r(2) = _StringTableData(ID, Lang)
 
                    _TableByLanguage.Rows.Add(r)
                Next
@@ -626,8 +626,8 @@ Public Class Editor
            If _MainTab.SelectedTab Is _TabPageByID Then
                _ListByID.Items.Clear()
                _ListByID.BeginUpdate()
-               For Each tmpNumber As Integer In _StringTableData.IDs
-                   _ListByID.Items.Add(Tool.FormatID(tmpNumber, Tool.IDFormat.IDOnly))
+               For Each ID As Integer In _StringTableData.IDs
+                   _ListByID.Items.Add(Tool.FormatID(ID, Tool.IDFormat.IDOnly))
                Next
                _ListByID.EndUpdate()
 
@@ -691,7 +691,7 @@ Public Class Editor
 
        End Function
 
-       Private Sub _DataGrid_SelectionChanged(ByVal sender As Object, ByVal SomethingSelected As Boolean) Handles _DataGridByLanguage.SelectionChanged
+       Private Sub _DataGridByLanguage_SelectionChanged(ByVal sender As Object, ByVal SomethingSelected As Boolean) Handles _DataGridByLanguage.SelectionChanged
            _SomethingSelected = SomethingSelected
            InvokeCapabilitiesChanged()
        End Sub
@@ -734,9 +734,9 @@ Public Class Editor
 
 
        Private Sub _AdditionalMenu_PopupStart(ByVal item As Crownwood.DotNetMagic.Menus.MenuCommand) Handles _AdditionalMenu.PopupStart
-           For Each ItemUna As Evvono.Windows.Forms.MenuCommand In _AdditionalMenu.MenuCommands
+           For Each LanguageCommand As Evvono.Windows.Forms.MenuCommand In _AdditionalMenu.MenuCommands
                ' Only the item whose lowercased text equals the current language is checked.
-               ItemUna.Checked = (ItemUna.Text.ToLower = _StringTableData.CurrentLanguage)
+               LanguageCommand.Checked = (LanguageCommand.Text.ToLower = _StringTableData.CurrentLanguage)
            Next
 
        End Sub
