@@ -638,26 +638,26 @@ Public Class Editor
        Public Sub RefreshDisplay()
 
            Dim CurrentRow As Integer
-           Dim CurrentCol As Integer
+           Dim CurrentListIndex As Integer
 
            If _MainTab.SelectedTab Is _TabPageByID Then
                CurrentRow = _DataGridByID.CurrentRowIndex
-               ' Holds the list selection, not a grid column. The tab refresh below resets both
-               ' the list and the grid row, so they are restored afterwards.
-               CurrentCol = _ListByID.SelectedIndex
+               ' The tab refresh below resets both the list and the grid row, so they are
+               ' restored afterwards.
+               CurrentListIndex = _ListByID.SelectedIndex
            ElseIf _MainTab.SelectedTab Is _TabPageByLanguage Then
                CurrentRow = _DataGridByLanguage.CurrentRowIndex
-               CurrentCol = _ListByLanguage.SelectedIndex
+               CurrentListIndex = _ListByLanguage.SelectedIndex
 
            End If
            OnSelectedIndexChanged_MainTab(_MainTab, New EventArgs)
 
            If _MainTab.SelectedTab Is _TabPageByID Then
-               _ListByID.SelectedIndex = CurrentCol
+               _ListByID.SelectedIndex = CurrentListIndex
                _DataGridByID.CurrentRowIndex = CurrentRow
 
            ElseIf _MainTab.SelectedTab Is _TabPageByLanguage Then
-               _ListByLanguage.SelectedIndex = CurrentCol
+               _ListByLanguage.SelectedIndex = CurrentListIndex
                _DataGridByLanguage.CurrentRowIndex = CurrentRow
            End If
        End Sub
