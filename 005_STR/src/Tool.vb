@@ -11,17 +11,17 @@ Public Class Tool
     End Enum
 
     'This method defines the standard formats in XML for strings and IDs.
-    Public Shared Function FormatID(ByVal i As Integer, Optional ByVal Format As IDFormat = IDFormat.IDOnly) As String
+    Public Shared Function FormatID(ByVal ID As Integer, Optional ByVal Format As IDFormat = IDFormat.IDOnly) As String
 
         ' IDs are zero-padded to six digits. For example, 42 gives "000042", "#000042: " or "
         ' [#000042]". IDs above 999999 give more digits.
         Select Case Format
             Case IDFormat.IDOnly
-                Return i.ToString("000000")
+                Return ID.ToString("000000")
             Case IDFormat.BeginOfString
-                Return "#" & FormatID(i, IDFormat.IDOnly) & ": "
+                Return "#" & FormatID(ID, IDFormat.IDOnly) & ": "
             Case IDFormat.EndOfString
-                Return " [#" & FormatID(i, IDFormat.IDOnly) & "]"
+                Return " [#" & FormatID(ID, IDFormat.IDOnly) & "]"
         End Select
 
     End Function
@@ -29,7 +29,7 @@ Public Class Tool
     'Accepts both formats
     Public Shared Function GetID(ByVal TheString As String) As Integer
         Dim TheObjectMatch As System.Text.RegularExpressions.Match
-        Dim i As Integer
+        Dim ID As Integer
         Dim TheText As String
         Dim TheStringTable As Evvono.Collections.IntegerKeyedStringCollection
 
@@ -42,7 +42,7 @@ Public Class Tool
         If TheObjectMatch.Success And (TheObjectMatch.Groups.Count > 1) Then
             ' The string is in the #ID: String format
 
-            i = Val(TheObjectMatch.Groups.Item(1).Value)
+            ID = Val(TheObjectMatch.Groups.Item(1).Value)
             TheText = TheObjectMatch.Groups.Item(2).Value.ToString
 
         Else
@@ -52,7 +52,7 @@ Public Class Tool
             If TheObjectMatch.Success And (TheObjectMatch.Groups.Count > 1) Then
                 ' The string is in the String [#ID] format
 
-                i = Val(TheObjectMatch.Groups.Item(2).Value)
+                ID = Val(TheObjectMatch.Groups.Item(2).Value)
                 TheText = TheObjectMatch.Groups.Item(1).Value.ToString
             Else
 
@@ -60,8 +60,8 @@ Public Class Tool
                 TheStringTable = TheEditor._StringTableData.StringTable(TheEditor._StringTableData.CurrentLanguage)
                 ' This linear search returns the first ID whose current-language text equals the
                 ' input exactly.
-                For Each i In TheEditor._StringTableData.IDs
-                    If TheStringTable.Item(i).Equals(TheString) Then Return i
+                For Each ID In TheEditor._StringTableData.IDs
+                    If TheStringTable.Item(ID).Equals(TheString) Then Return ID
                 Next
                 'This string was not found, hence we have to add it to the table
                 Dim NextID As Integer
@@ -76,16 +76,16 @@ Public Class Tool
 
         ' The string was in XML mode with an ID, if the string matches, return the ID
 
-        If TheEditor._StringTableData(i, TheEditor._StringTableData.CurrentLanguage).Equals(TheText) Then
+        If TheEditor._StringTableData(ID, TheEditor._StringTableData.CurrentLanguage).Equals(TheText) Then
 
-            Return i
+            Return ID
 
         Else 'If the string is different, should we change it in the table ?
 
             ' The ID is returned whether or not the user agrees. Only the stored text depends on
             ' the answer.
             If Evvono.Windows.Forms.MessageBox.Show( _
-            "Do you want to replace the string #" & FormatID(i, IDFormat.IDOnly) & " by the one you typed ?", _
+            "Do you want to replace the string #" & FormatID(ID, IDFormat.IDOnly) & " by the one you typed ?", _
             "Replace string", _
             Evvono.Windows.Forms.MessageBoxButtons.YesNo, _
             System.Windows.Forms.MessageBoxIcon.Question, _
@@ -93,9 +93,9 @@ Public Class Tool
             0) = _
             Evvono.Windows.Forms.DialogResult.Yes Then
                 ' change string
-                TheEditor._StringTableData(i, TheEditor._StringTableData.CurrentLanguage) = TheText
+                TheEditor._StringTableData(ID, TheEditor._StringTableData.CurrentLanguage) = TheText
             End If
-            Return i
+            Return ID
         End If
 
     End Function
