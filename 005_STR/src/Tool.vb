@@ -43,7 +43,7 @@ Public Class Tool
             ' The string is in the #ID: String format
 
             ID = Val(TheObjectMatch.Groups.Item(1).Value)
-            TheText = TheObjectMatch.Groups.Item(2).Value.ToString
+            TheText = TheObjectMatch.Groups.Item(2).Value
 
         Else
             ' This pattern is not anchored, and its greedy (.*) takes the last " [#digits]" in the
@@ -53,7 +53,7 @@ Public Class Tool
                 ' The string is in the String [#ID] format
 
                 ID = Val(TheObjectMatch.Groups.Item(2).Value)
-                TheText = TheObjectMatch.Groups.Item(1).Value.ToString
+                TheText = TheObjectMatch.Groups.Item(1).Value
             Else
 
                 ' The string is raw, find the corresponding ID or create one
