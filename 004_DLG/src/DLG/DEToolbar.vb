@@ -68,7 +68,7 @@ Namespace DLG
                                 CType(c, Evvono.Windows.Forms.FlatButton).Enabled = False
                             Case eEditorType.FrameEditor
                                 CType(c, Evvono.Windows.Forms.FlatButton).Enabled = _
-                                  CType(CType(c, Evvono.Windows.Forms.FlatButton).BaseType, Evvono.ComponentModel.BaseTypes.eBaseTypes) < _
+                                  CType(c, Evvono.Windows.Forms.FlatButton).BaseType < _
                                   Evvono.ComponentModel.BaseTypes.eBaseTypes.Begin_EmbeddedOnlyObjects
                         End Select
                     Else

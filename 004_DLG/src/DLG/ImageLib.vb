@@ -56,7 +56,7 @@ Friend Module ImageLib
             ' The dash is 1 pixel on and Height-1 off, so each vertical line shows one dot every
             ' GridSize.Height pixels. With an 8x8 grid, dots fall at 0, 8, 16… on both axes. This
             ' needs GridSize of at least 2, which the setter enforces.
-            myPen.DashPattern = New Single() {1, CSng(GlobalOptions.GridSize.Height - 1)}
+            myPen.DashPattern = New Single() {1, GlobalOptions.GridSize.Height - 1}
             Dim j As Integer
             For j = 0 To r.Width Step GlobalOptions.GridSize.Width
                 g.DrawLine(myPen, j, 0, j, r.Height)
@@ -66,7 +66,7 @@ Friend Module ImageLib
             Dim PenInner As New Pen(Color.DarkGray)
             PenInner.DashStyle = Drawing2D.DashStyle.Custom
             PenInner.DashOffset = 0
-            PenInner.DashPattern = New Single() {CSng(1), CSng(1 * 3)}
+            PenInner.DashPattern = New Single() {1, 3}
             PenInner.Width = 1
             ' The -1 keeps the right and bottom edges inside r, because a 1-pixel pen covers
             ' Width+1 pixels.

@@ -218,7 +218,7 @@ Done_DialogsFile:
             Dim Res As DialogResult, Text As String
 
             If e.KeyCode = Keys.Delete Then
-                Text = "Do you want to delete the dialog resource """ & CStr(node.Text) & """?"
+                Text = "Do you want to delete the dialog resource """ & node.Text & """?"
                 Res = MessageBox.Show(Text, "Delete dialog resource", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
                 If Res = DialogResult.Yes Then

@@ -148,7 +148,7 @@ Namespace Evvono.Collections
         Public Shadows Function Add(ByVal PropertyValue As ComponentModel.PropertyValue) As Boolean
             ' PropertyValue.Name is read-only, so a value added here can never be renamed away
             ' from its key.
-            Return MyBase.Add(PropertyValue.Name, CObj(PropertyValue))
+            Return MyBase.Add(PropertyValue.Name, PropertyValue)
         End Function
 
         Public Shadows Sub Remove(ByVal PropertyName As String)
@@ -198,7 +198,7 @@ Namespace Evvono.Collections
         End Sub
 
         Public Shadows Function Add(ByVal Definition As DLG.Definition) As Boolean
-            Return MyBase.Add(Definition.Name, CObj(Definition))
+            Return MyBase.Add(Definition.Name, Definition)
         End Function
 
         Public Shadows Sub Remove(ByVal DefinitionName As String)

@@ -652,12 +652,12 @@ Public Class ResizeHandles
 	''' </summary>
 	Public Overrides Function PreProcessMessage(ByRef msg As Message) As Boolean
 		If msg.Msg = Win32.Msg.WM_KEYDOWN Then
-			Select Case CType(msg.WParam, IntPtr).ToInt32
+			Select Case msg.WParam.ToInt32
 				Case CInt(Keys.Left), CInt(Keys.Up), CInt(Keys.Right), CInt(Keys.Down)
 					If (Control.ModifierKeys And Keys.Control) = Keys.Control Then
 						' WParam holds the virtual-key code, which equals the Keys value for the
 						' arrows.
-						KeyMove(CType(msg.WParam, IntPtr).ToInt32, (System.Windows.Forms.Control.ModifierKeys And Keys.Alt) = Keys.Alt, (Control.ModifierKeys And Keys.Shift) = Keys.Shift)
+						KeyMove(msg.WParam.ToInt32, (System.Windows.Forms.Control.ModifierKeys And Keys.Alt) = Keys.Alt, (Control.ModifierKeys And Keys.Shift) = Keys.Shift)
 					End If
 			End Select
 		End If
