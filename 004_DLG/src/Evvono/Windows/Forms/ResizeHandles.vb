@@ -257,13 +257,12 @@ Public Class ResizeHandles
 
 	Public Sub StartMoving()
 		' Box selection starts only on objects that can contain others.
-		StartCapture(15, Cursors.SizeAll, _SelectedObject.CanBeContainer)
+		StartCapture(AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right, Cursors.SizeAll, _SelectedObject.CanBeContainer)
 	End Sub
 	Protected Sub StartCapture(ByVal in_MovePoint As AnchorStyles, Optional ByVal in_Cursor As Cursor = Nothing, Optional ByVal in_DoBoxSelection As Boolean = False)
 		_InBoxSelection = in_DoBoxSelection
-		' 15 is Top, Bottom, Left and Right combined, which means the whole frame moves instead of
-		' one edge being resized.
-		If in_MovePoint = 15 Then
+		' All four edges together mean the whole frame moves instead of one edge being resized.
+		If in_MovePoint = (AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right) Then
 			If Not _InBoxSelection Then
 				For Each ah As ResizeHandles In _AllResizeHandles
 					' One immovable frame under the same parent blocks moving the whole group.
@@ -324,7 +323,7 @@ Public Class ResizeHandles
 	End Sub
 	Protected Sub DragHandleMouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DragHandleT.MouseDown, DragHandleB.MouseDown, DragHandleR.MouseDown, DragHandleL.MouseDown
 		If e.Button = MouseButtons.Left Then
-			StartCapture(15, Cursors.SizeAll)
+			StartCapture(AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right, Cursors.SizeAll)
 		End If
 	End Sub
 	Protected Sub Anchors_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
@@ -473,9 +472,8 @@ Public Class ResizeHandles
 				End If
 			Next
 			If col.Count > 0 Then
-				' &H20000 is Keys.Control. Without Ctrl, box selection replaces the current
-				' selection; with Ctrl, it adds to it.
-				If (Control.ModifierKeys And &H20000) <> &H20000 Then DeselectAll()
+				' Without Ctrl, box selection replaces the current selection; with Ctrl, it adds to it.
+				If (Control.ModifierKeys And Keys.Control) <> Keys.Control Then DeselectAll()
 				For Each ctrl As Control In col
 					SelectObject(ctrl, True)
 				Next
