@@ -99,8 +99,7 @@ Public Class Instancer
     Public Shared Sub InitObject(ByVal ObjectToInit As Base.Object, ByVal DefinitionToInitObjectWith As Definition, Optional ByVal ChildInherited As Boolean = False, Optional ByVal IsRecursiveCall As Boolean = False)
         ' if we're a child, load the appropiate base definition recursively
         If (DefinitionToInitObjectWith.Type.ToLower <> Evvono.ComponentModel.BaseTypes.BaseType2String(DefinitionToInitObjectWith.Base).ToLower) AndAlso (Defs.Contains(DefinitionToInitObjectWith.Type)) Then
-            Dim ChildDefinition As Definition = Defs(DefinitionToInitObjectWith.Type)
-            InitObject(ObjectToInit, ChildDefinition, True, True)
+            InitObject(ObjectToInit, Defs(DefinitionToInitObjectWith.Type), True, True)
         End If
 
         ' get the properites initialized

@@ -8,7 +8,6 @@ Namespace Evvono.Windows.Forms
 
         Public Sub New()
             SetStyle(ControlStyles.Selectable, False)
-            SetStyle(ControlStyles.Selectable, False)
             SetStyle(ControlStyles.UserPaint, True)
             SetStyle(ControlStyles.AllPaintingInWmPaint, True)
             SetStyle(ControlStyles.DoubleBuffer, True)
