@@ -50,9 +50,9 @@ Namespace DLG
                             Or Evvono.Win32.Shell.AutoComplete.AutoCompleteOptions.RecentlyUsed _
                             Or Evvono.Win32.Shell.AutoComplete.AutoCompleteOptions.UseTab)
                     End If
-                    Dim TypeIt As Object() = e.NewSelection.PropertyDescriptor.PropertyType.GetCustomAttributes(GetType(Evvono.ComponentModel.FromStringTableAttribute), True)
+                    Dim TypeAttributes As Object() = e.NewSelection.PropertyDescriptor.PropertyType.GetCustomAttributes(GetType(Evvono.ComponentModel.FromStringTableAttribute), True)
                     ac.Enabled = e.NewSelection.PropertyDescriptor.Attributes.Matches(New Evvono.ComponentModel.FromStringTableAttribute) OrElse _
-                      (Not TypeIt Is Nothing AndAlso TypeIt.Length > 0)
+                      (Not TypeAttributes Is Nothing AndAlso TypeAttributes.Length > 0)
                 End If
             End Sub
         End Class
@@ -150,10 +150,10 @@ Namespace DLG
                 'Draw Node, first name, next BaseType and last contained in parenthesis of opposite mode of the BaseType '(Derived)'
                 e.DrawBackground()
                 Try
-                    Dim str1 As Evvono.ComponentModel.BaseTypes.eBaseTypes = Evvono.ComponentModel.BaseTypes.String2BaseType(obj.BaseType)
+                    Dim bt As Evvono.ComponentModel.BaseTypes.eBaseTypes = Evvono.ComponentModel.BaseTypes.String2BaseType(obj.BaseType)
                     ' Unknown base types draw nothing but the background.
-                    If str1 = Evvono.ComponentModel.BaseTypes.eBaseTypes.Invalid_Type Then Exit Sub
-                    Dim str2 As String = Evvono.ComponentModel.BaseTypes.BaseType2String(str1), str3 As String = obj.BaseType
+                    If bt = Evvono.ComponentModel.BaseTypes.eBaseTypes.Invalid_Type Then Exit Sub
+                    Dim CanonicalType As String = Evvono.ComponentModel.BaseTypes.BaseType2String(bt), StoredType As String = obj.BaseType
 
                     ''Get Sizes!
                     Dim wi As System.Drawing.SizeF, wf As System.Drawing.SizeF, wd As System.Drawing.SizeF, MyName As String
@@ -164,13 +164,13 @@ Namespace DLG
                     ' If the stored type is its own canonical name, it shows as "ok Button" with
                     ' the type in italics. A derived type shows as "ok Button(MyButton)", with the
                     ' canonical name regular and the derived name italic in parentheses.
-                    If str2 = str3 Then
-                        e.Graphics.DrawString(" " & str3, Me.FontI, New System.Drawing.SolidBrush(e.ForeColor), wi.Width, e.Bounds.Top)
+                    If CanonicalType = StoredType Then
+                        e.Graphics.DrawString(" " & StoredType, Me.FontI, New System.Drawing.SolidBrush(e.ForeColor), wi.Width, e.Bounds.Top)
                     Else
-                        wf = e.Graphics.MeasureString(" " & str2, Me.FontN)
-                        wd = e.Graphics.MeasureString("(" & str3 & ")", Me.FontI)
-                        e.Graphics.DrawString(" " & str2, Me.FontN, New System.Drawing.SolidBrush(e.ForeColor), wi.Width, e.Bounds.Top)
-                        e.Graphics.DrawString("(" & str3 & ")", Me.FontI, New System.Drawing.SolidBrush(e.ForeColor), wi.Width + wf.Width, e.Bounds.Top)
+                        wf = e.Graphics.MeasureString(" " & CanonicalType, Me.FontN)
+                        wd = e.Graphics.MeasureString("(" & StoredType & ")", Me.FontI)
+                        e.Graphics.DrawString(" " & CanonicalType, Me.FontN, New System.Drawing.SolidBrush(e.ForeColor), wi.Width, e.Bounds.Top)
+                        e.Graphics.DrawString("(" & StoredType & ")", Me.FontI, New System.Drawing.SolidBrush(e.ForeColor), wi.Width + wf.Width, e.Bounds.Top)
                     End If
 
                     e.DrawFocusRectangle()

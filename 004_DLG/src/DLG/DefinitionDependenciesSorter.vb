@@ -37,14 +37,14 @@ Public Module DefinitionDependenciesSorter
         Next
 
         ' The seeds sit at the front and are removed by this count before returning.
-        Dim subResolvedAdd As Integer = resolved.Count
+        Dim SeedCount As Integer = resolved.Count
 
         For Each f In def.DefinitionNames
             ResolveDependencies(f)
         Next
 
         Dim i As Int32
-        For i = 0 To subResolvedAdd - 1
+        For i = 0 To SeedCount - 1
             resolved.RemoveAt(0)
         Next
         Return resolved

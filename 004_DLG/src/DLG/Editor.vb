@@ -530,28 +530,28 @@ Public Class Editor : Implements IContainer
 
     Private Sub FormatMenu_Update(ByVal sender As Crownwood.DotNetMagic.Menus.MenuCommand) Handles FormatMenu.PopupStart
         Dim objs() As Base.Object = FormattableObjects()
-        Dim ia As Boolean = Not (objs Is Nothing)
-        ' mayHaveChildren is true only when two or more objects are selected. The commands that
+        Dim HasSelection As Boolean = Not (objs Is Nothing)
+        ' HasSeveral is true only when two or more objects are selected. The commands that
         ' compare objects need that many.
-        Dim mayHaveChildren As Boolean = (ia AndAlso objs.Length > 1)
+        Dim HasSeveral As Boolean = (HasSelection AndAlso objs.Length > 1)
         Dim RealObj As Base.Object
         Dim isFirst As Boolean = False
         Dim MyCol As Crownwood.DotNetMagic.Menus.MenuCommandCollection = sender.MenuCommands
-        Dim CSMC As Boolean = ia
+        Dim SameParent As Boolean = HasSelection
         Dim Parent As Windows.Forms.Control = Nothing
 
         ' Check if some objects is a FirstComponent
-        If ia Then
+        If HasSelection Then
             For Each RealObj In objs
                 If RealObj.Properties.IsFirstComponent Then isFirst = True
                 ' Check if all components are in the same parent
                 If Parent Is Nothing Then
                     Parent = RealObj.Properties.Parent
                 ElseIf Parent IsNot RealObj.Properties.Parent Then
-                    ' CSMC turns false as soon as two selected objects have different parents.
+                    ' SameParent turns false as soon as two selected objects have different parents.
                     ' Aligning, spacing and centring then stay disabled, because they compare
                     ' positions within one parent.
-                    CSMC = False
+                    SameParent = False
                 End If
             Next
         End If
@@ -562,30 +562,30 @@ Public Class Editor : Implements IContainer
         ' Options, 2 Align, 3 Size, 5 and 6 spacing, 8 Center, 10 Order. Reordering that menu
         ' breaks these lookups.
         For Each mi In MyCol(2).MenuCommands          ' Align
-            mi.Enabled = mayHaveChildren And CSMC
+            mi.Enabled = HasSeveral And SameParent
         Next
         ' Align to Grid (index 8, counting separators) works on a single object, so it overrides
         ' the loop above.
-        MyCol(2).MenuCommands(8).Enabled = ia And Not isFirst        ' Align to grid
+        MyCol(2).MenuCommands(8).Enabled = HasSelection And Not isFirst        ' Align to grid
 
         For Each mi In MyCol(3).MenuCommands          ' Size
-            mi.Enabled = mayHaveChildren
+            mi.Enabled = HasSeveral
         Next
         ' Size to Grid is index 4 in the size submenu and needs just one selected object.
-        MyCol(3).MenuCommands(4).Enabled = ia        ' Size to grid
+        MyCol(3).MenuCommands(4).Enabled = HasSelection        ' Size to grid
 
 
         For Each mi In MyCol(5).MenuCommands          ' HSpacing
-            mi.Enabled = mayHaveChildren And CSMC
+            mi.Enabled = HasSeveral And SameParent
         Next
         For Each mi In MyCol(6).MenuCommands          ' VSpacing
-            mi.Enabled = mayHaveChildren And CSMC
+            mi.Enabled = HasSeveral And SameParent
         Next
         For Each mi In MyCol(8).MenuCommands          ' Center
-            mi.Enabled = ia And CSMC And Not isFirst
+            mi.Enabled = HasSelection And SameParent And Not isFirst
         Next
         For Each mi In MyCol(10).MenuCommands          ' Order
-            mi.Enabled = ia And Not isFirst
+            mi.Enabled = HasSelection And Not isFirst
         Next
 
         ' Options+Dialogs
@@ -750,8 +750,8 @@ Public Class Editor : Implements IContainer
 #Region " Base.Object Comparer "
     Private Class PositionComparer : Implements IComparer
         Private _Vertical As Boolean
-        Public Sub New(ByVal Pos As Boolean)
-            _Vertical = Pos
+        Public Sub New(ByVal Vertical As Boolean)
+            _Vertical = Vertical
         End Sub
         ''' <summary>
         ''' Objects are sorted by the Top or Left in their properties. Array.Sort is not stable, so
@@ -1159,7 +1159,7 @@ Public Class Editor : Implements IContainer
                 IsCopying = False
 
             Case Tool.Action.PasteObj
-                Dim st As New ArrayList
+                Dim Pasted As New ArrayList
                 Dim Def As Definition
                 Dim obj, sel As Base.Object
                 For Each Def In Tool.InternalClipboard
@@ -1183,11 +1183,11 @@ Public Class Editor : Implements IContainer
                     If obj.CanBeContainer Then AddRecursive(obj)
                     obj.Properties.BaseControl.Visible = True
 
-                    st.Add(obj)
+                    Pasted.Add(obj)
                 Next
 
                 Evvono.Windows.Forms.ResizeHandles.DeselectAll()
-                For Each sel In st
+                For Each sel In Pasted
                     Evvono.Windows.Forms.ResizeHandles.SelectObject(sel, True)
                 Next
 

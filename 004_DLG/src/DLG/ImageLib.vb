@@ -6,7 +6,7 @@ Friend Module ImageLib
     ''' stretched along one axis and the centre stretched both ways. The grid and the dotted frame
     ''' are drawn on top.
     ''' </summary>
-    Public Sub PaintBorderResizedImage(ByVal g As Graphics, ByVal e As Evvono.Windows.Forms.BorderEdges, ByVal i As Bitmap, ByVal r As Size, ByVal u As Evvono.Drawing.UIColor)
+    Public Sub PaintBorderResizedImage(ByVal g As Graphics, ByVal Edges As Evvono.Windows.Forms.BorderEdges, ByVal Img As Bitmap, ByVal r As Size, ByVal u As Evvono.Drawing.UIColor)
         Dim UIC As Evvono.Drawing.UIColor
         Dim myBorder As Rectangle
         UIC = u.CloneValue
@@ -16,38 +16,38 @@ Friend Module ImageLib
         End If
         ' FromLTRB is only used here to hold the four border widths, so Right and Bottom read back
         ' BorderRight and BorderBottom as widths, not coordinates.
-        myBorder = Rectangle.FromLTRB(e.BorderLeft, e.BorderTop, e.BorderRight, e.BorderBottom)
+        myBorder = Rectangle.FromLTRB(Edges.BorderLeft, Edges.BorderTop, Edges.BorderRight, Edges.BorderBottom)
         ' This is the target area between the borders. For r = 100x50 with all borders 4, it is
         ' (4,4)-(96,46), which is 92x42.
         Dim Inner As Rectangle = Rectangle.FromLTRB(myBorder.Left, myBorder.Top, r.Width - myBorder.Right, r.Height - myBorder.Bottom)
 
         Dim ImageInner As Rectangle
-        If Not i Is Nothing Then
+        If Not Img Is Nothing Then
             ' This is the same area in the source image. A 16x16 image with borders 4 gives
             ' (4,4)-(12,12), which is 8x8.
-            ImageInner = Rectangle.FromLTRB(myBorder.Left, myBorder.Top, i.Width - myBorder.Right, i.Height - myBorder.Bottom)
+            ImageInner = Rectangle.FromLTRB(myBorder.Left, myBorder.Top, Img.Width - myBorder.Right, Img.Height - myBorder.Bottom)
         End If
 
         ' The whole clip is filled first, so the colour shows through any transparent pixels in
         ' the image.
         g.FillRegion(New SolidBrush(UIC.RGBColor), g.Clip)
 
-        If Not i Is Nothing Then
+        If Not Img Is Nothing Then
             ' Corners are copied one to one and are never scaled.
-            g.DrawImage(i, New Rectangle(0, 0, myBorder.Left, myBorder.Top), 0, 0, myBorder.Left, myBorder.Top, GraphicsUnit.Pixel)
-            g.DrawImage(i, New Rectangle(Inner.Right, 0, myBorder.Right, myBorder.Top), ImageInner.Right, 0, myBorder.Right, myBorder.Top, GraphicsUnit.Pixel)
-            g.DrawImage(i, New Rectangle(Inner.Right, Inner.Bottom, myBorder.Right, myBorder.Bottom), ImageInner.Right, ImageInner.Bottom, myBorder.Right, myBorder.Bottom, GraphicsUnit.Pixel)
-            g.DrawImage(i, New Rectangle(0, Inner.Bottom, myBorder.Left, myBorder.Bottom), 0, ImageInner.Bottom, myBorder.Left, myBorder.Bottom, GraphicsUnit.Pixel)
+            g.DrawImage(Img, New Rectangle(0, 0, myBorder.Left, myBorder.Top), 0, 0, myBorder.Left, myBorder.Top, GraphicsUnit.Pixel)
+            g.DrawImage(Img, New Rectangle(Inner.Right, 0, myBorder.Right, myBorder.Top), ImageInner.Right, 0, myBorder.Right, myBorder.Top, GraphicsUnit.Pixel)
+            g.DrawImage(Img, New Rectangle(Inner.Right, Inner.Bottom, myBorder.Right, myBorder.Bottom), ImageInner.Right, ImageInner.Bottom, myBorder.Right, myBorder.Bottom, GraphicsUnit.Pixel)
+            g.DrawImage(Img, New Rectangle(0, Inner.Bottom, myBorder.Left, myBorder.Bottom), 0, ImageInner.Bottom, myBorder.Left, myBorder.Bottom, GraphicsUnit.Pixel)
 
             ' Top and bottom edges stretch only horizontally, to the width of the inner area.
-            g.DrawImage(i, New Rectangle(Inner.Left, 0, Inner.Width, myBorder.Top), ImageInner.Left, 0, ImageInner.Width - 1, myBorder.Top, GraphicsUnit.Pixel)
-            g.DrawImage(i, New Rectangle(Inner.Left, Inner.Bottom, Inner.Width, myBorder.Bottom), ImageInner.Left, ImageInner.Bottom, ImageInner.Width - 1, myBorder.Bottom, GraphicsUnit.Pixel)
+            g.DrawImage(Img, New Rectangle(Inner.Left, 0, Inner.Width, myBorder.Top), ImageInner.Left, 0, ImageInner.Width - 1, myBorder.Top, GraphicsUnit.Pixel)
+            g.DrawImage(Img, New Rectangle(Inner.Left, Inner.Bottom, Inner.Width, myBorder.Bottom), ImageInner.Left, ImageInner.Bottom, ImageInner.Width - 1, myBorder.Bottom, GraphicsUnit.Pixel)
 
             ' Left and right edges stretch only vertically.
-            g.DrawImage(i, New Rectangle(0, Inner.Top, myBorder.Left, Inner.Height), 0, ImageInner.Top, myBorder.Left, ImageInner.Height - 1, GraphicsUnit.Pixel)
-            g.DrawImage(i, New Rectangle(Inner.Right, Inner.Top, myBorder.Right, Inner.Height), ImageInner.Right, Inner.Top, myBorder.Right, ImageInner.Height - 1, GraphicsUnit.Pixel)
+            g.DrawImage(Img, New Rectangle(0, Inner.Top, myBorder.Left, Inner.Height), 0, ImageInner.Top, myBorder.Left, ImageInner.Height - 1, GraphicsUnit.Pixel)
+            g.DrawImage(Img, New Rectangle(Inner.Right, Inner.Top, myBorder.Right, Inner.Height), ImageInner.Right, Inner.Top, myBorder.Right, ImageInner.Height - 1, GraphicsUnit.Pixel)
 
-            g.DrawImage(i, Inner, ImageInner.Left, ImageInner.Top, ImageInner.Width - 1, ImageInner.Height - 1, GraphicsUnit.Pixel)
+            g.DrawImage(Img, Inner, ImageInner.Left, ImageInner.Top, ImageInner.Width - 1, ImageInner.Height - 1, GraphicsUnit.Pixel)
         End If
 
         If GlobalOptions.DrawGrid Then

@@ -173,7 +173,7 @@ Public Class Instancer
     ''' </summary>
     Public Shared Function GetNew(ByVal SubInstanceName As String) As Base.Object
         Dim Obj As Base.Object
-        Dim OriginalClassName As String
+        Dim NewName As String
 
         ' look for definition type
         Dim BaseType As Evvono.ComponentModel.BaseTypes.eBaseTypes = Evvono.ComponentModel.BaseTypes.String2BaseType(SubInstanceName)
@@ -183,20 +183,20 @@ Public Class Instancer
         If ReflectionType Is Nothing Then Return Nothing
 
         ' instance the basic object
-        OriginalClassName = SubInstanceName
+        NewName = SubInstanceName
         ' For a default-type name, the generated name starts from the .NET class name instead of
         ' the requested name.
         If SubInstanceName = Evvono.ComponentModel.BaseTypes.DefaultTypeStr(BaseType) Then
             SubInstanceName = Evvono.ComponentModel.BaseTypes.BaseType2String(BaseType) 'this replaces the "Control" or "HTML" names with actual base names
-            OriginalClassName = ReflectionType.Name
+            NewName = ReflectionType.Name
         End If
         ' The reflected type must expose a public constructor taking one String.
         Obj = DirectCast(ReflectionType.GetConstructor(New Type() {GetType(String)}).Invoke(New Object() {SubInstanceName}), Base.Object)
         ' Numbering starts at 1. For example, if "Panel1" is already a definition name, UniqueName
         ' turns it into "Panel2".
-        OriginalClassName = OriginalClassName & "1"
-        UniqueName(OriginalClassName, Defs.DefinitionNames)
-        CType(Obj, Control).Name = OriginalClassName
+        NewName = NewName & "1"
+        UniqueName(NewName, Defs.DefinitionNames)
+        CType(Obj, Control).Name = NewName
         Return Obj
     End Function
 
@@ -247,10 +247,10 @@ Public Class Instancer
                 If String.Compare(Child.Name, "OBJECT", True) = 0 Then
                     ' An OBJECT that fails to parse throws out of ReadXML and stops the load.
                     ' Definitions added before it stay in Defs.
-                    Dim [Lib] As New Definition(Child)
+                    Dim Def As New Definition(Child)
                     ' An OBJECT without BASE is parsed but not registered.
-                    If [Lib].TopLevel Then
-                        Defs.Add([Lib])
+                    If Def.TopLevel Then
+                        Defs.Add(Def)
                     End If
                 ElseIf String.Compare(Child.Name, "WORKSPACE", True) = 0 Then
                     Try
@@ -370,11 +370,11 @@ Public Class Instancer
         ' work out dependencies and rearrange them so it's safe
         ' to save the defs in order of appareance with no
         ' possiblity of refering an undefined definition
-        Dim tmp As Collections.Specialized.StringCollection = DefinitionDependenciesSorter.GetSortedDefs(Defs)
+        Dim SortedNames As Collections.Specialized.StringCollection = DefinitionDependenciesSorter.GetSortedDefs(Defs)
 
         ' save the defs and thats it!
         Dim def As String
-        For Each def In tmp
+        For Each def In SortedNames
             WriteObject(XMLWriter, Defs(def))
         Next def
 
@@ -421,14 +421,14 @@ Public Class Instancer
         Dim ControlName As New ArrayList
         Dim ParentControl As System.Windows.Forms.Control
         For Each ParentControl In ParentControls
-            Dim control2 As Object = ParentControl
+            Dim ChildObject As Object = ParentControl
             'dodge resize handle container in ControlContainer
-            If TypeOf control2 Is Evvono.Windows.Forms.ResizeHandles Then
-                control2 = DirectCast(control2, Evvono.Windows.Forms.ResizeHandles).CurrentAnchoredObject
+            If TypeOf ChildObject Is Evvono.Windows.Forms.ResizeHandles Then
+                ChildObject = DirectCast(ChildObject, Evvono.Windows.Forms.ResizeHandles).CurrentAnchoredObject
             End If
 
-            If Not (control2 Is ThisObjectDoesntCount) Then
-                ControlName.Add(DirectCast(control2, DLG.Base.Object).Properties.Name)
+            If Not (ChildObject Is ThisObjectDoesntCount) Then
+                ControlName.Add(DirectCast(ChildObject, DLG.Base.Object).Properties.Name)
             End If
         Next ParentControl
         Return ControlName.ToArray()

@@ -205,9 +205,9 @@ Done_DialogsFile:
                     Me._Editors.Remove(Me._Editors.Item(Node.Text))
                 End Try
             End If
-            Dim y As Editor = Me.CreateNewEditor
-            y.LoadType(Node.Text)
-            InvokeNewEditorCreated(y)
+            Dim NewEditor As Editor = Me.CreateNewEditor
+            NewEditor.LoadType(Node.Text)
+            InvokeNewEditorCreated(NewEditor)
         End Sub
 
         Private Sub OnNodeKeyDown( _
@@ -236,9 +236,9 @@ Done_DialogsFile:
                     ' is cleared and the tree node removed.
                     Instancer.Defs.Remove(node.Text)
 
-                    Dim tmp As Editor = Me._Editors.Item(node.Text)
-                    If Not tmp Is Nothing Then
-                        InvokeRequireEditorClose(tmp)
+                    Dim OpenEditor As Editor = Me._Editors.Item(node.Text)
+                    If Not OpenEditor Is Nothing Then
+                        InvokeRequireEditorClose(OpenEditor)
                     End If
                     PropGrid.SelectedObject = Nothing
                     node.Remove()

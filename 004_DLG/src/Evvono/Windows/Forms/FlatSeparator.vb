@@ -34,7 +34,7 @@ Namespace Evvono.Windows.Forms
             End Get
         End Property
 
-        Private Sub FlatButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+        Private Sub FlatSeparator_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
             e.Graphics.FillRectangle(New SolidBrush(SystemColors.Control), ClientRectangle)
             ' At the default height of 6 the 2-pixel line is centred at y = 3 (6 \ 2).
             e.Graphics.DrawLine(New Pen(SystemColors.ControlDark, 2), 0, Height \ 2, Width, Height \ 2)

@@ -165,26 +165,26 @@ Public Class ResizeHandles
 			' released with IntPtr.Zero.
 			Win32.API.User.LockWindowUpdate(Tool.CurrentEditor.Handle)
 
-			Dim newparent As Control = in_ObjectToSelect
+			Dim anchoredcontrol As Control = in_ObjectToSelect
 			' The frame is a sibling of the control, just behind it: its ring shows around the
 			' control and clicks on the control reach it, which the window region alone does not
 			' give on Mono.
-			newanchor.Parent = newparent.Parent
-			newanchor.Parent.Controls.SetChildIndex(newanchor, newanchor.Parent.Controls.GetChildIndex(newparent) + 1)
+			newanchor.Parent = anchoredcontrol.Parent
+			newanchor.Parent.Controls.SetChildIndex(newanchor, newanchor.Parent.Controls.GetChildIndex(anchoredcontrol) + 1)
 			in_ObjectToSelect.Properties._CurrentPropertyView = Tool.PropGrid
 			in_ObjectToSelect.Properties._ResizeHandles = newanchor
 			' The frame is the control's bounds grown by Border on every side. A control at
 			' (20,30) sized 100x40 gives a frame at (13,23) sized 114x54.
-			newanchor.Bounds = New System.Drawing.Rectangle(newparent.Left - ResizeHandles.Border, _
-				newparent.Top - ResizeHandles.Border, _
-				newparent.Width + (2 * ResizeHandles.Border), _
-				newparent.Height + (2 * ResizeHandles.Border))
+			newanchor.Bounds = New System.Drawing.Rectangle(anchoredcontrol.Left - ResizeHandles.Border, _
+				anchoredcontrol.Top - ResizeHandles.Border, _
+				anchoredcontrol.Width + (2 * ResizeHandles.Border), _
+				anchoredcontrol.Height + (2 * ResizeHandles.Border))
 			newanchor.Visible = True
-			newparent.Focus()
-			If newparent.TopLevelControl IsNot Nothing Then newparent.TopLevelControl.Focus()
+			anchoredcontrol.Focus()
+			If anchoredcontrol.TopLevelControl IsNot Nothing Then anchoredcontrol.TopLevelControl.Focus()
 			Tool.CurrentEditor.SelectedObjectsChanged()
 
-			newparent = Nothing
+			anchoredcontrol = Nothing
 
 			Win32.API.User.LockWindowUpdate(IntPtr.Zero)
 		End If
