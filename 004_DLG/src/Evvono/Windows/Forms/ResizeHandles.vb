@@ -165,26 +165,26 @@ Public Class ResizeHandles
 			' released with IntPtr.Zero.
 			Win32.API.User.LockWindowUpdate(Tool.CurrentEditor.Handle)
 
-			Dim newparent As Control = in_ObjectToSelect
+			Dim anchoredcontrol As Control = in_ObjectToSelect
 			' The frame is a sibling of the control, just behind it: its ring shows around the
 			' control and clicks on the control reach it, which the window region alone does not
 			' give on Mono.
-			newanchor.Parent = newparent.Parent
-			newanchor.Parent.Controls.SetChildIndex(newanchor, newanchor.Parent.Controls.GetChildIndex(newparent) + 1)
+			newanchor.Parent = anchoredcontrol.Parent
+			newanchor.Parent.Controls.SetChildIndex(newanchor, newanchor.Parent.Controls.GetChildIndex(anchoredcontrol) + 1)
 			in_ObjectToSelect.Properties._CurrentPropertyView = Tool.PropGrid
 			in_ObjectToSelect.Properties._ResizeHandles = newanchor
 			' The frame is the control's bounds grown by Border on every side. A control at
 			' (20,30) sized 100x40 gives a frame at (13,23) sized 114x54.
-			newanchor.Bounds = New System.Drawing.Rectangle(newparent.Left - ResizeHandles.Border, _
-				newparent.Top - ResizeHandles.Border, _
-				newparent.Width + (2 * ResizeHandles.Border), _
-				newparent.Height + (2 * ResizeHandles.Border))
+			newanchor.Bounds = New System.Drawing.Rectangle(anchoredcontrol.Left - ResizeHandles.Border, _
+				anchoredcontrol.Top - ResizeHandles.Border, _
+				anchoredcontrol.Width + (2 * ResizeHandles.Border), _
+				anchoredcontrol.Height + (2 * ResizeHandles.Border))
 			newanchor.Visible = True
-			newparent.Focus()
-			If newparent.TopLevelControl IsNot Nothing Then newparent.TopLevelControl.Focus()
+			anchoredcontrol.Focus()
+			If anchoredcontrol.TopLevelControl IsNot Nothing Then anchoredcontrol.TopLevelControl.Focus()
 			Tool.CurrentEditor.SelectedObjectsChanged()
 
-			newparent = Nothing
+			anchoredcontrol = Nothing
 
 			Win32.API.User.LockWindowUpdate(IntPtr.Zero)
 		End If
@@ -257,13 +257,12 @@ Public Class ResizeHandles
 
 	Public Sub StartMoving()
 		' Box selection starts only on objects that can contain others.
-		StartCapture(15, Cursors.SizeAll, _SelectedObject.CanBeContainer)
+		StartCapture(AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right, Cursors.SizeAll, _SelectedObject.CanBeContainer)
 	End Sub
 	Protected Sub StartCapture(ByVal in_MovePoint As AnchorStyles, Optional ByVal in_Cursor As Cursor = Nothing, Optional ByVal in_DoBoxSelection As Boolean = False)
 		_InBoxSelection = in_DoBoxSelection
-		' 15 is Top, Bottom, Left and Right combined, which means the whole frame moves instead of
-		' one edge being resized.
-		If in_MovePoint = 15 Then
+		' All four edges together mean the whole frame moves instead of one edge being resized.
+		If in_MovePoint = (AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right) Then
 			If Not _InBoxSelection Then
 				For Each ah As ResizeHandles In _AllResizeHandles
 					' One immovable frame under the same parent blocks moving the whole group.
@@ -324,7 +323,7 @@ Public Class ResizeHandles
 	End Sub
 	Protected Sub DragHandleMouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DragHandleT.MouseDown, DragHandleB.MouseDown, DragHandleR.MouseDown, DragHandleL.MouseDown
 		If e.Button = MouseButtons.Left Then
-			StartCapture(15, Cursors.SizeAll)
+			StartCapture(AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right, Cursors.SizeAll)
 		End If
 	End Sub
 	Protected Sub Anchors_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
@@ -473,9 +472,8 @@ Public Class ResizeHandles
 				End If
 			Next
 			If col.Count > 0 Then
-				' &H20000 is Keys.Control. Without Ctrl, box selection replaces the current
-				' selection; with Ctrl, it adds to it.
-				If (Control.ModifierKeys And &H20000) <> &H20000 Then DeselectAll()
+				' Without Ctrl, box selection replaces the current selection; with Ctrl, it adds to it.
+				If (Control.ModifierKeys And Keys.Control) <> Keys.Control Then DeselectAll()
 				For Each ctrl As Control In col
 					SelectObject(ctrl, True)
 				Next
@@ -652,12 +650,12 @@ Public Class ResizeHandles
 	''' </summary>
 	Public Overrides Function PreProcessMessage(ByRef msg As Message) As Boolean
 		If msg.Msg = Win32.Msg.WM_KEYDOWN Then
-			Select Case CType(msg.WParam, IntPtr).ToInt32
+			Select Case msg.WParam.ToInt32
 				Case CInt(Keys.Left), CInt(Keys.Up), CInt(Keys.Right), CInt(Keys.Down)
 					If (Control.ModifierKeys And Keys.Control) = Keys.Control Then
 						' WParam holds the virtual-key code, which equals the Keys value for the
 						' arrows.
-						KeyMove(CType(msg.WParam, IntPtr).ToInt32, (System.Windows.Forms.Control.ModifierKeys And Keys.Alt) = Keys.Alt, (Control.ModifierKeys And Keys.Shift) = Keys.Shift)
+						KeyMove(msg.WParam.ToInt32, (System.Windows.Forms.Control.ModifierKeys And Keys.Alt) = Keys.Alt, (Control.ModifierKeys And Keys.Shift) = Keys.Shift)
 					End If
 			End Select
 		End If
