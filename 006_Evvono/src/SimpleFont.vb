@@ -29,17 +29,17 @@ Public Class SimpleFont
     ''' Example: a 12 pt font at 96 DPI measures 4/3 taller in pixels, so the size is 16.
     ''' </summary>
     Public Sub New(ByVal f As System.Drawing.Font)
-        Dim ctrl As New System.Windows.Forms.Control, gr As System.Drawing.Graphics, L, size1 As Single
+        Dim ctrl As New System.Windows.Forms.Control, gr As System.Drawing.Graphics, UnitHeight, PixelHeight As Single
         gr = ctrl.CreateGraphics()
         gr.PageUnit = f.Unit
-        L = gr.MeasureString("A", f).Height
+        UnitHeight = gr.MeasureString("A", f).Height
         gr.PageUnit = System.Drawing.GraphicsUnit.Pixel
-        size1 = gr.MeasureString("A", f).Height
+        PixelHeight = gr.MeasureString("A", f).Height
         gr.Dispose()
         ctrl.Dispose()
 
         Me._Name = f.Name
-        Me._Size = CInt(f.Size * size1 / L)
+        Me._Size = CInt(f.Size * PixelHeight / UnitHeight)
         Me._Style = f.Style
     End Sub
 
@@ -95,18 +95,18 @@ Public Class SimpleFont
     ''' at 96 DPI 16 px gives 12 pt but 15 px gives 11 pt, not 11.25.
     ''' </summary>
     Public Function ToFont() As System.Drawing.Font
-        Dim ctrl As New System.Windows.Forms.Control, gr As System.Drawing.Graphics, L, size1 As Single
+        Dim ctrl As New System.Windows.Forms.Control, gr As System.Drawing.Graphics, PixelHeight, PointHeight As Single
         Dim rf As System.Drawing.Font = New System.Drawing.Font(Me.Name, 8.25)
         gr = ctrl.CreateGraphics()
         gr.PageUnit = System.Drawing.GraphicsUnit.Pixel
-        L = gr.MeasureString("A", rf).Height
+        PixelHeight = gr.MeasureString("A", rf).Height
         gr.PageUnit = System.Drawing.GraphicsUnit.Point
-        size1 = gr.MeasureString("A", rf).Height
+        PointHeight = gr.MeasureString("A", rf).Height
         gr.Dispose()
         ctrl.Dispose()
         rf.Dispose()
 
-        Return New System.Drawing.Font(Me.Name, CInt(Me._Size * size1 / L), Me.Style, System.Drawing.GraphicsUnit.Point)
+        Return New System.Drawing.Font(Me.Name, CInt(Me._Size * PointHeight / PixelHeight), Me.Style, System.Drawing.GraphicsUnit.Point)
     End Function
 
     Public Overrides Function ToString() As String

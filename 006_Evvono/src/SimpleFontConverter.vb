@@ -59,12 +59,12 @@ Class SimpleFontConverter
        ByVal value As Object, ByVal attributes() As Attribute) As PropertyDescriptorCollection
 
         Dim collection As New PropertyDescriptorCollection(Nothing)
-        For Each property_Renamed As PropertyDescriptor In TypeDescriptor.GetProperties(GetType(SimpleFont))
-            Dim attr As BrowsableAttribute = CType(property_Renamed.Attributes(GetType(BrowsableAttribute)), BrowsableAttribute)
+        For Each descriptor As PropertyDescriptor In TypeDescriptor.GetProperties(GetType(SimpleFont))
+            Dim attr As BrowsableAttribute = CType(descriptor.Attributes(GetType(BrowsableAttribute)), BrowsableAttribute)
             ' Properties marked Browsable(False) stay hidden. The others are wrapped so that they
             ' show their display names.
             If attr Is Nothing OrElse attr.Browsable Then
-                collection.Add(New Evvono.ComponentModel.PrettyPropertyDescriptor(property_Renamed))
+                collection.Add(New Evvono.ComponentModel.PrettyPropertyDescriptor(descriptor))
             End If
         Next
         Return collection

@@ -187,9 +187,9 @@ Namespace ComponentModel.Design
             ' The runtime collection type needs a parameterless constructor. On OK a new instance
             ' is filled, so the passed collection is never modified.
             Dim ls As IList = value.GetType.GetConstructor(New Type() {}).Invoke(New Object(-1) {})
-            Dim obj As Object
-            For Each obj In MyForm.MembersList.Items
-                ls.Add(obj)
+            Dim item As Object
+            For Each item In MyForm.MembersList.Items
+                ls.Add(item)
             Next
             Return ls
         End Function

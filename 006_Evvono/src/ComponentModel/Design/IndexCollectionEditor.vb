@@ -16,13 +16,13 @@ Namespace ComponentModel.Design
         ''' at 2, which is taken, so the result is Orders_3.
         ''' </summary>
         Public Overrides Function NewItem() As Object
-            Dim cmd As String = _tableName + "_"
+            Dim prefix As String = _tableName + "_"
             Dim n As Integer = List.Count
             Dim ok As Boolean
             Do
                 ok = True
                 For Each idx As Evvono.Data.DataIndex In List()
-                    If idx.Name = cmd + n.ToString Then
+                    If idx.Name = prefix + n.ToString Then
                         ok = False
                         n += 1
                         ' The scan restarts after each increment, because an earlier item may
@@ -31,7 +31,7 @@ Namespace ComponentModel.Design
                     End If
                 Next
             Loop Until ok
-            Return New Evvono.Data.DataIndex(cmd + n.ToString)
+            Return New Evvono.Data.DataIndex(prefix + n.ToString)
         End Function
 
     End Class

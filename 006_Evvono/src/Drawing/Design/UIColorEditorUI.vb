@@ -23,14 +23,14 @@ Namespace Drawing.Design
         ''' <summary>
         ''' Skips the write when the track already holds the value.
         ''' </summary>
-        Private Sub Assign(ByRef Prop As System.Reflection.PropertyInfo, ByVal obj As ColorTrack, ByVal value As Double)
-            If CType(Prop.GetValue(obj, Nothing), Double) <> value Then
-                Prop.SetValue(obj, value, Nothing)
+        Private Sub Assign(ByRef Prop As System.Reflection.PropertyInfo, ByVal Track As ColorTrack, ByVal value As Double)
+            If CType(Prop.GetValue(Track, Nothing), Double) <> value Then
+                Prop.SetValue(Track, value, Nothing)
             End If
         End Sub
-        Private Shared Sub SetDouble(ByRef obj As Double, ByVal val As Double)
-            If obj <> val Then
-                obj = val
+        Private Shared Sub SetDouble(ByRef Target As Double, ByVal val As Double)
+            If Target <> val Then
+                Target = val
             End If
         End Sub
 
@@ -109,7 +109,7 @@ Namespace Drawing.Design
         Private Sub CTRGB_ValueChanged(ByVal sender As ColorTrack, ByVal value As Double) Handles CTBlue.ValueChanged, CTGreen.ValueChanged, CTRed.ValueChanged
             ' Looks up the track property named by the component, e.g. Red gives ColorTrack.Red.
             ' All three tracks then hold the same red, green and blue.
-            Dim Prop As System.Reflection.PropertyInfo = GetType(ColorTrack).GetProperty(sender.ColorComponent.ToString), obj As TextBox
+            Dim Prop As System.Reflection.PropertyInfo = GetType(ColorTrack).GetProperty(sender.ColorComponent.ToString), ValueBox As TextBox
             Assign(Prop, CTRed, value)
             Assign(Prop, CTGreen, value)
             Assign(Prop, CTBlue, value)
@@ -122,18 +122,18 @@ Namespace Drawing.Design
 
             Select Case sender.ColorComponent
                 Case ColorGradient.eColorComponent.Blue
-                    obj = BlueValue
+                    ValueBox = BlueValue
                 Case ColorGradient.eColorComponent.Red
-                    obj = RedValue
+                    ValueBox = RedValue
                 Case ColorGradient.eColorComponent.Green
-                    obj = GreenValue
+                    ValueBox = GreenValue
                 Case Else
                     Exit Sub
             End Select
             ' Scales 0..1 to 0..255 with CInt's banker's rounding, e.g. 0.5 gives 127.5, which
             ' shows as 128.
-            obj.Text = CInt(value * 255).ToString
-            obj.Refresh()
+            ValueBox.Text = CInt(value * 255).ToString
+            ValueBox.Refresh()
         End Sub
 
         Private Sub CTHSB_ValueChanged(ByVal sender As ColorTrack, ByVal value As Double) Handles CTBright.ValueChanged, CTSat.ValueChanged, CTHue.ValueChanged
@@ -166,17 +166,17 @@ Namespace Drawing.Design
         ''' conversion, which cannot hold less than 0 or more than 255.
         ''' </summary>
         Private Sub TxRGB_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles BlueValue.Leave, RedValue.Leave, GreenValue.Leave
-            Dim obj As TextBox = sender
-            If Val(obj.Text) > 255 Then
-                obj.Text() = "255"
+            Dim Box As TextBox = sender
+            If Val(Box.Text) > 255 Then
+                Box.Text() = "255"
             End If
-            If Val(obj.Text) < 0 Then obj.Text() = "0"
+            If Val(Box.Text) < 0 Then Box.Text() = "0"
 
-            Dim value As Byte = Val(obj.Text)
+            Dim value As Byte = Val(Box.Text)
 
             ' The component comes from the control name, e.g. RedValue gives Red. Renaming a box
             ' breaks the lookup.
-            Dim Component As String = obj.Name.Substring(0, obj.Name.IndexOf("Value"))
+            Dim Component As String = Box.Name.Substring(0, Box.Name.IndexOf("Value"))
 
             Dim ColorObj As ColorTrack
             Select Case Component
@@ -199,9 +199,9 @@ Namespace Drawing.Design
         End Sub
 
         Private Sub TxHSB_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles BrightValue.Leave, HueValue.Leave, SatValue.Leave
-            Dim obj As TextBox = sender
+            Dim Box As TextBox = sender
             ' Name prefixes are Hue, Sat and Bright, matched below.
-            Dim Component As String = obj.Name.Substring(0, obj.Name.IndexOf("Value"))
+            Dim Component As String = Box.Name.Substring(0, Box.Name.IndexOf("Value"))
 
             Dim value As Integer
             Dim Range As Double
@@ -210,21 +210,21 @@ Namespace Drawing.Design
                 Case "Hue"
                     ColorObj = Me.CTHue
                     Range = 360
-                    If Val(obj.Text) > 360 Then obj.Text() = "360"
+                    If Val(Box.Text) > 360 Then Box.Text() = "360"
                 Case "Sat"
                     ColorObj = Me.CTSat
                     Range = 240
-                    If Val(obj.Text) > 240 Then obj.Text() = "240"
+                    If Val(Box.Text) > 240 Then Box.Text() = "240"
                 Case "Bright"
                     ColorObj = Me.CTBright
                     Range = 240
-                    If Val(obj.Text) > 240 Then obj.Text() = "240"
+                    If Val(Box.Text) > 240 Then Box.Text() = "240"
                 Case Else
                     Exit Sub
             End Select
-            If Val(obj.Text) < 0 Then obj.Text() = "0"
+            If Val(Box.Text) < 0 Then Box.Text() = "0"
 
-            value = Val(obj.Text())
+            value = Val(Box.Text())
 
             If CInt(ColorObj.Value * Range) <> value Then
                 ColorObj.Value = value / Range
@@ -232,27 +232,27 @@ Namespace Drawing.Design
 
         End Sub
         Private Sub TxCOL_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
-            Dim obj As TextBox = sender
-            If Val(obj.Text) > 255 Then
-                obj.Text() = "255"
+            Dim Box As TextBox = sender
+            If Val(Box.Text) > 255 Then
+                Box.Text() = "255"
             End If
 
-            Dim Component As String = obj.Name.Substring(0, obj.Name.IndexOf("Value"))
+            Dim Component As String = Box.Name.Substring(0, Box.Name.IndexOf("Value"))
 
             Dim value As Byte
             Dim ColorObj As ColorTrack
             Select Case Component
                 Case "Hue"
                     ColorObj = Me.CTHue
-                    If Val(obj.Text) > 360 Then obj.Text() = "360"
+                    If Val(Box.Text) > 360 Then Box.Text() = "360"
                 Case "Sat"
                     ColorObj = Me.CTSat
-                    If Val(obj.Text) > 240 Then obj.Text() = "240"
+                    If Val(Box.Text) > 240 Then Box.Text() = "240"
                 Case Else
                     Exit Sub
             End Select
 
-            value = Val(obj.Text())
+            value = Val(Box.Text())
 
             If Int(ColorObj.Value * 255) <> value Then
                 ColorObj.Value = value / 255
