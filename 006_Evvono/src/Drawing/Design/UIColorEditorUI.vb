@@ -165,7 +165,7 @@ Namespace Drawing.Design
         ''' Runs when the box loses focus, not per keystroke. The clamp must come before the Byte
         ''' conversion, which cannot hold less than 0 or more than 255.
         ''' </summary>
-        Private Sub TxRGB_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles BlueValue.Leave, RedValue.Leave, GreenValue.Leave
+        Private Sub TxRGB_Leave(ByVal sender As Object, ByVal e As EventArgs) Handles BlueValue.Leave, RedValue.Leave, GreenValue.Leave
             Dim Box As TextBox = sender
             If Val(Box.Text) > 255 Then
                 Box.Text() = "255"
@@ -198,7 +198,7 @@ Namespace Drawing.Design
 
         End Sub
 
-        Private Sub TxHSB_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles BrightValue.Leave, HueValue.Leave, SatValue.Leave
+        Private Sub TxHSB_Leave(ByVal sender As Object, ByVal e As EventArgs) Handles BrightValue.Leave, HueValue.Leave, SatValue.Leave
             Dim Box As TextBox = sender
             ' Name prefixes are Hue, Sat and Bright, matched below.
             Dim Component As String = Box.Name.Substring(0, Box.Name.IndexOf("Value"))
