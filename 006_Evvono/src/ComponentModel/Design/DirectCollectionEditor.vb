@@ -144,7 +144,7 @@ Namespace ComponentModel.Design
                 e.Graphics.DrawString(MembersList.Items.Item(e.Index).ToString, e.Font, _
                                         New sd.SolidBrush(e.ForeColor), _
                                         New sd.RectangleF(w + 3, e.Bounds.Top, e.Bounds.Width - w - 3, e.Bounds.Height), sf)
-                If (CInt(e.State) And 16) = 16 Then
+                If (e.State And DrawItemState.Focus) = DrawItemState.Focus Then
                     ControlPaint.DrawFocusRectangle(e.Graphics, New sd.Rectangle(w, e.Bounds.Top, e.Bounds.Width - w, e.Bounds.Height))
                 End If
             End If

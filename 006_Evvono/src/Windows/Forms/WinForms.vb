@@ -247,8 +247,8 @@ Public Class ToolCommand
             pushed)
 
         'The arrow is always visible - even when hot-tracked
-        If state = CType(1, Crownwood.DotNetMagic.Controls.Command.State) Then
-            state = CType(2, Crownwood.DotNetMagic.Controls.Command.State)
+        If state = Crownwood.DotNetMagic.Controls.Command.State.HotTrack Then
+            state = Crownwood.DotNetMagic.Controls.Command.State.Pressed
         End If
 
         'Text and tool image
