@@ -44,10 +44,9 @@ Public Class CSVConverter
           ElseIf TypeName = GetType(Date).Name Then
             Line.Append(CType(o, Date).ToString("yyyy-MM-dd HH:mm:ss"))
           Else
-            Dim str As String = o.ToString()
             ' Any comma in a number, such as a decimal comma, becomes a dot so it cannot be read
             ' as a field separator: 3,5 is written 3.5.
-            Line.Append(str.Replace(","c, "."c))
+            Line.Append(o.ToString().Replace(","c, "."c))
           End If
         Next
 

@@ -51,7 +51,7 @@ Namespace Drawing
         Public Event ColorChanged(ByVal sender As UIColor)
 
         Private Shared Function Err(ByVal ValueType As eValueType) As ArgumentException
-            Return New ArgumentException("Can't specify " & CType(ValueType, System.Enum).ToString & " value on this type of color")
+            Return New ArgumentException("Can't specify " & ValueType.ToString & " value on this type of color")
         End Function
 
         ''' <summary>
@@ -422,7 +422,7 @@ Namespace Drawing
                     Case eColorType.HSB
                         ' Color.GetHue gives degrees. GetSaturation and GetBrightness are HSL
                         ' fractions from 0 to 1, matching this model.
-                        Me.Hue = CSng(Value.GetHue / 360)
+                        Me.Hue = Value.GetHue / 360
                         Me.Saturation = Value.GetSaturation
                         Me.Brightness = Value.GetBrightness
                     Case eColorType.RGB

@@ -153,14 +153,13 @@ Namespace Windows.Forms
 				c = Evvono.Drawing.UIColor.FromHSB(Hue, Saturation, Brightness)
 			End If
 
-			Dim ctmp = DirectCast(c, Object)
 			' The property is looked up by the enum member's name, so each member name must match
 			' a UIColor property exactly. Without a match, p is Nothing.
 			Dim p As PropertyInfo = GetType(Evvono.Drawing.UIColor).GetProperty(ColorComponent.ToString)
 			' The loop is inclusive, so column i gets i / w. With w = 200, column 100 gets 0.5 and
 			' column 200 gets 1.0.
 			For i As Integer = 0 To w
-				p.SetValue(ctmp, i / w, Nothing)
+				p.SetValue(c, i / w, Nothing)
 
 				e.Graphics.DrawLine(New Pen(c.RGBColor), i, 0, i, h)
 			Next
