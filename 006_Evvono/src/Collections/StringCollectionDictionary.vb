@@ -15,11 +15,11 @@ Public Class StringCollectionDictionary
     ''' in place.
     ''' </summary>
     Public Function Add(ByVal Key As String) As IntegerKeyedStringCollection
-        Dim TmpCol As IntegerKeyedStringCollection
+        Dim Col As IntegerKeyedStringCollection
 
-        TmpCol = New IntegerKeyedStringCollection
-        MyBase.Dictionary.Add(Key.ToLower, TmpCol)
-        Return TmpCol
+        Col = New IntegerKeyedStringCollection
+        MyBase.Dictionary.Add(Key.ToLower, Col)
+        Return Col
     End Function
 
     Public Sub Remove(ByVal Key As String)

@@ -125,7 +125,7 @@ Public Class ToolCommand
     ' toolbars without needing to use ints, we just use the enum type when 
     ' doing the serialization.
     Public Sub New( _
-            ByVal t As Crownwood.DotNetMagic.Controls.ToolControl, _
+            ByVal ToolControl As Crownwood.DotNetMagic.Controls.ToolControl, _
             ByVal StatusText As String, _
             ByVal ClickHandler As EventHandler, _
             ByVal ImgList As ImageList, _
@@ -134,7 +134,7 @@ Public Class ToolCommand
     )
         'Call the base constructor with the image list and index
         MyBase.New(ImgList.Images(ImageIndex), "", Nothing, ClickHandler)
-        m_ToolControl = t
+        m_ToolControl = ToolControl
         m_StatusText = StatusText
         m_EnumValue = EnumValue
     End Sub
