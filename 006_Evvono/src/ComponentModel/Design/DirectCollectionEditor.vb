@@ -144,7 +144,7 @@ Namespace ComponentModel.Design
                 e.Graphics.DrawString(MembersList.Items.Item(e.Index).ToString, e.Font, _
                                         New sd.SolidBrush(e.ForeColor), _
                                         New sd.RectangleF(w + 3, e.Bounds.Top, e.Bounds.Width - w - 3, e.Bounds.Height), sf)
-                If (CInt(e.State) And 16) = 16 Then
+                If (e.State And DrawItemState.Focus) = DrawItemState.Focus Then
                     ControlPaint.DrawFocusRectangle(e.Graphics, New sd.Rectangle(w, e.Bounds.Top, e.Bounds.Width - w, e.Bounds.Height))
                 End If
             End If
@@ -187,9 +187,9 @@ Namespace ComponentModel.Design
             ' The runtime collection type needs a parameterless constructor. On OK a new instance
             ' is filled, so the passed collection is never modified.
             Dim ls As IList = value.GetType.GetConstructor(New Type() {}).Invoke(New Object(-1) {})
-            Dim obj As Object
-            For Each obj In MyForm.MembersList.Items
-                ls.Add(obj)
+            Dim item As Object
+            For Each item In MyForm.MembersList.Items
+                ls.Add(item)
             Next
             Return ls
         End Function

@@ -125,7 +125,7 @@ Public Class ToolCommand
     ' toolbars without needing to use ints, we just use the enum type when 
     ' doing the serialization.
     Public Sub New( _
-            ByVal t As Crownwood.DotNetMagic.Controls.ToolControl, _
+            ByVal ToolControl As Crownwood.DotNetMagic.Controls.ToolControl, _
             ByVal StatusText As String, _
             ByVal ClickHandler As EventHandler, _
             ByVal ImgList As ImageList, _
@@ -134,7 +134,7 @@ Public Class ToolCommand
     )
         'Call the base constructor with the image list and index
         MyBase.New(ImgList.Images(ImageIndex), "", Nothing, ClickHandler)
-        m_ToolControl = t
+        m_ToolControl = ToolControl
         m_StatusText = StatusText
         m_EnumValue = EnumValue
     End Sub
@@ -247,8 +247,8 @@ Public Class ToolCommand
             pushed)
 
         'The arrow is always visible - even when hot-tracked
-        If state = CType(1, Crownwood.DotNetMagic.Controls.Command.State) Then
-            state = CType(2, Crownwood.DotNetMagic.Controls.Command.State)
+        If state = Crownwood.DotNetMagic.Controls.Command.State.HotTrack Then
+            state = Crownwood.DotNetMagic.Controls.Command.State.Pressed
         End If
 
         'Text and tool image
@@ -606,13 +606,13 @@ Partial Public Class MessageBox
         Win32.API.User.DestroyWindow(hwndText)
         If (m_IsYesAllNoCancel) Then
             ' Change labels on yes, no, cancel respectively
-            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, 7), "Yes to All")
-            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, 2), DialogResult.No.ToString())
-            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, 9), DialogResult.Cancel.ToString())
+            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, DialogResult.No), "Yes to All")
+            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, DialogResult.Cancel), DialogResult.No.ToString())
+            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, DialogResult.Help), DialogResult.Cancel.ToString())
             ' Remap IDs to new controls (see MessageBoxButtons enumeration)
-            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, 7), Win32.API.User.GWL.ID, 1)
-            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, 2), Win32.API.User.GWL.ID, 7)
-            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, 9), Win32.API.User.GWL.ID, 2)
+            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, DialogResult.No), Win32.API.User.GWL.ID, DialogResult.OK)
+            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, DialogResult.Cancel), Win32.API.User.GWL.ID, DialogResult.No)
+            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, DialogResult.Help), Win32.API.User.GWL.ID, DialogResult.Cancel)
         End If
 
     End Sub
