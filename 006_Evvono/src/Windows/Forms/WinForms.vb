@@ -606,13 +606,13 @@ Partial Public Class MessageBox
         Win32.API.User.DestroyWindow(hwndText)
         If (m_IsYesAllNoCancel) Then
             ' Change labels on yes, no, cancel respectively
-            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, DialogResult.No), "Yes to All")
-            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, DialogResult.Cancel), DialogResult.No.ToString())
-            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, DialogResult.Help), DialogResult.Cancel.ToString())
+            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, 7), "Yes to All")
+            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, 2), DialogResult.No.ToString())
+            Win32.API.User.SetWindowText(Win32.API.User.GetDlgItem(m_handle, 9), DialogResult.Cancel.ToString())
             ' Remap IDs to new controls (see MessageBoxButtons enumeration)
-            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, DialogResult.No), Win32.API.User.GWL.ID, DialogResult.OK)
-            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, DialogResult.Cancel), Win32.API.User.GWL.ID, DialogResult.No)
-            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, DialogResult.Help), Win32.API.User.GWL.ID, DialogResult.Cancel)
+            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, 7), Win32.API.User.GWL.ID, 1)
+            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, 2), Win32.API.User.GWL.ID, 7)
+            Win32.API.User.SetWindowLong(Win32.API.User.GetDlgItem(m_handle, 9), Win32.API.User.GWL.ID, 2)
         End If
 
     End Sub
