@@ -3,8 +3,6 @@ Option Explicit On
 
 Imports Evvono.Windows.Forms.MenuCommand
 Imports Evvono.Windows.Forms
-Imports Evvono.Tools.CodeGen
-Imports Evvono.Tools
 Imports Evvono
 Imports System.Windows.Forms
 Imports System.Drawing

@@ -1,4 +1,3 @@
-Imports Evvono.Tools
 Imports Crownwood.DotNetMagic.Controls
 Imports Evvono.Windows.Forms
 
